@@ -1,0 +1,14 @@
+''' <summary>
+''' Exception for invalid web syntax; a message is always required.
+''' </summary>
+Friend Class DXWebSyntaxException
+    Inherits System.Exception
+    Public Sub New(ByVal Message As String)
+        MyBase.New(Message)
+    End Sub
+
+    Public Sub New(ByVal Message As String, ByVal InnerException As Exception)
+        MyBase.New(Message, InnerException)
+    End Sub
+
+End Class

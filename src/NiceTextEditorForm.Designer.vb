@@ -1,0 +1,6 @@
+Partial Class NiceTextEditorForm
+    Inherits Form
+
+    Public textbox As CustomRichTextBox
+
+End Class
