@@ -37,7 +37,7 @@ Public Class BLC_GRAPH
         End Get
     End Property
     <Browsable(False)> <JsonIgnore()> <XmlIgnore()>
-    Public Overrides ReadOnly Property IconName As Image
+    Public Overrides ReadOnly Property IconName As System.Drawing.Image
         Get
             Return _image
         End Get

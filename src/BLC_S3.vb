@@ -36,7 +36,7 @@ Public Class BLC_S3
         End Set
     End Property
 
-    <Text.Json.Serialization.JsonIgnore> <Browsable(False)> ReadOnly Property TypeName As String
+    <Text.Json.Serialization.JsonIgnore> <Browsable(False)> Overrides ReadOnly Property TypeName As String
         Get
             Return _Typename
         End Get

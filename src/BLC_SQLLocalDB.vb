@@ -6,6 +6,17 @@ Imports System.Xml.Serialization
 Partial Public Class BLC_SQLLocalDB
     Inherits _BLC_Connection_BaseClass
 
+    Public Enum SQLServerInstanceState
+        ok
+        NotSqlLocalDb
+        SqlLocalDb_Running
+        SqlLocalDb_ok_but_OrphanedDatabasesMayExist
+        SqlLocalDb_Not_Installed
+        SqlLocalDb_InstanceMissingOrUnavailable
+        SqlLocalDb_UnableToConnectToInstance
+        unknown_error
+    End Enum
+
     <Browsable(False), System.Text.Json.Serialization.JsonIgnore, XmlIgnore>
     Public Overrides ReadOnly Property objecttype As String
         Get

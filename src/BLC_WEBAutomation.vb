@@ -223,6 +223,11 @@ Public Class BLC_WEBAutomation
 
     End Function
 
+    Public Overrides Function Connect(ConnectToServerOnly As Boolean, Optional ConnStringOverride As String = "") As Boolean
+        ' The browser session is opened by the web automation run itself
+        Return True
+    End Function
+
     Public Overrides Function GetDXObjectProperty(DXS As DXStatement, Resolution As DXStatement.ResolutionDepth) As String
         ' Tokens are matched case-insensitively. Each case must be the upper-case form of a
         ' parameter name in UserParameterList. Any other token marks the statement Failed and

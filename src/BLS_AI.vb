@@ -172,6 +172,10 @@ Public Class BLS_AI
     End Function
 
 
+    Public Overrides Async Function Check(Optional p_DeepCheck As Boolean = False) As Task(Of Boolean)
+        Return True
+    End Function
+
     Public Overrides Async Function _DELETE(CT As System.Threading.CancellationToken) As Task(Of Boolean)
         ' Every parent must be a _BL_Group_BaseClass, or the cast throws; the step is detached
         ' from each parent's Children list.

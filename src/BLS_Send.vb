@@ -121,6 +121,10 @@ Public Class BLS_SendStep
         Return True
     End Function
 
+    Public Overrides Async Function Check(Optional p_DeepCheck As Boolean = False) As Task(Of Boolean)
+        Return True
+    End Function
+
     Public Overrides Async Function _DELETE(CT As System.Threading.CancellationToken) As Task(Of Boolean)
         'remove steo from parent
         For Each parent As _BL_Group_BaseClass In DXParents
@@ -157,7 +161,7 @@ Public Class BLS_Send_Email
     <Description("Choose a WEB Connection. Each Web Connection can store multiple user ids and password as needed for the web sites")>
     <Editor(GetType(BL_PropertyGridCollectionsEditor), GetType(Drawing.Design.UITypeEditor))>
     Public Property EmailConn As BLC_Email
-        Set(value)
+        Set(value As BLC_Email)
             ' This runs before the field changes, so it still gets the previous connection.
             UpdateMyChildsParents(value, _EmailConn)
             _EmailConn = value
@@ -260,7 +264,7 @@ Public Class BLS_Send_ODBC_SQL
     <Description("Choose a sample ODBC string above and change the parameters accordingly")>
     <Editor(GetType(BL_PropertyGridCollectionsEditor), GetType(Drawing.Design.UITypeEditor))>
     Public Property ODBCConn As BLC_ODBC
-        Set(value)
+        Set(value As BLC_ODBC)
             ' This runs before the field changes, so it still gets the previous connection.
             UpdateMyChildsParents(value, _ODBCConn)
             _ODBCConn = value

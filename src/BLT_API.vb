@@ -10,6 +10,12 @@ Imports Microsoft.Data.Edm.Csdl
 Partial Public Class BLT_API
     Inherits _BLT_Table_BaseClass
 
+    Public Enum EnumAPIMethod
+        APIGet
+        APIPOST
+        APIPUT
+    End Enum
+
 
     ''' <summary>
     ''' New tables default to GET. Source fields come from the connection and target fields from the

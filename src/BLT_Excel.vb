@@ -12,6 +12,17 @@ Imports BririNia.BLC_Folder
 Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Library from Microsoft (nuget DocumentFormat.OpenXml)
     Inherits _BLT_Table_BaseClass
 
+    Public Enum EnumXLHeaderType
+        SingleHeader
+        DoubleHeader
+        SingleHeaderOnSecondLine
+        SingleHeaderOnThirdLine
+        SingleHeaderOnFourthLine
+        SingleHeaderOnFifthLine
+        SingleHeaderOnSixthLine
+        SingleHeaderOnSeventhLine
+    End Enum
+
     'Note: in Excel, the first sheet starts with Column "A", second sheet with "Z"
 
     'Example of usage

@@ -63,7 +63,7 @@ Partial Public Class BLT_GRAPH
     <DisplayName("LocationType")>
     <Category("GRAPH Import")>
     <Description("Chose the location you would like to analyze")>
-    Public Property LocationType As EnumLocationType
+    Public Property LocationType As BLT_SFTP.EnumLocationType
 
     <XmlIgnore()>
     <Browsable(False)>
@@ -114,7 +114,7 @@ Partial Public Class BLT_GRAPH
 
         DriveId = "TextFile.txt"
         PathToDirectory = "TextFile.txt"
-        LocationType = EnumLocationType.RemoteSFTPDirectory
+        LocationType = BLT_SFTP.EnumLocationType.RemoteSFTPDirectory
         ' TypeName's initializer has already run here, because auto-property initializers run
         ' right after MyBase.New.
         ObjectName = "New " & TypeName

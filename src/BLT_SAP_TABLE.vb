@@ -8,6 +8,10 @@ Imports BririNia.BL_SAP_Common
 Public Class BLT_SAP_TABLE
     Inherits _BLT_Table_BaseClass
 
+    Public Enum TransportVersion
+        Initial
+    End Enum
+
     <Browsable(False)>
     <JsonIgnore>
     <XmlIgnore>

@@ -8,6 +8,11 @@ Partial Public Class BLT_SFTP
 
     Inherits _BLT_Table_BaseClass
 
+    Public Enum EnumLocationType
+        LocalDrive
+        RemoteSFTPDirectory
+    End Enum
+
 
     <ComponentModel.Browsable(False)>
     <System.Text.Json.Serialization.JsonIgnore>

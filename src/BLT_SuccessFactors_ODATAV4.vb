@@ -16,6 +16,13 @@ Imports Microsoft.OData.Edm.Vocabularies
 Partial Public Class BLT_SuccessFactors_ODATAV4
     Inherits _BLT_Table_BaseClass
 
+    Enum EnumODataV4UploadMethod
+        NotApplicable
+        Delete
+        UpsertIncremental
+        UpsertFullPurge
+    End Enum
+
     <Browsable(False), JsonIgnore, XmlIgnore> Public Overrides ReadOnly Property objecttype As String
         Get
             Return ConstObjectType

@@ -6,6 +6,24 @@ Imports Microsoft.VisualBasic.FileIO
 Partial Public Class BLT_Text
     Inherits _BLT_Table_BaseClass
 
+    Public Enum EnumHeaderType
+        None
+        SingleHeader
+        SuccessFactors_Template
+        SAP_SE16_extract
+    End Enum
+
+    ''' <summary>
+    ''' Each delimiter's value is its character code (Chr(Delimiter)).
+    ''' </summary>
+    Public Enum EnumDelimiters
+        Dynamic = 0
+        FixedWidth = 1
+        Tab = 9
+        Comma = 44
+        Pipe = 124
+    End Enum
+
 #Region "Properties and Methods shared less frequently between Workers"
     <System.ComponentModel.Browsable(False)>
     <System.Text.Json.Serialization.JsonIgnore>

@@ -76,7 +76,7 @@ Public Class BL_Translation
 
     <Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>
-    Public ReadOnly Property TypeName As String = ConstTypeGroup
+    Public Overrides ReadOnly Property TypeName As String = ConstTypeGroup
 
     <Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>

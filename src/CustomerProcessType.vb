@@ -27,7 +27,7 @@ Public Class CustomerProcessType
     <Text.Json.Serialization.JsonInclude>
     Public Property InputParamaters As List(Of ParameterKeyPair) = New List(Of ParameterKeyPair) Implements ISDWithParameters.InputParamaters
 
-    <Browsable(False)> Public Property OutputParameters As List(Of ParameterKeyPair) = New List(Of ParameterKeyPair)
+    <Browsable(False)> Public Property OutputParameters As List(Of ParameterKeyPair) = New List(Of ParameterKeyPair) Implements IExecutableSSObject.OutputParameters
 
 
     <Text.Json.Serialization.JsonInclude>

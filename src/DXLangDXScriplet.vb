@@ -1,4 +1,3 @@
-Imports BririNia.DXLanguageInterface
 
 Public Class DXLangDXScriplet
     Inherits DXStatement
@@ -38,7 +37,7 @@ Public Class DXLangDXScriplet
 
         ' The body is treated as an expression and sent as "Select <body>" for a single value.
         ' Arguments are not substituted in this branch.
-        If DXScriplet.ScriptLanguage = EnumAllDXLanguages.Executed_SQL_Expression.ToString Then
+        If DXScriplet.ScriptLanguage = DXLanguageInterface.EnumAllDXLanguages.Executed_SQL_Expression.ToString Then
             Try
 				ResultScript = DXC.NZ(DXO.MyScript.MyIntDataConn.GetSingleValueFromDB(DXO, "Select " & ResultScript), "")
 			Catch ex As Exception

@@ -1,4 +1,3 @@
-Imports BririNia.DXLanguageInterface
 
 Public Class DXLangDXTranslation
     Inherits DXStatement

@@ -1,5 +1,4 @@
 Imports DocumentFormat.OpenXml.Drawing.Charts
-Imports BririNia.DXLanguageInterface
 
 ''' <summary>
 ''' Base for one parsed statement, located by character positions inside the fragment it was found

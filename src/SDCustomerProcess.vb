@@ -104,7 +104,7 @@ Public Class SDCustomerProcess
     <Browsable(False)>
     <JsonInclude>
     <Category("Parameters")>
-    Public Property OutputParameters As List(Of ParameterKeyPair) = New List(Of ParameterKeyPair)
+    Public Property OutputParameters As List(Of ParameterKeyPair) = New List(Of ParameterKeyPair) Implements IExecutableSSObject.OutputParameters
 
     Private _MiniLog As List(Of MiniMessage) = New List(Of MiniMessage)
     <Browsable(False)>

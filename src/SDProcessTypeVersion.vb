@@ -14,7 +14,6 @@ Public Class SDProcessTypeVersion
     Inherits _SSObject
     Implements IExecutableSSObject
     Implements ISDWithParameters
-    Implements IHasAttachment
     'Members
     Public Const ConstObjectType As String = "PTV"
 
@@ -57,7 +56,7 @@ Public Class SDProcessTypeVersion
     <Browsable(False)>
     Public Property InputParamaters As New List(Of ParameterKeyPair) Implements ISDWithParameters.InputParamaters
     <Browsable(False)>
-    Public Property OutputParameters As New List(Of ParameterKeyPair)
+    Public Property OutputParameters As New List(Of ParameterKeyPair) Implements IExecutableSSObject.OutputParameters
 
     <JsonInclude>
     <Category("General")>

@@ -254,7 +254,7 @@ Public Class ScheduledProcess
     <System.ComponentModel.Browsable(False), JsonInclude()>
     Public Property InputParamaters As List(Of ParameterKeyPair) Implements ISDWithParameters.InputParamaters
 
-    Public Property OutputParameters As List(Of ParameterKeyPair)
+    Public Property OutputParameters As List(Of ParameterKeyPair) Implements IExecutableSSObject.OutputParameters
     <System.ComponentModel.Category("General")>
     <System.ComponentModel.DisplayName("Status"),
 System.ComponentModel.Browsable(True), JsonIgnore(), XmlIgnore>

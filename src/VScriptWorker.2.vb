@@ -13,7 +13,6 @@ Partial Public Class VScriptWorker
     ''' Shared, so every instance of the form works on the same project. Nearly every handler exits
     ''' early while it is Nothing.
     ''' </summary>
-    Public Shared Property MyScript As BL_Project
     Friend ConfigForms As New Dictionary(Of String, Form)
     Private SObject As Object = New Object
     Private SLObject As Object = New Object

@@ -52,7 +52,6 @@ Partial Public Class VScriptWorker
     ''' Loading a script in one window changes what all the others show. It stays Nothing until
     ''' something assigns it.
     ''' </summary>
-    Private Shared Property MyScript As BL_Project
     Private AutoExecute As Boolean
 
     ''' <summary>

@@ -1,4 +1,3 @@
-Imports System.Drawing
 Imports System.Threading
 Imports System.Xml.Serialization
 
@@ -57,7 +56,7 @@ Public MustInherit Class _BLS_SENDObject_BaseClass
 
     <System.ComponentModel.Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>
-    Public ReadOnly Property TypeName As String = ""
+    Public Overrides ReadOnly Property TypeName As String = ""
 
     <System.ComponentModel.Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>

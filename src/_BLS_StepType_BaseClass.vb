@@ -79,6 +79,8 @@ Partial Public MustInherit Class _BLS_StepType_BaseClass
         End Get
     End Property
 
+    Protected MustOverride Function Execute(SubStepMode As _BLS_StepType_Interface.EnumSubStep, CT As System.Threading.CancellationToken) As Task(Of Boolean)
+
     ''' <summary>
     ''' Execute this step 
     ''' </summary>

@@ -29,6 +29,10 @@ Public MustInherit Class _BL_GENERICITem_BaseClass
 
     <Browsable(False)>
     <JsonIgnore>
+    Public MustOverride ReadOnly Property TypeName As String Implements _BL_GenericItem_Interface.TypeName
+
+    <Browsable(False)>
+    <JsonIgnore>
     Public MustOverride ReadOnly Property Version As String Implements _BL_GenericItem_Interface.Version
 
     <Browsable(False)>

@@ -119,6 +119,7 @@ Public Interface _BL_GenericItem_Interface
     End Enum
 
     ReadOnly Property TypeGroup As String
+    ReadOnly Property TypeName As String
     ReadOnly Property Version As String
     ReadOnly Property IconName As Image
     Function GetIconImage() As Image

@@ -138,9 +138,6 @@ Namespace My
             Return True
         End Function
 
-        Private Sub MyApplication_ApplyApplicationDefaults(sender As Object, e As Microsoft.VisualBasic.ApplicationServices.ApplyApplicationDefaultsEventArgs) Handles Me.ApplyApplicationDefaults
-            e.HighDpiMode = HighDpiMode.PerMonitorV2
-        End Sub
 
     End Class
 End Namespace
