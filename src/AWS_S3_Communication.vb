@@ -73,7 +73,7 @@ Public Class AWS_S3_Communication
             End If
             ' When both are supplied, the bytes take precedence over Sourcepath.
             If SourceBytes IsNot Nothing AndAlso SourceBytes.LongLength > 0 Then
-                s3UploadrequestObj.InputStream = New IO.MemoryStream(SourceBytes)
+                s3UploadrequestObj.InputStream = New System.IO.MemoryStream(SourceBytes)
                 Filetransferutility.Upload(s3UploadrequestObj)
             Else
                 s3UploadrequestObj.FilePath = Sourcepath

@@ -12,6 +12,9 @@ Public Class BLCI_SQLLocalDB
     ''' Used only for QuoteIdentifier, which wraps a name in brackets and doubles any ].
     ''' </summary>
     Shared SQLCB As SqlCommandBuilder = New SqlCommandBuilder
+    Public Const InternalConstTypeName As String = "Internal Database"
+    Private Const DatabaseShrinkTriggerSize As Long = 5000000000 ' 5gb
+    Private ConditionSQL As String
 
     <Browsable(False)>
     <JsonIgnore()>

@@ -22,6 +22,7 @@ Public Class BLC_API
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCAPI"
 
     Public Const ConstTypeName As String = "API Generic Connection"
 

@@ -17,6 +17,14 @@ Public Class BLC_DynamoDB
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCDynamoDB"
+    Public Const ConstTypeName As String = "DynamoDB"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <System.ComponentModel.Browsable(False)>
     <JsonIgnore>

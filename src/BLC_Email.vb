@@ -17,6 +17,14 @@ Partial Public Class BLC_Email
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCEmail"
+    Public Const ConstTypeName As String = "Email"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>

@@ -15,6 +15,14 @@ Partial Public Class BLC_Excel
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCExcel"
+    Public Const ConstTypeName As String = "Excel"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>

@@ -28,6 +28,14 @@ Public Class BLC_Folder
 			Return ConstObjectType
 		End Get
 	End Property
+	Public Const ConstObjectType As String = "DXCFolder"
+	Public Const ConstTypeName As String = "Folder"
+	Private _Typename As String
+	Private _Version As String
+	Private _image As Image
+	Private _ConnectionType As EnumConnectiontype
+	Private _ConnectionKind As EnumConnectionKind
+	Private _UserParameterList As List(Of ParameterKeyPair)
 
 	<Browsable(False)>
 	<JsonIgnore>

@@ -24,6 +24,14 @@ Public Class BLC_GRAPH
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCGraph"
+    Public Const ConstTypeName As String = "SharePoint"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
     <Browsable(False)> <JsonIgnore()>
     Public Overrides ReadOnly Property TypeName As String
         Get

@@ -16,6 +16,14 @@ Public Class BLC_ODBC
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCODBC"
+    Public Const ConstTypeName As String = "ODBC"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <System.ComponentModel.Browsable(False)>
     <Text.Json.Serialization.JsonIgnore>
@@ -196,6 +204,8 @@ Public Class BLC_ODBC
         End Try
     End Function
 
+
+    Private Const Const_max_tables As Integer = 1000
 
     ''' <summary>
     ''' These cache the last resolved connection string and its tables schema for

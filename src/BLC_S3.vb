@@ -9,6 +9,14 @@ Public Class BLC_S3
             objecttype = ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCS3"
+    Public Const ConstTypeName As String = "S3"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <Text.Json.Serialization.JsonIgnore> <Browsable(False)> <Xml.Serialization.XmlIgnore> Overrides Property ConnectionType As _BLC_Connection_BaseClass.EnumConnectiontype
         Get

@@ -17,6 +17,14 @@ Public Class BLC_SAP : Inherits _BLC_Connection_BaseClass
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCSAP"
+    Public Const ConstTypeName As String = "SAP"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <Browsable(False)>
     <System.Text.Json.Serialization.JsonIgnore>

@@ -20,6 +20,14 @@ Public Class BLC_SFTP
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCSFTP"
+    Public Const ConstTypeName As String = "SFTP"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <System.Text.Json.Serialization.JsonIgnore>
     <System.ComponentModel.Browsable(False)>

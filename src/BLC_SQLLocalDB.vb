@@ -23,6 +23,18 @@ Partial Public Class BLC_SQLLocalDB
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCSQL"
+    Public Const ConstTypeName As String = "SQLLocalDB"
+    Protected _Typename As String
+    Protected _Version As String
+    Protected _image As Image
+    Protected _ConnectionType As EnumConnectiontype
+    Protected _ConnectionKind As EnumConnectionKind
+    Protected _UserParameterList As List(Of ParameterKeyPair)
+    Private Const TSQLTakeDBOffline As String = "ALTER DATABASE [{0}] SET OFFLINE WITH ROLLBACK IMMEDIATE"
+    Private Const ConstDeleteDatabase_DisconnectUsers As String = "ALTER DATABASE [{0}] SET SINGLE_USER WITH ROLLBACK IMMEDIATE"
+    Private Const ConstDeleteDatabase_DeleteHistory As String = "EXEC msdb.dbo.sp_delete_database_backuphistory @database_name = @DatabaseName"
+    Private Const ConstDeleteDatabase_DROPDB As String = "DROP DATABASE [{0}]"
     <Browsable(False), System.Text.Json.Serialization.JsonIgnore> Public Overrides ReadOnly Property TypeName As String
         Get
             Return _Typename
@@ -127,7 +139,7 @@ Partial Public Class BLC_SQLLocalDB
 
     Public Async Function GetSize() As Task(Of Long?)
         Try
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 Using cn = Await GetSQLConnection(Me, ct.Token)
                     Using cmd As SqlCommand = cn.CreateCommand()
                         cmd.CommandType = CommandType.StoredProcedure
@@ -288,7 +300,7 @@ Partial Public Class BLC_SQLLocalDB
 
         Try
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 Using cn = Await GetSQLConnection(Nothing, ct.Token)
                     ' Grant login + membership in sysadmin to our MSI’s Windows account
                     Dim sb As New System.Text.StringBuilder()
@@ -390,7 +402,7 @@ Partial Public Class BLC_SQLLocalDB
             End Try
             Dim B_delhis As Boolean
             Try
-                B_delhis = Await RunSQLCommandNonQueryOnMaster(String.Format(ConstDeleteDatabase_DeleteHistory, Me.DatabaseName))
+                B_delhis = Await RunSQLCommandNonQueryOnMaster(ConstDeleteDatabase_DeleteHistory, {New KeyValuePair(Of String, String)("@DatabaseName", Me.DatabaseName)}.ToList)
             Catch ex As Exception
                 Dim exDB = ex
                 DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"Unable to Delete History of database", exDB.ToString, C_Message.InteractionLevel.TechnicalSilent)
@@ -455,7 +467,7 @@ Partial Public Class BLC_SQLLocalDB
 
             tableNames = New List(Of String)()
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 Using CN As SqlConnection = Await GetSQLConnection(Me, ct.Token)
                     Dim table As DataTable = CN.GetSchema("Tables")
                     For Each row As DataRow In table.Rows
@@ -485,7 +497,7 @@ Partial Public Class BLC_SQLLocalDB
 
         Try
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 ' The command always runs against this object's database. DXO only decides
                 ' where errors are logged, with Nothing meaning the global status.
                 Using CN As SqlConnection = Await GetSQLConnection(Me, ct.Token)
@@ -514,11 +526,11 @@ Partial Public Class BLC_SQLLocalDB
 
 
     End Function
-    Public Shared Async Function RunSQLCommandNonQueryOnMaster(CommandStr As String) As Task(Of Boolean)
+    Public Shared Async Function RunSQLCommandNonQueryOnMaster(CommandStr As String, Optional Parameters As List(Of KeyValuePair(Of String, String)) = Nothing) As Task(Of Boolean)
 
         Try
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 Using CN As SqlConnection = Await GetSQLConnection(Nothing, ct.Token)
 
                     If CN Is Nothing Then Return False
@@ -526,6 +538,11 @@ Partial Public Class BLC_SQLLocalDB
                     Using cmd As SqlCommand = CN.CreateCommand()
 
                         cmd.CommandText = CommandStr
+                        If Parameters IsNot Nothing Then
+                            For Each p In Parameters
+                                cmd.Parameters.AddWithValue(p.Key, p.Value)
+                            Next
+                        End If
                         ' The row count is ignored. True means the command ran without error,
                         ' even when zero rows changed.
                         Dim rowCount As Integer = Await cmd.ExecuteNonQueryAsync()
@@ -550,7 +567,7 @@ Partial Public Class BLC_SQLLocalDB
         Dim DT As DataTable
         Try
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 ' Runs against this object's database. On error both messages go through DXO,
                 ' so DXO must not be Nothing.
                 Using CN As SqlConnection = Await GetSQLConnection(Me, ct.Token)
@@ -581,7 +598,7 @@ Partial Public Class BLC_SQLLocalDB
         Dim o As Object
         Try
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 Using CN As SqlConnection = Await GetSQLConnection(Me, ct.Token)
                     Using cmd As SqlCommand = CN.CreateCommand()
                         cmd.CommandText = CommandStr
@@ -683,7 +700,7 @@ Partial Public Class BLC_SQLLocalDB
             Try
 
                 DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"Connecting to Instance with connectionstring: {BLC_SQLLocalDB.ConnectionString(DX.ScriptWorker.SQLInstanceName, Nothing)}", C_Message.InteractionLevel.TechnicalSilent)
-                Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+                Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
 
                     Using Connection As SqlConnection = Await BLC_SQLLocalDB.GetSQLConnection(Nothing, ct.Token)
 
@@ -720,7 +737,7 @@ Partial Public Class BLC_SQLLocalDB
 
         Try
 
-            Using ct As Threading.CancellationTokenSource = DX.GetCT(CancellationTimeOut:=DX.CancellationTimeOut.SQL)
+            Using ct As Threading.CancellationTokenSource = DX.GetCT(CTType:=DX.CancellationTimeOut.SQL)
                 Using Connection As SqlConnection = Await BLC_SQLLocalDB.GetSQLConnection(Nothing, ct.Token)
 
 
@@ -734,7 +751,7 @@ Partial Public Class BLC_SQLLocalDB
                     For Each DBName In l
                         ' A database is dropped only if its history was deleted first. Only
                         ' databases where both steps succeeded are counted.
-                        If Await BLC_SQLLocalDB.RunSQLCommandNonQueryOnMaster(String.Format(ConstDeleteDatabase_DeleteHistory, DBName)) = True Then
+                        If Await BLC_SQLLocalDB.RunSQLCommandNonQueryOnMaster(ConstDeleteDatabase_DeleteHistory, {New KeyValuePair(Of String, String)("@DatabaseName", DBName)}.ToList) = True Then
                             If Await BLC_SQLLocalDB.RunSQLCommandNonQueryOnMaster(String.Format(ConstDeleteDatabase_DROPDB, DBName)) = True Then
                                 success += 1
 

@@ -20,6 +20,15 @@ Public Class BLC_Text
 			Return ConstObjectType
 		End Get
 	End Property
+	Public Const ConstObjectType As String = "DXCText"
+	Public Const ConstTypeName As String = "Text"
+	Private _Typename As String
+	Private _Version As String
+	Private _image As Image
+	Private _ConnectionType As EnumConnectiontype
+	Private _ConnectionKind As EnumConnectionKind
+	Private _UserParameterList As List(Of ParameterKeyPair)
+	Private _DirectoryPath As String
 
 	<Browsable(False)>
 	<JsonIgnore>

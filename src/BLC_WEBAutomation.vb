@@ -14,6 +14,14 @@ Public Class BLC_WEBAutomation
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCWebAutomation"
+    Public Const ConstTypeName As String = "Web Automation"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
     <Browsable(False)>
     <System.Text.Json.Serialization.JsonIgnore>
     Public Overrides ReadOnly Property TypeName As String

@@ -11,6 +11,14 @@ Public Class BLC_XML
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXCXML"
+    Public Const ConstTypeName As String = "XML"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+    Private _ConnectionType As EnumConnectiontype
+    Private _ConnectionKind As EnumConnectionKind
+    Private _UserParameterList As List(Of ParameterKeyPair)
 
     <Browsable(False)> <Text.Json.Serialization.JsonIgnore> Public Overrides ReadOnly Property TypeName As String
         Get

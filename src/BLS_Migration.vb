@@ -256,7 +256,7 @@ Public Class BLS_Migration
         Dim TargetTableLocal As _BLT_Table_BaseClass = BL_Project.NewDXItem(GetType(BLTI_SQLLocalDB))
 
         TargetTableLocal.IsTarget = True
-        MyScript.AddToRegistry(TargetTableLocal)
+        MyScript.AddToRegistry(TargetTableLocal, BL_Project.EnumScenario.NewObject)
         TargetTableLocal.ObjectName = TargetTable.ObjectName
         TargetTableLocal.Fields.AddRange(TargetTable.Fields)
         TargetTableLocal.Filter = TargetTable.Filter

@@ -80,6 +80,7 @@ Partial Public Class BLS_NewSend_Automation
             Return _WebConn
         End Get
     End Property
+    Private _WebConn As BLC_WEBAutomation
     <Xml.Serialization.XmlIgnore>
     <Text.Json.Serialization.JsonIgnore>
     <Browsable(False)>

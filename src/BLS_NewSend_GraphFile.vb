@@ -48,6 +48,7 @@ Public Class BLS_NewSend_GraphFile
             Return _GraphConn
         End Get
     End Property
+    Private _GraphConn As BLC_GRAPH
 
     <Browsable(False), XmlIgnore, JsonIgnore>
     Public Overrides Property GenericConnection() As _BLC_Connection_BaseClass

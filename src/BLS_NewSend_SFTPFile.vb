@@ -52,6 +52,7 @@ Public Class BLS_NewSend_SFTPFile
             Return _SFTPConn
         End Get
     End Property
+    Private _SFTPConn As BLC_SFTP
     <System.Xml.Serialization.XmlIgnore, System.Text.Json.Serialization.JsonIgnore, Browsable(False)> Public Overrides Property GenericConnection As _BLC_Connection_BaseClass
         Get
             Return SFTPConn

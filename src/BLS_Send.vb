@@ -170,6 +170,7 @@ Public Class BLS_Send_Email
             Return _EmailConn
         End Get
     End Property
+    Private _EmailConn As BLC_Email
 
     <Browsable(False)>
     <Xml.Serialization.XmlIgnore()>
@@ -273,6 +274,7 @@ Public Class BLS_Send_ODBC_SQL
             Return _ODBCConn
         End Get
     End Property
+    Private _ODBCConn As BLC_ODBC
 
     <Browsable(False)>
     <Xml.Serialization.XmlIgnore()>

@@ -166,7 +166,7 @@ Partial Public Class BLT_API
             Me.APIConnection.GetToken()
 
             '' COMMON to both TABLE and API
-            Dim TempLockObject As Guid? = Nothing
+            Dim TempLockObject As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
             ' The table is locked for the current task, or Guid.Empty outside a task. If it is
             ' already locked, field discovery aborts rather than waiting.
             If Not LockManagement.LockObject(Me, TempLockObject, If(TaskContext.GetCurrentTaskId(), Guid.Empty)) Then

@@ -15,6 +15,13 @@ Imports Microsoft.Data.SqlClient
 Partial Public Class BLT_DynamoDB
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "DynamoDB"
+    Public Const ConstObjectType As String = "DXTDynamoDB"
+    Private _TypeName As String
+    Private _Version As String
+    Private _image As Drawing.Image
+    Private _DynamoDBConn As BLC_DynamoDB
+
     <Browsable(False)> <JsonIgnore> <XmlIgnore>
     Public Overrides ReadOnly Property objecttype() As String
         Get
@@ -181,7 +188,7 @@ Partial Public Class BLT_DynamoDB
         Dim clientConfig As New AmazonDynamoDBConfig
         ' Import and Export both build the client the same way: region from DX statements only,
         ' access key resolved including secure properties.
-        clientConfig.RetryMode = RequestRetryMode.Legacy
+        clientConfig.RetryMode = RequestRetryMode.Standard
         clientConfig.RegionEndpoint = RegionEndpoint.GetBySystemName(DXCP(DynamoDBConn.RegionName, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))
 
         Try
@@ -301,7 +308,7 @@ Partial Public Class BLT_DynamoDB
                     End If
 
                     Dim clientConfig As New AmazonDynamoDBConfig
-                    clientConfig.RetryMode = RequestRetryMode.Legacy
+                    clientConfig.RetryMode = RequestRetryMode.Standard
                     clientConfig.RegionEndpoint = RegionEndpoint.GetBySystemName(DXCP(DynamoDBConn.RegionName, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))
 #Disable Warning BC42358
                     Using client As New AmazonDynamoDBClient(New BasicAWSCredentials(DXCP(DynamoDBConn.SEC___AccessKeyID, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DynamoDBConn.Jelszo), clientConfig)

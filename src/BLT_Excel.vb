@@ -12,6 +12,9 @@ Imports BririNia.BLC_Folder
 Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Library from Microsoft (nuget DocumentFormat.OpenXml)
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "Excel"
+    Public Const ConstObjectType As String = "DXTExcel"
+
     Public Enum EnumXLHeaderType
         SingleHeader
         DoubleHeader
@@ -616,7 +619,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
             ' An empty list on either side aborts first. Surplus positions are then reported as
             ' missing or extra, excluded fields skip the remaining checks, and names are compared
             ' after FixDXObjectName. Type differences are not reported.
-            For i As Integer = 1 To Math.Max(hl_FieldsAllImported.Count, Fields.Count)
+            For i As Integer = 1 To System.Math.Max(hl_FieldsAllImported.Count, Fields.Count)
                 Select Case True
                     Case Fields.Count = 0
                         DXstatus.Add(C_Message.Level.xError, "No Fields are specified in the current table", C_Message.InteractionLevel.TechnicalSilent)
@@ -955,8 +958,8 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
     ''' Double cannot hold every integer, so such values are rejected.
     ''' </summary>
     Private Shared Function IsEffectivelyInteger(x As Double, Optional eps As Double = 0.0000000001) As Boolean
-        Dim r = Math.Round(x)
-        Return Math.Abs(x - r) <= eps AndAlso Math.Abs(r) <= 9007199254740992.0 ' 2^53 (double-safe integer range)
+        Dim r = System.Math.Round(x)
+        Return System.Math.Abs(x - r) <= eps AndAlso System.Math.Abs(r) <= 9007199254740992.0 ' 2^53 (double-safe integer range)
     End Function
 
 #Enable Warning IDE0051
@@ -1161,7 +1164,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                 Dim newSheetId As Integer = 1
                 ' Sheet ids must be unique in the workbook. The lowest unused id is taken, which
                 ' is 1 in a new document.
-                Do While sheets.Any(Function(x) CType(x, Sheet).SheetId = CUInt(newSheetId))
+                Do While sheets.Any(Function(x) CType(x, Sheet).SheetId.Value = CUInt(newSheetId))
                     newSheetId += 1
                 Loop
 

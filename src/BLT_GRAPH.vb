@@ -11,6 +11,9 @@ Imports BririNia.BL_PropertyGrid
 Partial Public Class BLT_GRAPH
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "GRAPH"
+    Public Const ConstObjectType As String = "DXTGraph"
+
     Public Shared EmptyList As New List(Of String)
 
     <Browsable(False)>
@@ -154,7 +157,7 @@ Partial Public Class BLT_GRAPH
 
     Public Overrides Async Function GetFields(CT As Threading.CancellationToken) As Task(Of Boolean)
 
-        Dim Locks As LockManagement = Nothing
+        Dim Locks As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
         Dim dxLock As Boolean
         ' The lock is keyed to the current task Id, or to Guid.Empty when there is no task
         ' context.

@@ -3,6 +3,15 @@ Imports System.Data.Odbc
 Partial Public Class BLT_ODBC
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "ODBC"
+    Public Const ConstObjectType As String = "DXTODBC"
+    Private _TypeName As String
+    Private _Version As String
+    Private _image As Image
+    Private _SourceFieldListDerivation As _BLT_Table_BaseClass.EnumFieldCatalogDerivationType
+    Private _TargetFieldListDerivation As _BLT_Table_BaseClass.EnumFieldCatalogDerivationType
+    Private _ODBCConn As BLC_ODBC
+
 #Region "Properties"
 
     <System.ComponentModel.Browsable(False)>

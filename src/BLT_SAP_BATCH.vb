@@ -11,6 +11,9 @@ Imports System.Data.Odbc
 Partial Public Class BLT_SAP_BATCH
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstObjectType As String = "DXTSAPBatch"
+    Private _SAPConn As BLC_SAP
+
     <Browsable(False), JsonIgnore, XmlIgnore>
     Public Overrides ReadOnly Property objecttype As String
         Get

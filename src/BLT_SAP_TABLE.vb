@@ -8,6 +8,14 @@ Imports BririNia.BL_SAP_Common
 Public Class BLT_SAP_TABLE
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "SAP TABLE"
+    Public Const ConstObjectType As String = "DXTSAPTable"
+    Private _TypeName As String
+    Private _Version As String
+    Private _image As Image
+    Private _SourceFieldListDerivation As EnumFieldCatalogDerivationType
+    Private _TargetFieldListDerivation As EnumFieldCatalogDerivationType
+
     Public Enum TransportVersion
         Initial
     End Enum

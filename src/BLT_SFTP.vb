@@ -8,6 +8,12 @@ Partial Public Class BLT_SFTP
 
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "SFTP"
+    Public Const ConstObjectType As String = "DXTSFTP"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As System.Drawing.Image
+
     Public Enum EnumLocationType
         LocalDrive
         RemoteSFTPDirectory

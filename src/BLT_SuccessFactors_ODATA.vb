@@ -19,6 +19,12 @@ Imports BririNia.C_Message
 Public Class BLT_SuccessFactors_ODATA
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "SuccessFactors ODATA"
+    Public Const ConstObjectType As String = "DXTSFODATA"
+    Private _TypeName As String
+    Private _Version As String
+    Private _image As Image
+
     Private _ODATAConnection As BLC_SuccessFactors_ODATA
     ''' <summary>
     ''' The timeout is read once, when the table object is created; each table has its own client.
@@ -69,7 +75,7 @@ Public Class BLT_SuccessFactors_ODATA
             ' Errors come back as text instead of being thrown. Targets show the Append path and
             ' sources the GetData path.
             Try
-                Dim FinalPath As String = BL_WebServices_Common.URLHelper(GetURLBase(), {GetResourceURIFragment(If(Me.IsTarget, _BLT_Table_BaseClass.EnumImportMode.Append, _BLT_Table_BaseClass.EnumImportMode.GetData))})
+                Dim FinalPath As String = BL_WebServices_Common.URLHelper(GetURLBase(), {GetResourceURIFragment(If(Me.IsTarget, _BLT_Table_BaseClass.EnumImportMode.ExportAll, _BLT_Table_BaseClass.EnumImportMode.ImportAll))})
                 Return Uri.UnescapeDataString(NZ(FinalPath, ""))
             Catch ex As Exception
                 Return "Unable to detemine Final Path " & ex.ToString
@@ -103,7 +109,7 @@ Public Class BLT_SuccessFactors_ODATA
     <DisplayName("Generated Final Uri"), Category("SuccessFactors ODATA"), system.Text.Json.Serialization.JsonIgnore, System.Xml.Serialization.XmlIgnore, Browsable(True), Description("This is the final URI that is generated from the Entity, Filters, Included Fields, Navigations, and the Additional Instructions ")>
     Public ReadOnly Property Final As String
         Get
-            Dim FinalPath As String = BL_WebServices_Common.URLHelper(GetURLBase(), {GetResourceURIFragment(If(Me.IsTarget, _BLT_Table_BaseClass.EnumImportMode.Append, _BLT_Table_BaseClass.EnumImportMode.GetData))})
+            Dim FinalPath As String = BL_WebServices_Common.URLHelper(GetURLBase(), {GetResourceURIFragment(If(Me.IsTarget, _BLT_Table_BaseClass.EnumImportMode.ExportAll, _BLT_Table_BaseClass.EnumImportMode.ImportAll))})
             Return Uri.UnescapeDataString(NZ(FinalPath, ""))
         End Get
     End Property
@@ -245,7 +251,7 @@ Public Class BLT_SuccessFactors_ODATA
             If Me.ODATAConnection Is Nothing Then Return False
 
             Await Me.ODATAConnection.GetToken(Me)
-            Dim MyLocker As TaskLockerObject = Nothing
+            Dim MyLocker As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
             ' Fields are changed only while the step lock is held. MyLocker is disposed in
             ' Finally, which is reached only after the lock is taken.
             If Not LockManagement.LockObject(Me, MyLocker, If(TaskContext.GetCurrentTaskId, Guid.Empty)) Then
@@ -443,7 +449,7 @@ Public Class BLT_SuccessFactors_ODATA
                                 ' Lines are joined with CRLF. The content type names MyToken as
                                 ' the boundary, so it must match the token written into the body.
                                 Using MyStringContent As HttpContent = New StringContent(String.Join(vbCrLf, Body), Encoding.UTF8)
-                                    MyStringContent.Headers.ContentType = Headers.MediaTypeHeaderValue.Parse($"multipart/mixed; boundary=""{MyToken}""")
+                                    MyStringContent.Headers.ContentType = System.Net.Http.Headers.MediaTypeHeaderValue.Parse($"multipart/mixed; boundary=""{MyToken}""")
                                     ' Both branches post to the $batch URL; for Delete, the DELETE
                                     ' verb only appears inside the changesets.
                                     Select Case Method
@@ -473,7 +479,7 @@ Public Class BLT_SuccessFactors_ODATA
                     Next
 
                 Catch ex As HttpRequestException
-                    Dim exReason = ex.StatusCode
+                    Dim exReason = TryCast(ex.InnerException, System.Net.WebException)?.Status
                     Select Case exReason
                         Case System.Net.WebExceptionStatus.Timeout
                             DXstatus.Add(Level.xError, "Web Request took too long to complete ", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)

@@ -16,6 +16,9 @@ Imports Microsoft.OData.Edm.Vocabularies
 Partial Public Class BLT_SuccessFactors_ODATAV4
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "SuccessFactors ODATAV4"
+    Public Const ConstObjectType As String = "DXTSFODATAV4"
+
     Enum EnumODataV4UploadMethod
         NotApplicable
         Delete
@@ -88,7 +91,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
     <DisplayName("Generated Final Uri")>
     Overrides ReadOnly Property GetFinalPathForUser As String
         Get
-            Dim FinalUri = BL_WebServices_Common.URLHelper(GetURLBase, GetResourceURIFragment(If(IsTarget, EnumImportMode.GetUserDataScript, EnumImportMode.GetFields)))
+            Dim FinalUri = BL_WebServices_Common.URLHelper(GetURLBase, GetResourceURIFragment(If(IsTarget, EnumImportMode.ExportAll, EnumImportMode.GetFields)))
             ' Unescaped for display only; the request itself uses the escaped form.
             Return Uri.UnescapeDataString(DXC.NZ(FinalUri, ""))
         End Get
@@ -429,7 +432,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                             End If
                         Next
                     Catch ex As HttpRequestException
-                        Dim StatusCode As Integer? = ex.StatusCode
+                        Dim StatusCode As Integer? = TryCast(ex.InnerException, System.Net.WebException)?.Status
                         If StatusCode = 14 Then
                             DXstatus.Add(C_Message.Level.xError, "Web Request took too long to complete ", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
                         Else

@@ -6,6 +6,12 @@ Imports Microsoft.VisualBasic.FileIO
 Partial Public Class BLT_Text
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "Text File"
+    Public Const ConstObjectType As String = "DXTText"
+    Private _Typename As String
+    Private _Version As String
+    Private _image As Image
+
     Public Enum EnumHeaderType
         None
         SingleHeader

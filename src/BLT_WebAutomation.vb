@@ -6,6 +6,11 @@ Imports System.Xml.Serialization
 Public Class BLT_WebAutomation
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstObjectType As String = "DXTWebAutomation"
+    Private _TypeName As String
+    Private _Version As String
+    Private _image As Image
+
     <xmlignore,jsonignore, Browsable(False)> Public Overrides ReadOnly Property objecttype As String
         Get
             Return ConstObjectType
@@ -141,7 +146,7 @@ Public Class BLT_WebAutomation
     Overrides Async Function GetFields(CT As CancellationToken) As Task(Of Boolean)
 
         If IsTarget = True Then
-            Dim ll As LockObject = Nothing
+            Dim ll As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
             ' The lock is released in Finally, also when the Try block returns early.
             If LockManagement.LockObject(Me, ll, If(TaskContext.GetCurrentTaskId(), Guid.Empty)) = False Then
                 DXstatus.Add(C_Message.Level.xAbort, "Unable to import DX Step as it is already locked", C_Message.InteractionLevel.TechnicalSilent)

@@ -9,6 +9,9 @@ Imports System.Xml.Serialization
 Public Class BLT_XML
     Inherits _BLT_Table_BaseClass
 
+    Public Const ConstTypeName As String = "XML File"
+    Public Const ConstObjectType As String = "DXTXML"
+
     Public Overrides Async Function AddNewWizard(CT As Threading.CancellationToken) As Task(Of Boolean)
         If IsTarget Then
             Dim myChoice = ""
@@ -172,7 +175,7 @@ Public Class BLT_XML
                 Me.DXstatus.Add(C_Message.Level.xAbort, "Template file is missing", C_Message.InteractionLevel.TechnicalSilent)
                 Return False
             End If
-            Dim myTempLocker As LockManagement = Nothing
+            Dim myTempLocker As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
             ' The lock is taken before the Try, so a failed lock returns without reaching the
             ' Finally that disposes it.
             If Not LockManagement.LockObject(Me, myTempLocker, If(TaskContext.GetCurrentTaskId, Guid.Empty)) Then

@@ -355,7 +355,7 @@ Public Class BL_SAP_Common
                         Return LocalTable
                     End If
                     Dim SAPReturnData As String = ""
-                    For Each Data In ParametersResponse._teldetor_hrdxMainResponse.DataTable
+                    For Each Data As _teldetor_hrdxData In ParametersResponse._teldetor_hrdxMainResponse.DataTable
                         Dim ByteSS As Byte() = System.Text.Encoding.UTF8.GetBytes(Data.Idata)
                         SAPReturnData += Data.Idata
                         ' Row holds the full length this chunk should have. Shorter data is padded

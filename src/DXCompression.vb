@@ -54,7 +54,7 @@ Public Class DXCompression
         Try
             Using output = New MemoryStream()
                 Dim arrayOfBytes As Byte()
-                Using gzipStream = New GZipStream(output, CompressionLevel.SmallestSize, False)
+                Using gzipStream = New GZipStream(output, CompressionLevel.Optimal, False)
                     gzipStream.Write(inputBytes, 0, inputBytes.Length)
                 End Using
 
@@ -74,7 +74,7 @@ Public Class DXCompression
         Try
             Using output = New MemoryStream()
                 Dim arrayOfBytes As Byte()
-                Using gzipStream = New GZipStream(output, CompressionLevel.SmallestSize, False)
+                Using gzipStream = New GZipStream(output, CompressionLevel.Optimal, False)
                     gzipStream.Write(inputBytes, 0, inputBytes.Length)
                 End Using
 

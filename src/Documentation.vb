@@ -36,6 +36,7 @@ Partial Public Class BLS_Send_S3
             Return _S3Conn
         End Get
     End Property
+    Private _S3Conn As BLC_S3
     <ComponentModel.DisplayName("S3 Key"), ComponentModel.Category("S3"), ComponentModel.Description("Key of the object within the S3 Bucket")> Public Property S3BucketKey As String
     <ComponentModel.DisplayName("Filepath"), ComponentModel.Category("Upload"), ComponentModel.Description("If no Base64 string DX Statement is specified, then this is the Local Path to the file to be sent to S3.")> Public Property SourcePath As String
     <ComponentModel.DisplayName("DX Statement for Base64 encoded string"), ComponentModel.Category("Upload"), ComponentModel.Description("A Base64 encoded string from a field variable or other DX Statement or Scriplets to send. (Do not paste Base64 string directly into this field). The FilePath setting will be ignored is this setting is used")> Public Property SourceBase64String As String
@@ -116,6 +117,7 @@ Partial Public Class BLS_Send_SFTPFile
             Return _SFTPConn
         End Get
     End Property
+    Private _SFTPConn As BLC_SFTP
     ''' <summary>
     ''' Setting GenericConnection goes through SFTPConn and its parent update. A value that is not a
     ''' BLC_SFTP fails the implicit narrowing with an InvalidCastException.
@@ -177,6 +179,7 @@ Partial Public Class BLS_Send_WebAutomationSelenium
             Return _WEBConn
         End Get
     End Property
+    Private _WEBConn As BLC_WEBAutomation
     ''' <summary>
     ''' Setting GenericConnection goes through WEBConn and its parent update. A value that is not a
     ''' BLC_WEBAutomation fails the implicit narrowing with an InvalidCastException.

@@ -86,7 +86,7 @@ Public Class SFTPCommunication
                             Select Case CompressionMethod
                                 Case DXCompression.EnumCompressionType.None
                                     ReceivedZip = TargetFilePath
-                                Case DXCompression.EnumCompressionType.Zip, DXCompression.EnumCompressionType.Zstd, DXCompression.EnumCompressionType.ZstdTar
+                                Case DXCompression.EnumCompressionType.ZipCompression, DXCompression.EnumCompressionType.ZipCompressionWithPassword, DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword
                                     ReceivedZip = $"{TargetFilePath}.Zip"
                                 Case Else
                                     ReceivedZip = $"{TargetFilePath}Compressed"

@@ -2,6 +2,7 @@ Partial Public Class VS_Group
     Implements _VS_ConfigForm_Interface
     Dim FormIsLoading As Boolean = True
     Private _locked As Boolean
+    Private MyBL As BL_Group
     Public Sub New()
         ' This call is required by the designer.
         InitializeComponent()

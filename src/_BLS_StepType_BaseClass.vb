@@ -101,7 +101,7 @@ Partial Public MustInherit Class _BLS_StepType_BaseClass
             ' This is set before the condition check, so a skipped step still gets a timestamp and
             ' a duration.
             DXstatus.LastExecuted = Now.ToUniversalTime
-            Await DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, "Executing " & ObjectName)
+            Await DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, "Executing " & ObjectName, False)
 
             'Check the Condition
             If Await CheckCondition(True) Then
