@@ -28,7 +28,7 @@ Public Class BLC_GRAPH
     Public Const ConstTypeName As String = "SharePoint"
     Private _Typename As String
     Private _Version As String
-    Private _image As Image
+    Private _image As System.Drawing.Image
     Private _ConnectionType As EnumConnectiontype
     Private _ConnectionKind As EnumConnectionKind
     Private _UserParameterList As List(Of ParameterKeyPair)

@@ -16,6 +16,8 @@ Public Class BLTI_SQLLocalDB
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXTLocal"
+    Public Const ConstTypeName As String = "Local Data"
 
     <Browsable(False)>
     <JsonIgnore>

@@ -15,6 +15,8 @@ Public Class BLT_SQLLocalDB
             Return ConstObjectType
         End Get
     End Property
+    Public Const ConstObjectType As String = "DXTSQLLocalDB"
+    Public Const ConstTypeName As String = "SQLLocalDB"
 
     <Browsable(False)>
     <System.Text.Json.Serialization.JsonIgnore>

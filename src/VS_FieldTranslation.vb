@@ -162,6 +162,16 @@ Public Class VS_FieldTranslation
     End Sub
     Private Sub SourceViewfilterEditingCOntrolMouseDown(sender As Object, e As MouseEventArgs)
     End Sub
+    Private Sub DataGridViewTranslations_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+        RemoveHandler e.Control.MouseDown, AddressOf EditingControlMousedown
+        AddHandler e.Control.MouseDown, AddressOf EditingControlMousedown
+        If TypeOf e.Control Is TextBox Then e.Control.ContextMenuStrip = MENU_TranslationContext
+    End Sub
+    Private Sub DataGridViewSourceview_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+        RemoveHandler e.Control.MouseDown, AddressOf SourceViewfilterEditingCOntrolMouseDown
+        AddHandler e.Control.MouseDown, AddressOf SourceViewfilterEditingCOntrolMouseDown
+        If TypeOf e.Control Is TextBox Then e.Control.ContextMenuStrip = MENU_SourceViewFiltersContext
+    End Sub
 
     ''' <summary>
     ''' Columns 1 to 5 are SourceField_Expr and VTK1 to VTK4, in designer order. A remark is raised
