@@ -179,7 +179,7 @@ Public Class BLC_Folder
 		Dim p_RelativeFilePath = DX.ScriptWorker.DXCP(FilePath?.TrimStart("\"c), DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)
 		If p_RelativeFilePath Is Nothing Then Return Nothing
 		' Fully qualified results return as is, with no directory created.
-		If IO.Path.IsPathFullyQualified(p_RelativeFilePath) Then Return p_RelativeFilePath
+		If IO.Path.IsPathRooted(p_RelativeFilePath) AndAlso IO.Path.GetPathRoot(IO.Path.GetFullPath(p_RelativeFilePath)) = IO.Path.GetPathRoot(p_RelativeFilePath) Then Return p_RelativeFilePath
 		' make sure the directory exists
 		Dim F = My.Computer.FileSystem.CombinePath(CScriptWorker.ScriptWorkerCurrentDirectory, p_RelativeFilePath.TrimStart("\"c))
 		' Creates the parent folder so callers can write at once; an existing folder is left
@@ -194,11 +194,11 @@ Public Class BLC_Folder
 	''' <param name="FilePath"></param>
 	''' <returns></returns>
 	Public Shared Function GetRelativeFilePath(FilePath As String) As String
-		If Not IO.Path.IsPathFullyQualified(FilePath) Then Return FilePath
+		If Not (IO.Path.IsPathRooted(FilePath) AndAlso IO.Path.GetPathRoot(IO.Path.GetFullPath(FilePath)) = IO.Path.GetPathRoot(FilePath)) Then Return FilePath
 		' Case-insensitive prefix test; C:\Work\out\a.csv becomes out\a.csv, while paths
 		' outside the root and relative paths return unchanged.
 		If FilePath.StartsWith(CScriptWorker.ScriptWorkerCurrentDirectory, StringComparison.InvariantCultureIgnoreCase) Then
-			Return IO.Path.GetRelativePath(CScriptWorker.ScriptWorkerCurrentDirectory, FilePath).TrimStart("\"c)
+			Return FilePath.Substring(CScriptWorker.ScriptWorkerCurrentDirectory.Length).TrimStart("\"c)
 		End If
 		Return FilePath
 	End Function

@@ -182,7 +182,7 @@ Public Class BLC_WEBAutomation
             New ParameterKeyPair With
             {
                 .Name = "URL",
-                .ParameterMetadata = New ParameterManagement.SDParameterMetadata With
+                .ParameterMetadata = New SDParameterMetadata With
                 {
                     .Caption = "Starting URL",
                     .ParameterType = "Text",
@@ -193,7 +193,7 @@ Public Class BLC_WEBAutomation
             New ParameterKeyPair With
             {
                 .Name = "UserName",
-                .ParameterMetadata = New ParameterManagement.SDParameterMetadata With
+                .ParameterMetadata = New SDParameterMetadata With
                 {
                     .Caption = "Username",
                     .ParameterType = "Text",
@@ -204,7 +204,7 @@ Public Class BLC_WEBAutomation
             New ParameterKeyPair With
             {
                 .Name = "EncryptedPassword",
-                .ParameterMetadata = New ParameterManagement.SDParameterMetadata With
+                .ParameterMetadata = New SDParameterMetadata With
                 {
                     .Caption = "Password",
                     .ParameterType = "DXPassword",

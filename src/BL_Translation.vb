@@ -636,7 +636,7 @@ Public Class BL_Translation
 
                 ' Durations are whole seconds between the stamp set before the run and now.
                 Me.DXstatus.ExecutedDurationSeconds = DateDiff(DateInterval.Second, Me.DXstatus.LastExecuted, Now.ToUniversalTime)
-                If Me.MyMigration.TargetTable.TypeName = "Local Data" And Me.DXstatus.StatusEnum >= C_DXSTATUS_BaseClass.EnumStatus.Success_warnings_from_local_data Then
+                If Me.MyMigration.TargetTable.TypeName = "Local Data" And Me.DXstatus.StatusEnum >= StatusHelper.SLevels.Warnings Then
                     Me.MyMigration.TargetTable.DXstatus.ExecutedDurationSeconds = 0
                 Else
                     Me.MyMigration.TargetTable.DXstatus.LastExecuted = Nothing

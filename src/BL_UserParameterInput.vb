@@ -341,7 +341,7 @@ Public Class BL_UserParameterInput
                         'user input form and passes it to the actual script
                         Dim extraProps As String()
                         Dim MySSConnection As String
-                        Dim MyOrgUnit As TorvaVioCustomer
+                        Dim MyOrgUnit As SmartDataCustomer
                         Dim Mycco As CustomerConnection
 
                         ' ExtraProperties is "kind,connection type name". The type name at index 1
@@ -376,7 +376,7 @@ Public Class BL_UserParameterInput
                                     Return False
                                 End If
 
-                                MyOrgUnit = Await MyOrgKey.ToSSObjectAsync(Of TorvaVioCustomer)(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
+                                MyOrgUnit = Await MyOrgKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
                                 If MyOrgUnit Is Nothing Then
                                     DXStatus.Add(C_Message.Level.xError, $"Unable to retrieve customer for connection parameter ({UC.Key})", C_Message.InteractionLevel.TechnicalForceInteraction)
                                     Return False
@@ -384,7 +384,7 @@ Public Class BL_UserParameterInput
 
                                 Dim SSobjects As SSAPI.ResponseObjectKeys
                                 SSobjects = Await SSAPI.GetSSObjectKeyListAsync(MyOrgKey.AsPartition, "Connection", "")
-                                If SSobjects.APIStatus <> SSAPI.ResponseObjectKeys.ApiStatusCode.OK Then
+                                If SSobjects.APIStatus <> SSAPI.EnumAPIStatus.OK Then
                                     DXStatus.Add(C_Message.Level.xError, $"Unable to retrieve connections ({SSobjects.APIStatus})", C_Message.InteractionLevel.TechnicalForceInteraction)
                                     Return False
                                 End If

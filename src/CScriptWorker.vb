@@ -317,7 +317,7 @@ Public Class CScriptWorker
 
         DXStatus = New C_DXSTATUS_Application()
         Try
-            Dim currentDirName = SmartDataMainDirectory
+            Dim currentDirName = TorvaVioMainDirectory
 
             ' The application-level status belongs to no project.
             DXStatus.MyOwner = Nothing
@@ -370,7 +370,7 @@ Public Class CScriptWorker
             If _ScriptWorkerCurrentDirectory IsNot Nothing Then
                 Return _ScriptWorkerCurrentDirectory
             Else
-                _ScriptWorkerCurrentDirectory = Combine(SmartDataMainDirectory, "Processes", Guid.NewGuid.ToString)
+                _ScriptWorkerCurrentDirectory = Combine(TorvaVioMainDirectory, "Processes", Guid.NewGuid.ToString)
                 If Not Directory.Exists(_ScriptWorkerCurrentDirectory) Then Directory.CreateDirectory(_ScriptWorkerCurrentDirectory)
                 Return _ScriptWorkerCurrentDirectory
             End If

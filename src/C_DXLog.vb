@@ -65,7 +65,7 @@ Public Class C_DXLog
     End Function
     Public Sub New()
         ' A new GUID folder per instance keeps the files of different sessions apart.
-        MyLogDirectory = IO.Path.Combine(DX.SmartDataMainDirectory, $"Logs", $"{Guid.NewGuid.ToString}")
+        MyLogDirectory = IO.Path.Combine(DX.TorvaVioMainDirectory, $"Logs", $"{Guid.NewGuid.ToString}")
         LogFileNames.Clear()
         If Not IO.Directory.Exists(MyLogDirectory) Then IO.Directory.CreateDirectory(MyLogDirectory)
     End Sub
@@ -332,7 +332,7 @@ Public Class C_DXLog
                 ' The temporary copy is handed to the process cleanup list so it is removed later.
                 DXO.MyLocalProcess.AddToCleanUpList(C_DXSTATUS_Project.FileCleanUpObjectType.InternalTemporaryFile, "Temp Log Copy for S3", TempFile)
                 Dim Result = Await SSAPI.UploadFileToS3(MyProcess.MyObjectKey, _LogEntry, TempFile, True)
-                If Result <> SSAPI.EnumAPIStatus.Success Then
+                If Result <> SSAPI.EnumAPIStatus.OK Then
                     Return False
                 Else
                     Return True
@@ -368,7 +368,7 @@ Public Class MiniMessage
     Public Overrides ReadOnly Property Dirty As SSObjectKey.SSObjectDirtyStatus
         Get
             ' An object without a parent key always reports itself as dirty.
-            Return If(ParentSSObjectKey IsNot Nothing, ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.ObjectDirty)
+            Return If(ParentSSObjectKey IsNot Nothing, ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.ChangedLocally)
         End Get
 
     End Property

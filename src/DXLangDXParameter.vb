@@ -60,7 +60,7 @@ Public Class DXLangDXParameter
                     If param Is Nothing Then
                         ResultScript = Result_False
                         DXO.DXstatus.Add(C_Message.Level.xError, $"Parameter or Connection does not exist to check its value: {Arguments(0)}", C_Message.InteractionLevel.TechnicalSilent)
-                    ElseIf String.IsNullOrEmpty(param.GetValue(DXO, False)) Then
+                    ElseIf String.IsNullOrEmpty(param.RunTimeValue(DXO, False)) Then
                         ResultScript = Result_False
                     Else
                         ResultScript = Result_True
@@ -141,7 +141,7 @@ Public Class DXLangDXParameter
         ElseIf constant.InputType = BL_USERConstants.EnumInputType.DXPassword And Not ResolutionDepth = ResolutionDepth.AllIncludingSecureProperties Then
             Return EnumResolutionStatus.UnResolved
         Else
-            ResultScript = DXC.NZ(constant.GetValue(DXO, False), "")
+            ResultScript = DXC.NZ(constant.RunTimeValue(DXO, False), "")
             Return EnumResolutionStatus.Final
         End If
 
@@ -219,7 +219,7 @@ Public Class DXLangDXParameter
                 ResultScript = CScriptWorker.ScriptWorkerCurrentDirectory
 
             Case "APPFOLDER"
-                ResultScript = DX.SmartDataMainDirectory
+                ResultScript = DX.TorvaVioMainDirectory
 
             Case "FOLDEROF"
                 ' With the wrong argument count only an error is logged, and the status is still

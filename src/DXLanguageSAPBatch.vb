@@ -1,7 +1,7 @@
 Public Class DXLanguageSAPBatch
     Inherits DXLanguageBase
     Public Overrides ReadOnly Property Name As String = DXLanguageInterface.EnumAllDXLanguages.SAP_BatchInput.ToString
-    Public Overrides ReadOnly Property LanguageSyntaxJSON As String = My.Resources.SDResources.SAPBatchScriptLanguage.ToString()
+    Public Overrides ReadOnly Property LanguageSyntaxJSON As String = System.Text.Encoding.UTF8.GetString(My.Resources.SDResources.SAPBatchScriptLanguage)
     Public Overrides ReadOnly Property OnlyDXTokens As DXLanguageInterface.EnumTokenSearch = DXLanguageInterface.EnumTokenSearch.AllTokens
     ''' <summary>
     ''' Writes one line per step, each ending in CRLF. A Nothing list gives Nothing and an empty

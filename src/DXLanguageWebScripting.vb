@@ -6,7 +6,7 @@ Public Class DXLanguageWebScripting
     Inherits DXLanguageBase
 
     Public Overrides ReadOnly Property Name As String = DXLanguageInterface.EnumAllDXLanguages.DX_WEB_Script.ToString
-    Public Overrides ReadOnly Property LanguageSyntaxJSON As String = My.Resources.SDResources.SeleniumLanguage.ToString
+    Public Overrides ReadOnly Property LanguageSyntaxJSON As String = System.Text.Encoding.UTF8.GetString(My.Resources.SDResources.SeleniumLanguage)
     Public Overrides ReadOnly Property OnlyDXTokens As DXLanguageInterface.EnumTokenSearch = DXLanguageInterface.EnumTokenSearch.AllTokens
     Public Overrides Function AddCustomMenu(DXO As _BL_GenericItem_Interface) As ToolStripMenuItem
         ' DXO must be a BLT_WebAutomation, otherwise this conversion throws. There is no menu when

@@ -61,7 +61,7 @@ Public MustInherit Class DXStatement
 				End If
             End If
             If FoundAt >= ParseEnds Then Return Nothing
-			Dim StartToken As String = Left(ScriptFragment.Substring(FoundAt), 2)
+			Dim StartToken As String = Strings.Left(ScriptFragment.Substring(FoundAt), 2)
 			Dim tmp As Boolean = True
 			' The first true case wins, so "#[" and "##" must stay above the general "#" case.
 			Select Case tmp

@@ -120,7 +120,7 @@ Friend Class NiceTextEditorForm
             Dim Scripletmenu = MContextMenu.Items.Add("Additional Functions")
             ' EditScriplets finds this menu by the name "S" to replace it.
             Scripletmenu.Name = "S"
-            BL_DXMenuBuilder.Add_Scriplets(Scripletmenu, mydxo.MyScript.Scriplets, mydxo.MyScript.AHRScriplets, AddressOf ContextClick)
+            BL_DXMenuBuilder.Add_Scriplets(Scripletmenu, mydxo.MyScript.Scriplets, mydxo.MyScript.NORSANORScriplets, AddressOf ContextClick)
         End If
 
         'Word Wrap *****************
@@ -176,7 +176,7 @@ Friend Class NiceTextEditorForm
         MContextMenu.Items.RemoveByKey("S")
         Dim Scripletmenu = MContextMenu.Items.Add("Additional Functions")
         Scripletmenu.Name = "S"
-        BL_DXMenuBuilder.Add_Scriplets(Scripletmenu, MyMAINDXO.MyScript.Scriplets, MyMAINDXO.MyScript.AHRScriplets, AddressOf ContextClick)
+        BL_DXMenuBuilder.Add_Scriplets(Scripletmenu, MyMAINDXO.MyScript.Scriplets, MyMAINDXO.MyScript.NORSANORScriplets, AddressOf ContextClick)
 
     End Sub
 

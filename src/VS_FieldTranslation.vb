@@ -36,7 +36,7 @@ Public Class VS_FieldTranslation
 
         ' Proposals are generated before BLT is built, so the grid shows them from the first
         ' paint.
-        MyBL.ProposeTranslations(False)
+        MyBL.ProposeTranslations(False, Nothing)
         MiscUIUtilities.DoubleBuffer(DataGridViewTranslations)
         MiscUIUtilities.DoubleBuffer(DataGridViewSourceView)
         Documentation.UseColumnTextForButtonValue = True
@@ -68,7 +68,7 @@ Public Class VS_FieldTranslation
         ' starts with "[" plus the second source table name. These join types therefore need at
         ' least two source tables.
         Select Case MyBL.JoinType
-            Case = BLF_JOIN.EnumJoinLogic.One_to_Many, BLF_JOIN.EnumJoinLogic.Many_to_Many
+            Case = BLF_JOIN.EnumJoinLogic.Compare
 
                 BL_DXMenuBuilder.Add_ContextMenu(MENU_TranslationSourceViewFields, MyBL.SourceViewFields.Where(Function(x) x.FieldName.StartsWith("[" & MyBL.MyMigration.SourceTables(1).ObjectName)).ToList, AddressOf ContextTranslationConstants)
             Case Else
@@ -81,13 +81,13 @@ Public Class VS_FieldTranslation
         End If
 
         BL_DXMenuBuilder.Add_Parameters(MENU_TranslationConstants, MyBL.MyScript.UserConstants, AddressOf ContextTranslationConstants)
-        BL_DXMenuBuilder.Add_Scriplets(MENU_TranslationConstants, MyBL.MyScript.Scriplets, MyBL.MyScript.AHRScriplets, AddressOf ContextTranslationConstants)
+        BL_DXMenuBuilder.Add_Scriplets(MENU_TranslationConstants, MyBL.MyScript.Scriplets, MyBL.MyScript.NORSANORScriplets, AddressOf ContextTranslationConstants)
         BL_DXMenuBuilder.Add_ContextMenu(MENU_SourceViewFilterFields, MyBL.SourceViewFields, AddressOf ContextSourceViewFilterConstants)
         BL_DXMenuBuilder.Add_Parameters(MENU_SourceViewFilterConstants, MyBL.MyScript.UserConstants, AddressOf ContextSourceViewFilterConstants)
-        BL_DXMenuBuilder.Add_Scriplets(MENU_SourceViewFilterConstants, MyBL.MyScript.Scriplets, MyBL.MyScript.AHRScriplets, AddressOf ContextSourceViewFilterConstants)
+        BL_DXMenuBuilder.Add_Scriplets(MENU_SourceViewFilterConstants, MyBL.MyScript.Scriplets, MyBL.MyScript.NORSANORScriplets, AddressOf ContextSourceViewFilterConstants)
 
         BL_DXMenuBuilder.Add_ContextMenu(SQLExamplesToolStripMenuItem, My.Resources.SDResources.SQLLanguage, AddressOf ContextTranslationConstants)
-        BL_DXMenuBuilder.Add_ContextMenu(FilterExamplesToolStripMenuItem, My.Resources.SDResources.SQLConditionLanguage.ToString, AddressOf ContextSourceViewFilterConstants)
+        BL_DXMenuBuilder.Add_ContextMenu(FilterExamplesToolStripMenuItem, System.Text.Encoding.UTF8.GetString(My.Resources.SDResources.SQLConditionLanguage), AddressOf ContextSourceViewFilterConstants)
         MyBL.DXstatus.UpdateControl(StatusStrip1)
         UniqueValuesOnlyToolStripMenuItem.Checked = MyBL.UniqueValues
         GroupingToolStripMenuItem.Checked = MyBL.AdvancedQuery
@@ -439,7 +439,7 @@ Public Class VS_FieldTranslation
         DataGridViewTranslations.EndEdit()
         DataGridViewSourceView.CommitEdit(DataGridViewDataErrorContexts.Commit)
         DataGridViewSourceView.EndEdit()
-        NiceTextEditorForm.ShowMe(MyBL.GetSQL, "Generated SQL Statement", ReadOnly:=True, New DXLanguageSQLExpression, MyBL)
+        NiceTextEditorForm.ShowMe(MyBL.GetSQL, "Generated SQL Statement", ReadOnlyForm:=True, New DXLanguageSQLExpression, MyBL)
 
     End Sub
 
@@ -653,19 +653,19 @@ Public Class VS_FieldTranslation
     ''' </summary>
     Private Sub SampleToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutomaticSampleValueRecordToolStripMenuItem.Click
         MyBL.DynamicOption = BL_Translation.EnumDynamicTranslation.Sample
-        MyBL.ProposeTranslations(False)
+        MyBL.ProposeTranslations(False, Nothing)
         UpdateScreen()
     End Sub
 
     Private Sub AutomaticToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutomaticSimpleMatchupToolStripMenuItem.Click
         MyBL.DynamicOption = BL_Translation.EnumDynamicTranslation.Simple
-        MyBL.ProposeTranslations(False)
+        MyBL.ProposeTranslations(False, Nothing)
         UpdateScreen()
     End Sub
 
     Private Sub NoAutomaticTranslationToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NoAutomaticTranslationToolStripMenuItem.Click
         MyBL.DynamicOption = BL_Translation.EnumDynamicTranslation.None
-        MyBL.ProposeTranslations(False)
+        MyBL.ProposeTranslations(False, Nothing)
         UpdateScreen()
     End Sub
 
@@ -803,7 +803,7 @@ Public Class VS_FieldTranslation
             DataGridViewSourceView.EndEdit()
         End If
         DataGridViewSourceView.CommitEdit(DataGridViewDataErrorContexts.CurrentCellChange)
-        Await MyBL.UpdateTranslations
+        Await MyBL.UpdateTranslations(Nothing)
         BLSW.ResetBindings()
         BLSW = New BindingList(Of BLF_Field)(MyBL.SourceViewFields)
 
@@ -821,10 +821,10 @@ Public Class VS_FieldTranslation
             BusyState(True)
             Await UpdateDatafromGrids()
             Dim SampleOnly = CType(sender, ToolStripMenuItem).Name <> "MENU_Preview_all_data"
-            Dim ImportMode = If(SampleOnly, _BLT_Table_BaseClass.EnumImportMode.PreviewTranslation, _BLT_Table_BaseClass.EnumImportMode.PreviewTranslatedData)
+            Dim ImportMode = If(SampleOnly, _BLT_Table_BaseClass.EnumImportMode.Preview, _BLT_Table_BaseClass.EnumImportMode.PreviewAll)
             Dim MainTitle = If(SampleOnly, "Translation Sample", "All Translated Data for")
 
-            Using DT = MyBL.Translate(If(CType(sender, ToolStripMenuItem).Name = "MENU_Preview_all_data", _BLT_Table_BaseClass.EnumImportMode.PreviewTranslatedData, _BLT_Table_BaseClass.EnumImportMode.PreviewTranslation))
+            Using DT = MyBL.Translate(If(CType(sender, ToolStripMenuItem).Name = "MENU_Preview_all_data", _BLT_Table_BaseClass.EnumImportMode.PreviewAll, _BLT_Table_BaseClass.EnumImportMode.Preview), Nothing)
 
                 Await VD_TABLEDATA_DISPLAY.DisplayDataTable(Await DT, $"{MainTitle} {MyBL.DXParents(0).ObjectName}", SampleOnly)
             End Using
@@ -840,7 +840,7 @@ Public Class VS_FieldTranslation
 
     Private Async Sub FindDuplicatesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FindDuplicatesToolStripMenuItem.Click
         Await UpdateDatafromGrids()
-        Using DT As DataTable = Await MyBL.AnalyzeData
+        Using DT As DataTable = Await MyBL.AnalyzeData(Nothing)
             Await VD_TABLEDATA_DISPLAY.DisplayDataTable(DT, "Duplicates records based on Target Table keys for " & MyBL.DXParents(0).ObjectName, False)
         End Using
 
@@ -848,7 +848,7 @@ Public Class VS_FieldTranslation
 
     Private Async Sub SourceDataJoinViewToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SourceDataJoinViewToolStripMenuItem.Click
         Await UpdateDatafromGrids()
-        Using DT As DataTable = Await MyBL.Translate(_BLT_Table_BaseClass.EnumImportMode.SourceViewPreview)
+        Using DT As DataTable = Await MyBL.Translate(_BLT_Table_BaseClass.EnumImportMode.SourceViewPreview, Nothing)
             Await VD_TABLEDATA_DISPLAY.DisplayDataTable(DT, "Pre-Translation SourceView for " & MyBL.MyMigration.ObjectName, False)
         End Using
     End Sub

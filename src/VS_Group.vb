@@ -11,7 +11,7 @@ Partial Public Class VS_Group
     End Sub
     Private Sub VS_Group_Load(sender As Object, e As EventArgs) Handles Me.Load
         BL_DXMenuBuilder.Add_Parameters(MENU_ConditionConstants, MyBL.MyScript.UserConstants, AddressOf ContextConditionConstants)
-        BL_DXMenuBuilder.Add_Scriplets(MENU_ConditionConstants, MyBL.MyScript.Scriplets, MyBL.MyScript.AHRScriplets, AddressOf ContextConditionConstants)
+        BL_DXMenuBuilder.Add_Scriplets(MENU_ConditionConstants, MyBL.MyScript.Scriplets, MyBL.MyScript.NORSANORScriplets, AddressOf ContextConditionConstants)
 
     End Sub
     Public Sub DXClose() Implements _VS_ConfigForm_Interface.DXClose

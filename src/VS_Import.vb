@@ -241,7 +241,7 @@ Public Class VS_Import
         End If
         newsourcetable = SelectedSourceTable.DXItemClone(SelectedSourceTable.MyScript, SelectedSourceTable.GetType())
         SelectedSourceTable = newsourcetable
-        MyBL.AddSourceTable(SelectedSourceTable)
+        MyBL.AddSourceTable(SelectedSourceTable, Nothing)
         SelectedSourceTable.DXstatus.UpdateControl(ListViewSourceTables.Items.Add(New ListViewItem With {.Text = SelectedSourceTable.ObjectName, .Name = SelectedSourceTable.ObjectName, .Tag = SelectedSourceTable}))
         MyBL.ConfigLastChanged = Now.ToUniversalTime()
         BuildDropDowns()
@@ -272,7 +272,7 @@ Public Class VS_Import
             If MyBL.SourceTables.Contains(sourcetable) Then
                 Continue For
             End If
-            MyBL.AddSourceTable(sourcetable)
+            MyBL.AddSourceTable(sourcetable, Nothing)
             sourcetable.DXstatus.UpdateControl(ListViewSourceTables.Items.Add(New ListViewItem With {.Text = sourcetable.ObjectName, .Name = sourcetable.ObjectName, .Tag = sourcetable}))
         Next
         MyBL.ConfigLastChanged = Now.ToUniversalTime
@@ -286,7 +286,7 @@ Public Class VS_Import
         If TypeOf CType(sender, ToolStripMenuItem).Tag Is System.Type Then
             newsourcetable = NewDXItem(CType(sender, ToolStripMenuItem).Tag)
             MyBL.MyScript.AddToRegistry(newsourcetable, EnumScenario.NewObject)
-            Await newsourcetable.AddNewWizard()
+            Await newsourcetable.AddNewWizard(Nothing)
 
         Else
             newsourcetable = CType(sender, ToolStripMenuItem).Tag
@@ -298,7 +298,7 @@ Public Class VS_Import
             MessageBox.Show("The same DX Table may not be added twice. (Clone the table if necessary))")
 
         Else
-            MyBL.AddSourceTable(newsourcetable)
+            MyBL.AddSourceTable(newsourcetable, Nothing)
             newsourcetable.DXstatus.UpdateControl(ListViewSourceTables.Items.Add(New ListViewItem With {.Text = newsourcetable.ObjectName, .Name = newsourcetable.ObjectName, .Tag = newsourcetable}))
         End If
 
@@ -310,7 +310,7 @@ Public Class VS_Import
             ' The list item is removed only when RemoveSourceTable reports success; otherwise the
             ' list and the step stay unchanged. With MultiSelect off, SelectedItems(0) is the item
             ' of SelectedSourceTable.
-            Dim myresult = Await MyBL.RemoveSourceTable(SelectedSourceTable)
+            Dim myresult = Await MyBL.RemoveSourceTable(SelectedSourceTable, Nothing)
             If myresult = True Then
                 Dim item = ListViewSourceTables.SelectedItems.Item(0)
                 SelectedSourceTable.DXstatus.RemoveControl(item)

@@ -81,7 +81,7 @@ Public Class VS_ManualStep
         Me.MyBL.DXstatus.UpdateControl(Me)
 
 
-        DXDisplay = True
+        Return True
 
     End Function
 

@@ -174,7 +174,7 @@ Partial Public Class VS_Migration
         ' use the current fields.
         If MessageBox.Show("Are you sure you want DX to refresh the Translations", "Proposing Translations", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.OK Then
             MyBL.Translation.RefreshSourceViewFields()
-            MyBL.Translation.ProposeTranslations(True)
+            MyBL.Translation.ProposeTranslations(True, Nothing)
         End If
         ShowExtraInfo()
     End Sub

@@ -161,7 +161,7 @@ Partial Public Class VS_Migration
 
         ' SelectedSourceTable now points at the clone, so later menu actions act on the copy.
         SelectedSourceTable = SelectedSourceTable.DXItemClone(SelectedSourceTable.MyScript, SelectedSourceTable.GetType)
-        MyBL.AddSourceTable(SelectedSourceTable)
+        MyBL.AddSourceTable(SelectedSourceTable, Nothing)
         SelectedSourceTable.DXstatus.UpdateControl(ListViewSourceTables.Items.Add(New ListViewItem With {.Text = SelectedSourceTable.ObjectName, .Tag = SelectedSourceTable}))
         ' The add menus list existing tables, so they are rebuilt whenever tables are added,
         ' renamed or removed.
@@ -218,7 +218,7 @@ Partial Public Class VS_Migration
         Else
             dumtable = BL_Project.NewDXItem(CType(CType(sender, ToolStripMenuItem).Tag, Type))
             MyBL.MyScript.AddToRegistry(dumtable, BL_Project.EnumScenario.NewObject)
-            Await dumtable.AddNewWizard
+            Await dumtable.AddNewWizard(Nothing)
 
         End If
         ' A table may appear only once in the source list; the same table must be cloned to be
@@ -228,7 +228,7 @@ Partial Public Class VS_Migration
             GoTo ExitSub
 
         End If
-        MyBL.AddSourceTable(dumtable)
+        MyBL.AddSourceTable(dumtable, Nothing)
         dumtable.DXstatus.UpdateControl(Me.ListViewSourceTables.Items.Add(New ListViewItem With {.Text = dumtable.ObjectName, .Tag = dumtable}))
 ExitSub:
 
@@ -242,7 +242,7 @@ ExitSub:
             Dim LI As ListViewItem = ListViewSourceTables.SelectedItems(0)
             ' The list item and its status link are removed only when the business layer confirms
             ' the removal.
-            If Await MyBL.RemoveSourceTable(SelectedSourceTable) Then
+            If Await MyBL.RemoveSourceTable(SelectedSourceTable, Nothing) Then
 
                 SelectedSourceTable.DXstatus.RemoveControl(LI)
 
@@ -301,7 +301,7 @@ ExitSub:
 
         ' Translations are refreshed before the editor opens so it shows the current source and
         ' target fields.
-        Await MyBL.Translation.UpdateTranslations
+        Await MyBL.Translation.UpdateTranslations(Nothing)
         VS_FieldTranslation.ShowMe(MyBL.Translation)
         ShowExtraInfo()
     End Sub

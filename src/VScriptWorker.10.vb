@@ -183,15 +183,15 @@ Partial Public Class VScriptWorker
     End Sub
 
     Private Async Sub OnlyUserMessagesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UserMessagesToolStripMenuItem.Click
-        Await CScriptWorker.Log.ShowMe(Framework.C_DXLog.ShowMeVariant.EndUserMessages)
+        Await CScriptWorker.Log.ShowMe(C_DXLog.ShowMeVariant.EndUserMessages)
     End Sub
 
     Private Async Sub OnlyErrorMessagesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ErrorsToolStripMenuItem.Click
-        Await CScriptWorker.Log.ShowMe(Framework.C_DXLog.ShowMeVariant.ErrorMessages)
+        Await CScriptWorker.Log.ShowMe(C_DXLog.ShowMeVariant.ErrorMessages)
     End Sub
 
     Private Async Sub AllUserMessagesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AllToolStripMenuItem.Click
-        Await CScriptWorker.Log.ShowMe(Framework.C_DXLog.ShowMeVariant.AllMessages)
+        Await CScriptWorker.Log.ShowMe(C_DXLog.ShowMeVariant.AllMessages)
     End Sub
 
     Private Async Sub DisplayParametersToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DisplayParametersToolStripMenuItem.Click

@@ -443,7 +443,7 @@ Partial Public Class VScriptWorker
 
     Public Sub ShowDirectorySmart()
 
-        If CScriptWorker.ScriptWorkerCurrentDirectory.StartsWith(DX.SmartDataMainDirectory) Then
+        If CScriptWorker.ScriptWorkerCurrentDirectory.StartsWith(DX.TorvaVioMainDirectory) Then
             ToolStripLabelDrectory.Text = "<Default Directory>"
         Else
             ToolStripLabelDrectory.Text = DXC.ShortenText(CScriptWorker.ScriptWorkerCurrentDirectory, 50)

@@ -34,7 +34,7 @@ Partial Public Class VScriptWorker
       Me.DXProjectTreeView.SelectedNode = Me.Add_new_item_to_TREE(Me.SelectedNode, BL_newMigration, True)
       Await Me.After_UserAdded_Control(True)
     Catch ex As Exception
-      DX.ScriptWorker.DXStatus.Add(Common.C_Message.Level.xError, ex.Message, ex.ToString, Common.C_Message.InteractionLevel.TechnicalForceInteraction)
+      DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, ex.Message, ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
     End Try
     ' This runs after the Try block, so the change time is stamped even when adding failed and the
     ' error went to DXStatus.
@@ -54,7 +54,7 @@ Partial Public Class VScriptWorker
       Call Me.SelectedItem.DXstatus.UpdateControl(Nothing)
       Await Me.After_UserAdded_Control(False)
     Catch ex As Exception
-      DX.ScriptWorker.DXStatus.Add(Common.C_Message.Level.xError, ex.Message, ex.ToString, Common.C_Message.InteractionLevel.TechnicalForceInteraction)
+      DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, ex.Message, ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
     End Try
     MyScript.ConfigLastChanged = Now.ToUniversalTime()
   End Sub

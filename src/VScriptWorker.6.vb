@@ -200,7 +200,7 @@ Partial Public Class VScriptWorker
 
         Catch ex As Exception
             ' A failure here is only logged, and Application.Exit is then not reached.
-            DXStatus.Add(C_Message.Level.xError, "Error closing SmartData", ex, C_Message.InteractionLevel.TechnicalSilent)
+            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, "Error closing SmartData", ex, C_Message.InteractionLevel.TechnicalSilent)
 
         End Try
 
@@ -213,7 +213,7 @@ Partial Public Class VScriptWorker
     ''' <param name="e"></param>
     Private Async Sub Report_Sequence_Click(sender As Object, e As EventArgs) Handles ReportsToolStripMenuItem.Click
         If SelectedItem Is Nothing Then Exit Sub
-        Await DX.ScriptWorker.V_DXReport.ShowReport(SelectedItem)
+        Await V_DXReport.ShowReport(SelectedItem)
 
     End Sub
 

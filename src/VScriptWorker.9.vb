@@ -97,7 +97,7 @@ Partial Public Class VScriptWorker
             ' The main script must be saved before its first version, because SaveScriptToCloud
             ' receives this key as the owner of the version.
             Dim apistatus = Await sskey.Save(False)
-            If apistatus <> SSAPI.EnumAPIStatus.Succeeded Then
+            If apistatus <> SSAPI.EnumAPIStatus.OK Then
                 MessageBox.Show("Unable to Create SmartData Script " & apistatus.ToString)
                 Exit Sub
             End If

@@ -24,8 +24,8 @@ Partial Class V_DXCollections
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
-        components = New ComponentModel.Container()
-        Dim resources As ComponentModel.ComponentResourceManager = New ComponentModel.ComponentResourceManager(GetType(V_DXCollections))
+        components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(V_DXCollections))
         MENU_DXObjects = New ContextMenuStrip(components)
         MENU_Edit = New ToolStripMenuItem()
         MENU_DELETE = New ToolStripMenuItem()

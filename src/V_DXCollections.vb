@@ -428,7 +428,7 @@ Public Class V_DXCollections
             MessageBox.Show("This object is still used and cannot be deleted")
             Exit Sub
         End If
-        Await SelectedItem.Delete()
+        Await SelectedItem.Delete(Nothing)
         FillList()
     End Sub
 

@@ -212,7 +212,7 @@ Public Class V_EditConstants
                 Dim Message As C_Message = TargetScriplet.Check
                 If Not Message Is Nothing Then
                     MessageBox.Show(Message.ToString)
-                    If Message.Severity >= C_Message.EnumSeverity.Error Then Exit Sub
+                    If Message.Severity >= C_Message.Level.xError Then Exit Sub
                     Exit Sub
                 End If
             End If
@@ -228,7 +228,7 @@ Public Class V_EditConstants
 
             ' Results greater than Success are errors. An incorrect scriplet stops the whole copy,
             ' and other errors skip only that row.
-            If Success > DXScriplet.LibraryAddResult.Success Then
+            If Success > DXScriplet.LibraryAddResult.OK Then
                 If Success = DXScriplet.LibraryAddResult.ErrorScripletIncorrect Then
                     MessageBox.Show($"Unable to copy Scriplet {TargetScriplet.Name} due to an Error", "Unable to Copy")
                     Exit Sub

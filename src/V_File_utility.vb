@@ -69,16 +69,11 @@ Public Class V_File_Utility
             If DirectoryPath Is Nothing Then DirectoryPath = CScriptWorker.ScriptWorkerCurrentDirectory
             ' A blank title keeps the dialog's default description and title.
             If p_title IsNot Nothing AndAlso p_title.Trim <> "" Then
-                FolderBrowserDialog1.UseDescriptionForTitle = True
                 FolderBrowserDialog1.Description = p_title
             End If
 
-            FolderBrowserDialog1.InitialDirectory = DirectoryPath
-            FolderBrowserDialog1.Multiselect = False
-            FolderBrowserDialog1.AddToRecent = True
+            FolderBrowserDialog1.SelectedPath = DirectoryPath
             FolderBrowserDialog1.ShowNewFolderButton = True
-            FolderBrowserDialog1.ShowPinnedPlaces = True
-            FolderBrowserDialog1.AutoUpgradeEnabled = True
 
             Dim result As DialogResult = FolderBrowserDialog1.ShowDialog()
 

@@ -160,7 +160,7 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns
         If LockManagement._locks.TryAcquire(DXObject, kr, If(TaskContext.GetCurrentTaskId, Guid.Empty)) Then
             Try
                 Dim cts = New CancellationTokenSource()
-                _cachedValues = Await DirectCast(DXObject, BLT_SuccessFactors_ODATAV4).GetListOfTables()
+                _cachedValues = Await DirectCast(DXObject, BLT_SuccessFactors_ODATAV4).GetListOfTables(cts.Token)
             Finally
                 ' Disposing the releaser in Finally frees the lock even when the table fetch
                 ' throws.

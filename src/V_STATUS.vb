@@ -71,7 +71,7 @@ Public Class V_STATUS
         If Entry Is Nothing Then Return
         ' Technical detail is cut to its first 500 characters to keep the message box readable.
         Dim S As String = Entry.MessageText & vbCrLf & vbCrLf & "Activity: " & Entry.FunctionalActivity & vbCrLf & "ObjectId: " & Entry.FunctionalObjectId & vbCrLf & vbCrLf _
-            & "Technical Details: " & Left(Entry.TechnicalDetail, 500) _
+            & "Technical Details: " & Strings.Left(Entry.TechnicalDetail, 500) _
             & vbCrLf & vbCrLf & DXC.AIDate(Entry.MessageDate) & vbCrLf & "(" & Entry.MessageDate.ToLongDateString & Entry.MessageDate.ToLongTimeString & ")"
         ' Mid from position 2 drops the first character of the severity name, so xAbort is shown
         ' as "Abort".
@@ -82,7 +82,7 @@ Public Class V_STATUS
         ' Index -1 is passed when the list has no items, so there is nothing to draw.
         If e.Index = -1 Then Return
         Dim Entry As C_Message = CType(ListBox_History.Items(e.Index), C_Message)
-        Dim S As String = Left(Entry.ToString, 100)
+        Dim S As String = Strings.Left(Entry.ToString, 100)
 
         e.DrawBackground()
         Using F As New StringFormat(StringFormatFlags.NoWrap)

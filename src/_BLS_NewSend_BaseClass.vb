@@ -8,9 +8,11 @@ Imports System.Xml.Serialization
 <JsonDerivedType(GetType(BLS_NewSend_ConvertFile))>
 <JsonDerivedType(GetType(BLS_NewSend_GraphFile))>
 <JsonDerivedType(GetType(BLS_NewSend_SFTPFile))>
+<JsonDerivedType(GetType(BLS_NewSend_Automation))>
 <XmlInclude(GetType(BLS_NewSend_ConvertFile))>
 <XmlInclude(GetType(BLS_NewSend_GraphFile))>
 <XmlInclude(GetType(BLS_NewSend_SFTPFile))>
+<XmlInclude(GetType(BLS_NewSend_Automation))>
 Public MustInherit Class _BLS_NewSend_BaseClass
     Inherits _BLS_StepType_BaseClass
     <XmlIgnore(), Browsable(False), JsonIgnore()>

@@ -12,6 +12,9 @@ Imports System.Xml.Serialization
 <XmlInclude(GetType(_BLS_NewSend_BaseClass))>
 <XmlInclude(GetType(BLS_NewSend_ConvertFile))>
 <XmlInclude(GetType(BLS_NewSend_GraphFile))>
+<XmlInclude(GetType(BLS_NewSend_Automation))>
+<XmlInclude(GetType(BLS_AI))>
+<XmlInclude(GetType(BL_Group))>
 <JsonPolymorphic(UnknownDerivedTypeHandling:=JsonUnknownDerivedTypeHandling.FallBackToNearestAncestor)>
 <JsonDerivedType(GetType(BLS_ManualStep), "BLS_ManualStep")>
 <JsonDerivedType(GetType(BLS_Import), "BLS_Import")>
@@ -20,6 +23,10 @@ Imports System.Xml.Serialization
 <JsonDerivedType(GetType(BLS_NewSend_GraphFile), "BLS_NewSend_GraphFile")>
 <JsonDerivedType(GetType(BLS_NewSend_ConvertFile), "BLS_NewSend_ConvertFile")>
 <JsonDerivedType(GetType(BL_Project), "BL_Project")>
+<JsonDerivedType(GetType(BLS_NewSend_Automation), "BLS_NewSend_Automation")>
+<JsonDerivedType(GetType(BLS_AI), "BLS_AI")>
+<JsonDerivedType(GetType(BLS_SendStep), "BLS_SendStep")>
+<JsonDerivedType(GetType(BL_Group), "BL_Group")>
 Partial Public MustInherit Class _BLS_StepType_BaseClass
     Inherits _BL_GENERICITem_BaseClass
     Implements _BLS_StepType_Interface

@@ -1,5 +1,7 @@
 ''' <summary>
 ''' Unwrapped message contract: the SOAP body holds the _-teldetor_-hrdxMain element directly.
+''' The XmlElement namespace repeats the body member's namespace: some WCF runtimes (Mono) take
+''' the element namespace only from it.
 ''' </summary>
 <System.Diagnostics.DebuggerStepThroughAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.Tools.ServiceModel.Svcutil", "2.1.0"),
@@ -7,7 +9,8 @@
  System.ServiceModel.MessageContractAttribute(IsWrapped:=False)>
 Public Class _teldetor_hrdxMainRequest
 
-    <System.ServiceModel.MessageBodyMemberAttribute(Name:="_-teldetor_-hrdxMain", [Namespace]:="urn:sap-com:document:sap:soap:functions:mc-style", Order:=0)>
+    <System.ServiceModel.MessageBodyMemberAttribute(Name:="_-teldetor_-hrdxMain", [Namespace]:="urn:sap-com:document:sap:soap:functions:mc-style", Order:=0),
+     System.Xml.Serialization.XmlElementAttribute([Namespace]:="urn:sap-com:document:sap:soap:functions:mc-style")>
     Public _teldetor_hrdxMain As _teldetor_hrdxMain
 
     Public Sub New()

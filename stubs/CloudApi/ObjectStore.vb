@@ -78,6 +78,19 @@ Public Class ObjectStore
         End SyncLock
     End Sub
 
+    ''' <summary>
+    ''' Changes a stored item in place; Nothing when there is no such item.
+    ''' </summary>
+    Public Function UpdateItem(pk As String, sk As String, change As Action(Of JsonObject)) As JsonObject
+        SyncLock Gate
+            Dim item = ReadItem(ItemPath(pk, sk))
+            If item Is Nothing Then Return Nothing
+            change(item)
+            WriteItem(pk, sk, item)
+            Return item
+        End SyncLock
+    End Function
+
     Private Sub WriteItem(pk As String, sk As String, item As JsonObject)
         item("PK") = JsonValue.Create(pk)
         item("SK") = JsonValue.Create(sk)
