@@ -234,7 +234,7 @@ Public Class BLC_API
 
         Try
             ' Load the X509Certificate2 from the raw certificate data
-            Dim certificate As X509Certificate2 = X509CertificateLoader.LoadCertificate(certRawData)
+            Dim certificate As X509Certificate2 = New X509Certificate2(certRawData)
 
             ' Extract the private key from the PEM format and convert it to RSA
             Dim rsaPrivateKey As RsaPrivateCrtKeyParameters

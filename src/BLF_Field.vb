@@ -316,6 +316,41 @@ Public Class BLF_Field
         End Try
     End Function
 
+    ''' <summary>
+    ''' Brings a filter typed into the field grid into the form ProcessFilter reads: one of the
+    ''' FilterCommands in upper case, one space, then the value, e.g. "&gt;100" becomes "&gt; 100".
+    ''' Returns Nothing when the filter suits FieldType, else the reason. A value holding a DX token
+    ''' (#) is only known at run time, so its type is not checked here.
+    ''' </summary>
+    Public Shared Function FormatFilter(ByRef Filter As String, FieldType As String, DXTable As _BLT_Table_BaseClass) As String
+        If Filter Is Nothing OrElse Filter.Trim = "" Then
+            Filter = ""
+            Return Nothing
+        End If
+        Dim TrimmedFilter As String = Filter.Trim
+        ' Longest first, so "<=" is not read as "<" followed by "= ...".
+        Dim FC As String = FilterCommands.OrderByDescending(Function(x) x.Length).FirstOrDefault(Function(x) TrimmedFilter.StartsWith(x, StringComparison.InvariantCultureIgnoreCase))
+        If FC Is Nothing Then Return "A filter starts with one of " & String.Join(" ", FilterCommands)
+        Dim FV As String = TrimmedFilter.Substring(FC.Length).Trim
+        If FV = "" Then Return $"The filter {FC} has no value"
+        Filter = FC & " " & FV
+        If FV.Contains("#") Then Return Nothing
+
+        Select Case FieldType
+            Case DXFieldType.DXText
+                Return Nothing
+            Case DXFieldType.DXNumber, DXFieldType.DXCurrency
+                If FC = "LIKE" Then Return "LIKE is only supported on Text fields"
+                If Not IsNumeric(FV) Then Return $"{FV} is not a number"
+            Case DXFieldType.DXDate
+                If FC = "LIKE" Then Return "LIKE is only supported on Text fields"
+                If Not IsDate(DXC.UnQuote(FV, "'")) Then Return $"{FV} is not a date"
+            Case Else
+                Return "Filter is not supported on this data type"
+        End Select
+        Return Nothing
+    End Function
+
 
     ''' <summary>
     ''' When supplying a value which is quotes within the code , the quotes have to be escaped using doublequotes

@@ -297,7 +297,7 @@ Public Class BL_Project
                         If strSerialized1 = strSerialized2 Then
                             'it's fine
                         Else
-                            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xWarning, $"DX Script had the object key twice and they are not the sames: {strKey} ", DXJSON.CompareRecursive("Object1", strSerialized1, "Object2", strSerialized2).ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
+                            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xWarning, $"DX Script had the object key twice and they are not the sames: {strKey} ", String.Join(vbCrLf, DXJSON.CompareRecursive("Object1", strSerialized1, "Object2", strSerialized2).Select(Function(x) x.Key & ": " & x.Value)), C_Message.InteractionLevel.TechnicalForceInteraction)
                             Dim strObjectName = DXBT.ObjectName
                             Dim i = 2
                             Do
@@ -576,7 +576,7 @@ Public Class BL_Project
         Await DXstatus.MyDXScriptStatus.FileCleanUp(True)
         ' Removes the temporary backup only after status files are closed and cleaned up, using
         ' the same name rule as BackUpFileName.
-        If System.IO.Path.Exists(MyScript.BackUpFileName) Then
+        If System.IO.File.Exists(MyScript.BackUpFileName) Then
             System.IO.File.Delete(MyScript.BackUpFileName)
         End If
         Return True

@@ -347,7 +347,7 @@ Public Class BL_USERConstants
     Private Shared Function IsPathInsideFolder(MyFolder As String, MyPath As String) As Boolean
         ' The trailing separator stops a sibling such as "InputFiles2" from matching "InputFiles".
         ' GetFullPath resolves ".." before the prefix test, which ignores case.
-        Dim MyRoot As String = System.IO.Path.TrimEndingDirectorySeparator(System.IO.Path.GetFullPath(MyFolder)) & System.IO.Path.DirectorySeparatorChar
+        Dim MyRoot As String = System.IO.Path.GetFullPath(MyFolder).TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
         Return System.IO.Path.GetFullPath(MyPath).StartsWith(MyRoot, StringComparison.OrdinalIgnoreCase)
     End Function
 End Class

@@ -384,7 +384,7 @@ Public Class CScriptWorker
                     _ScriptWorkerCurrentDirectory = Nothing
                 Case InitialGlobalExecutionParameters.Background
                     _ScriptWorkerCurrentDirectory = Nothing
-                Case IO.Path.Exists(value)
+                Case IO.Directory.Exists(value)
                     _ScriptWorkerCurrentDirectory = value
                 Case Else
                     ScriptWorker.DXStatus.Add(C_Message.Level.xWarning, "Working Directory cannot be found, Main directory has been reset", C_Message.InteractionLevel.TechnicalForceInteraction)
@@ -556,7 +556,7 @@ Returns:
             ' Copies the previous session's temporary backup aside before any TemporaryBackup save
             ' can overwrite BackUpFileName. An older emergency copy with the same name is
             ' replaced. Background runs and the new empty project branch never reach this point.
-            If IO.Path.Exists(MyProject.BackUpFileName) Then
+            If IO.File.Exists(MyProject.BackUpFileName) Then
                 File.Copy(MyProject.BackUpFileName, MyProject.BackUpFileName & ".EmergencyCopy.dxb~", True)
                 ScriptWorker.DXStatus.Add(C_Message.Level.xWarning, $"A locally saved emergency backup script was also found and saved under the path {MyProject.BackUpFileName}.EmergencyCopy.dxb~. You can load it using the Cloud Maintenance Window", C_Message.InteractionLevel.TechnicalSilent)
             End If
@@ -660,6 +660,41 @@ Returns:
         End Try
         Return False
     End Function
+    ''' <summary>
+    ''' Writes the project as its JSON (the form the cloud keeps) packed into a one-entry zip by
+    ''' CreateZipBytes. A password encrypts the entry; an empty one leaves it a plain zip.
+    ''' DeserializeDXProject reads it back. Failures throw to the caller.
+    ''' </summary>
+    Public Sub SerializeProject_to_File(CurrentProject As BL_Project, FileName As String, Password As String)
+        Dim JSONBytes = System.Text.Encoding.UTF8.GetBytes(MSerialize(CurrentProject))
+        Dim ZipBytes = DXCompression.CreateZipBytes(CurrentProject, Password, JSONBytes, If(NZ(Password, "") = "", DXCompression.EnumCompressionType.ZipCompression, DXCompression.EnumCompressionType.ZipCompressionWithPassword))
+        If ZipBytes Is Nothing Then Throw New Exception($"Unable to compress script {CurrentProject.ObjectName}")
+        File.WriteAllBytes(FileName, ZipBytes)
+    End Sub
+
+    ''' <summary>
+    ''' Reads a file written by SerializeProject_to_File and wires the objects up the way
+    ''' SDProcessTypeVersion.LoadScript does for a cloud script. Returns Nothing when the file
+    ''' cannot be opened with Password, a wrong password included, so the caller can ask again.
+    ''' </summary>
+    Public Function DeserializeDXProject(FileName As String, Password As String) As BL_Project
+        Dim JSONBytes As Byte()
+        Try
+            JSONBytes = DXCompression.UnZipBytes(Nothing, File.ReadAllBytes(FileName), If(NZ(Password, "") = "", DXCompression.EnumCompressionType.ZipCompression, DXCompression.EnumCompressionType.ZipCompressionWithPassword), Password)
+        Catch ex As Exception
+            DXStatus.Add(C_Message.Level.xWarning, $"Unable to open {FileName}", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
+            Return Nothing
+        End Try
+        If JSONBytes Is Nothing Then Return Nothing
+        Dim DXProject As BL_Project = MDeserialize(Of BL_Project)(System.Text.Encoding.UTF8.GetString(JSONBytes))
+        DXProject.DXstatus.MyOwner = DXProject
+        DXProject.MyScript = DXProject
+        DXProject.LastLoadedAt = Now.ToUniversalTime
+        SDProcessTypeVersion.ResolveJSONkeys(DXProject.DXObjects.Select(Function(x) x.Value).ToList, DXProject)
+        DXProject.SerializationFollowUp(BL_Project.EnumScenario.MatchObject, BL_Project.SerializationType.Json)
+        Return DXProject
+    End Function
+
     Public Async Function LoadDXScriptFromFileAsync(SuppliedOpenFileName As String) As Task(Of BL_Project)
         Dim myScriptpassword As String = ""
         Dim myFileFormats As DXFileTypeOption

@@ -39,7 +39,7 @@ Public Class DXLangDXScriplet
         ' Arguments are not substituted in this branch.
         If DXScriplet.ScriptLanguage = DXLanguageInterface.EnumAllDXLanguages.Executed_SQL_Expression.ToString Then
             Try
-				ResultScript = DXC.NZ(DXO.MyScript.MyIntDataConn.GetSingleValueFromDB(DXO, "Select " & ResultScript), "")
+				ResultScript = DXC.NZ(Task.Run(Async Function() Await DXO.MyScript.MyIntDataConn.GetSingleValueFromDB(DXO, "Select " & ResultScript)).GetAwaiter.GetResult(), "")
 			Catch ex As Exception
                 DXO.DXstatus.Add(C_Message.Level.xError, $"Executed SQL Scriplet {DXScriplet.NameToken} Failed", ex, C_Message.InteractionLevel.TechnicalSilent)
                 ResolutionStatus = EnumResolutionStatus.Failed

@@ -33,7 +33,7 @@ Public Class DXLanguageSQLExpression
     Shared Function EscapeJSON(DXScript As BL_Project, UnescapedJSON As String)
         Dim params As New List(Of KeyValuePair(Of String, String))
         params.Add(New KeyValuePair(Of String, String)("@INPUT", UnescapedJSON))
-        Dim output = NZ(DXScript.MyIntDataConn.RunSQLCommandForObject(Nothing, "SELECT STRING_ESCAPE(@INPUT, 'json')", params), "")
+        Dim output = NZ(Task.Run(Async Function() Await DXScript.MyIntDataConn.RunSQLCommandForObject(Nothing, "SELECT STRING_ESCAPE(@INPUT, 'json')", params)).GetAwaiter.GetResult(), "")
         Return output
     End Function
 End Class

@@ -60,7 +60,7 @@ Public Module NetFrameworkCompat
 
     ''' <summary>String.Split(String, StringSplitOptions): splits at every occurrence of the whole separator string; a separator that is Nothing or empty leaves s whole.</summary>
     <Extension>
-    Public Function Split(s As String, separator As String, Optional options As StringSplitOptions = StringSplitOptions.None) As String()
+    Public Function Split(s As String, separator As String, options As StringSplitOptions) As String()
         If String.IsNullOrEmpty(separator) Then
             If s.Length = 0 AndAlso options = StringSplitOptions.RemoveEmptyEntries Then Return New String() {}
             Return New String() {s}
@@ -70,8 +70,19 @@ Public Module NetFrameworkCompat
 
     ''' <summary>String.Split(Char, StringSplitOptions): splits at every occurrence of separator.</summary>
     <Extension>
-    Public Function Split(s As String, separator As Char, Optional options As StringSplitOptions = StringSplitOptions.None) As String()
+    Public Function Split(s As String, separator As Char, options As StringSplitOptions) As String()
         Return s.Split(New Char() {separator}, options)
+    End Function
+
+    ' This module sits in the program's own namespace, so its names hide the Visual Basic runtime's
+    ' Strings.Replace and Strings.Split from unqualified calls; these two pass such calls on unchanged
+    ' (Compare defaults to Binary, the project's Option Compare).
+    Public Function Replace(Expression As String, Find As String, Replacement As String, Optional Start As Integer = 1, Optional Count As Integer = -1, Optional Compare As CompareMethod = CompareMethod.Binary) As String
+        Return Strings.Replace(Expression, Find, Replacement, Start, Count, Compare)
+    End Function
+
+    Public Function Split(Expression As String, Optional Delimiter As String = " ", Optional Limit As Integer = -1, Optional Compare As CompareMethod = CompareMethod.Binary) As String()
+        Return Strings.Split(Expression, Delimiter, Limit, Compare)
     End Function
 
     ''' <summary>HttpContent.ReadAsStringAsync(CancellationToken): the body as a string; a cancelled token ends the wait with OperationCanceledException.</summary>

@@ -177,7 +177,7 @@ Public Class VD_TABLEDATA_DISPLAY
         End Try
     End Sub
     Private Sub ShowAllRecordsMenu(sender As Object, e As EventArgs) Handles AllRecordsToolStripMenuItem.Click
-        MessageBox.Show("Not yet implemented")
+        ShowAll()
     End Sub
     ''' <summary>
     ''' Clears the bound filter and every column Tag and header colour, and keeps the current sort.

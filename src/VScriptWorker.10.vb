@@ -167,7 +167,7 @@ Partial Public Class VScriptWorker
             MyScript.ConfigLastChanged = Now.ToUniversalTime
 
             ' Pasting a group calls DisplayProjectTree after the single node is added.
-            If NewObject.TypeName = "Group" Then
+            If NewObject.TypeName = BL_Group.ConstTypeName Then
                 'Neues Objectx
                 DisplayProjectTree()
 

@@ -26,7 +26,7 @@ Partial Public Class VScriptWorker
         Dim DefaultDirectory As String
         ' The script's directory is the default only if it is under the application main directory
         ' and still exists.
-        If MyScript IsNot Nothing AndAlso MyScript.MainDirectory IsNot Nothing AndAlso MyScript.MainDirectory.StartsWith(DX.ApplicationMainDirectory, StringComparison.InvariantCultureIgnoreCase) AndAlso IO.Path.Exists(MyScript.MainDirectory) Then
+        If MyScript IsNot Nothing AndAlso MyScript.MainDirectory IsNot Nothing AndAlso MyScript.MainDirectory.StartsWith(DX.ApplicationMainDirectory, StringComparison.InvariantCultureIgnoreCase) AndAlso IO.Directory.Exists(MyScript.MainDirectory) Then
             DefaultDirectory = MyScript.MainDirectory
         Else
             DefaultDirectory = CScriptWorker.ScriptWorkerCurrentDirectory

@@ -225,7 +225,7 @@ Partial Public Class VScriptWorker
     End Function
 
 
-    Private Sub DXRegistrationToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ApplicationSettingsToolStripMenuItem.Click
+    Private Sub DXRegistrationToolStripMenuItem_Click(sender As Object, e As EventArgs)
         VPropertyGrid.EditMe(DX.ScriptWorker)
     End Sub
 

@@ -103,6 +103,14 @@ Partial Public Class VScriptWorker
     MyScript.ConfigLastChanged = Now.ToUniversalTime()
   End Sub
 
+  Private Async Sub ToolStripMenuItem_COnvertFile_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem_COnvertFile.Click
+    Dim BLS_newsendStep_ConvertFile = New BLS_NewSend_ConvertFile
+    MyScript.AddToRegistry(BLS_newsendStep_ConvertFile, BL_Project.EnumScenario.NewObject)
+    Me.DXProjectTreeView.SelectedNode = Me.Add_new_item_to_TREE(Me.SelectedNode, BLS_newsendStep_ConvertFile, True)
+    Await Me.After_UserAdded_Control(True)
+    MyScript.ConfigLastChanged = Now.ToUniversalTime()
+  End Sub
+
 #End Region
 
 End Class

@@ -103,10 +103,12 @@ Partial Public Class VScriptWorker
                     Case "Transmit" : ConfigForm = New VS_SendStep()
                     Case "Import" : ConfigForm = New VS_Import()
                     Case "DX Project" : ConfigForm = New VS_Project()
-                    Case "Group" : ConfigForm = New VS_Group()
+                    Case BL_Group.ConstTypeName : ConfigForm = New VS_Group()
                     Case "SendSFTP" : ConfigForm = New VS_GenericStep()
                     Case "SendGraph" : ConfigForm = New VS_GenericStep()
                     Case "SendConvertFile" : ConfigForm = New VS_GenericStep()
+                    Case "SendAutomation" : ConfigForm = New VS_GenericStep()
+                    Case "AI Step" : ConfigForm = New VS_GenericStep()
                     ' Unknown types are not cached and leave the panel empty after the previous
                     ' form was removed.
                     Case Else

@@ -20,6 +20,10 @@ Imports System.Xml.Serialization
 <JsonDerivedType(GetType(BLS_NewSend_GraphFile), NameOf(BLS_NewSend_GraphFile))>
 <JsonDerivedType(GetType(BLS_NewSend_ConvertFile), NameOf(BLS_NewSend_ConvertFile))>
 <JsonDerivedType(GetType(BL_Project), NameOf(BL_Project))>
+<JsonDerivedType(GetType(BLS_NewSend_Automation), NameOf(BLS_NewSend_Automation))>
+<JsonDerivedType(GetType(BLS_AI), NameOf(BLS_AI))>
+<JsonDerivedType(GetType(BLS_SendStep), NameOf(BLS_SendStep))>
+<JsonDerivedType(GetType(BL_Group), NameOf(BL_Group))>
 Public MustInherit Class _BL_GENERICITem_BaseClass
     Implements _BL_GenericItem_Interface
 

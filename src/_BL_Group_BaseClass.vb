@@ -3,7 +3,9 @@ Imports System.Text.Json.Serialization
 Imports BririNia.DXStatus
 
 <System.Xml.Serialization.XmlInclude(GetType(BL_Project))>
+<System.Xml.Serialization.XmlInclude(GetType(BL_Group))>
 <JsonDerivedType(GetType(BL_Project))>
+<JsonDerivedType(GetType(BL_Group))>
 <JsonPolymorphic(UnknownDerivedTypeHandling:=JsonUnknownDerivedTypeHandling.FallBackToNearestAncestor)>
 Public MustInherit Class _BL_Group_BaseClass
     Inherits _BLS_StepType_BaseClass
