@@ -83,7 +83,7 @@ Public Class C_DXSTATUS_Translation
         Select Case True
             Case True = (LastExecuted = Nothing AndAlso ExecutedDurationSeconds IsNot Nothing)
                 CheckStatusChange(StatusHelper.SLevels.InitialWithData)
-            Case True = LastExecuted > Nothing
+            Case True = (LastExecuted > Nothing)
                 CheckStatusChange(StatusHelper.SLevels.ExecutedOk)
             Case Else
                 CheckStatusChange(StatusHelper.SLevels.Initial)

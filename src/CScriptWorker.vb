@@ -661,38 +661,26 @@ Returns:
         Return False
     End Function
     ''' <summary>
-    ''' Writes the project as its JSON (the form the cloud keeps) packed into a one-entry zip by
-    ''' CreateZipBytes. A password encrypts the entry; an empty one leaves it a plain zip.
-    ''' DeserializeDXProject reads it back. Failures throw to the caller.
+    ''' Writes the project as XML (DXXML), the form LoadDXScriptFromFileAsync rebuilds through the XML
+    ''' follow-up of AddToRegistry. With a password the XML is stored enciphered by
+    ''' BL_DXSecurityAES. Failures throw to the caller.
     ''' </summary>
     Public Sub SerializeProject_to_File(CurrentProject As BL_Project, FileName As String, Password As String)
-        Dim JSONBytes = System.Text.Encoding.UTF8.GetBytes(MSerialize(CurrentProject))
-        Dim ZipBytes = DXCompression.CreateZipBytes(CurrentProject, Password, JSONBytes, If(NZ(Password, "") = "", DXCompression.EnumCompressionType.ZipCompression, DXCompression.EnumCompressionType.ZipCompressionWithPassword))
-        If ZipBytes Is Nothing Then Throw New Exception($"Unable to compress script {CurrentProject.ObjectName}")
-        File.WriteAllBytes(FileName, ZipBytes)
+        Dim XMLText As String = DXXML.SerializeDXObject_to_String(CurrentProject, Nothing, True)
+        If NZ(Password, "") <> "" Then XMLText = BL_DXSecurityAES.EncryptPassword(XMLText, Password)
+        File.WriteAllText(FileName, XMLText)
     End Sub
 
     ''' <summary>
-    ''' Reads a file written by SerializeProject_to_File and wires the objects up the way
-    ''' SDProcessTypeVersion.LoadScript does for a cloud script. Returns Nothing when the file
-    ''' cannot be opened with Password, a wrong password included, so the caller can ask again.
+    ''' Reads a file written by SerializeProject_to_File. Returns Nothing when the file cannot be
+    ''' deciphered with Password, a wrong password included, so the caller can ask again. The
+    ''' caller registers the project, which runs the XML follow-up.
     ''' </summary>
     Public Function DeserializeDXProject(FileName As String, Password As String) As BL_Project
-        Dim JSONBytes As Byte()
-        Try
-            JSONBytes = DXCompression.UnZipBytes(Nothing, File.ReadAllBytes(FileName), If(NZ(Password, "") = "", DXCompression.EnumCompressionType.ZipCompression, DXCompression.EnumCompressionType.ZipCompressionWithPassword), Password)
-        Catch ex As Exception
-            DXStatus.Add(C_Message.Level.xWarning, $"Unable to open {FileName}", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
-            Return Nothing
-        End Try
-        If JSONBytes Is Nothing Then Return Nothing
-        Dim DXProject As BL_Project = MDeserialize(Of BL_Project)(System.Text.Encoding.UTF8.GetString(JSONBytes))
-        DXProject.DXstatus.MyOwner = DXProject
-        DXProject.MyScript = DXProject
-        DXProject.LastLoadedAt = Now.ToUniversalTime
-        SDProcessTypeVersion.ResolveJSONkeys(DXProject.DXObjects.Select(Function(x) x.Value).ToList, DXProject)
-        DXProject.SerializationFollowUp(BL_Project.EnumScenario.MatchObject, BL_Project.SerializationType.Json)
-        Return DXProject
+        Dim XMLText As String = File.ReadAllText(FileName)
+        If NZ(Password, "") <> "" Then XMLText = BL_DXSecurityAES.DecryptPassword(XMLText, Password, Nothing)
+        If XMLText Is Nothing Then Return Nothing
+        Return CType(DXXML.DeSerializeDXObject_from_String(XMLText, GetType(BL_Project)), BL_Project)
     End Function
 
     Public Async Function LoadDXScriptFromFileAsync(SuppliedOpenFileName As String) As Task(Of BL_Project)

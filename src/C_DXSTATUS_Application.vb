@@ -54,7 +54,7 @@ Public Class C_DXSTATUS_Application
                 Me.CheckStatusChange(StatusHelper.SLevels.Warnings)
             ' Messages are inserted at index 0, so this checks only the newest CurrentMessageCount
             ' entries.
-            Case Me.MyMessages.Take(CurrentMessageCount).Any(Function(x) x.Severity >= C_Message.Level.Warning)
+            Case Me.MyMessages.Take(CurrentMessageCount).Any(Function(x) x.Severity >= C_Message.Level.xWarning)
                 Me.CheckStatusChange(StatusHelper.SLevels.Warnings)
             Case Else
                 Me.CheckStatusChange(StatusHelper.SLevels.Initial)

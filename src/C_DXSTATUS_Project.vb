@@ -188,7 +188,7 @@ Partial Public Class C_DXSTATUS_Project
 
 
         Select Case SSAPI.AuthenticationMode
-            Case SSAPI.EnumAuthenticationMode.SmartData, SSAPI.EnumAuthenticationMode.SmartDataCognito, SSAPI.EnumAuthenticationMode.EC2
+            Case SSAPI.EnumAuthenticationMode.User, SSAPI.EnumAuthenticationMode.UserSSO, SSAPI.EnumAuthenticationMode.EC2
             Case Else
                 Messages.Add("NOT LOGGED IN TO SMARTDATA CLOUD!")
                 NewStatus = StatusHelper.SLevels.Errors
@@ -213,7 +213,7 @@ Partial Public Class C_DXSTATUS_Project
             If SystemsTypes.Count > 1 Then
                 Messages.Add($"Warning: Multiple System Types: {String.Join(",", SystemsTypes)}")
                 NewStatus = StatusHelper.SLevels.Warnings
-                DX.MainForm.FormCaptionBackColor = Color.FromArgb(&HFF, &HFA, &HDC)
+                SetFormCaptionBackColor(DX.MainForm, Color.FromArgb(&HFF, &HFA, &HDC))
             ElseIf SystemsTypes.Count = 1 Then
                 Messages.Add(SystemsTypes.First)
             End If
@@ -488,7 +488,7 @@ Partial Public Class C_DXSTATUS_Project
             Try
                 Dim SaveStatus As SSAPI.EnumAPIStatus = Await MyProcessKey.Save(True)
                 Select Case SaveStatus
-                    Case SSAPI.EnumAPIStatus.OK, SSAPI.EnumAPIStatus.OK_Created, SSAPI.EnumAPIStatus.OK_Unchanged
+                    Case SSAPI.EnumAPIStatus.OK
                         Return True
                     Case SSAPI.EnumAPIStatus.Error_NotAuthorized, SSAPI.EnumAPIStatus.Error_SSObject
                         Throw New DXOperationCanceledException($"Cloud Process Update Error: {SaveStatus}")

@@ -110,9 +110,9 @@ Public Class CustomerProcessType
     Public Overrides Async Function GetComparableObjectWithName() As Task(Of Object)
         ' Resolves the process type version from this object's key before its script can be
         ' loaded.
-        Dim Key As SSObjectKey = Await SDProcessTypeVersion.GetPTVFromProcessExecutionObject(Me.MyObjectKey)
+        Dim Key As SSObjectKey = Await SDProcessTypeVersion.GetPTVFromProcessExecutionObject(Me.MyObjectKey, SSObjectKey.EnumRetrievalMode.LocalOrCloud)
         Dim aComp As New Comparable
-        Dim aP As BL_Project = Await (Await Key.ToSSObjectAsync(Of SDProcessTypeVersion)).LoadScript
+        Dim aP As BL_Project = Await (Await Key.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.LocalOrCloud)).LoadScript
         aComp.Name = $"CPT {Me.Name} with Script {Key.KeyName}"
         aComp.ProcessTypeVersion = $"{Key.ToString}"
         aComp.ProcessTypeVersionScript = aP

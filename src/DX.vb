@@ -20,7 +20,7 @@ Public Class DX
     <DisplayName("Current DX Executable Path")>
     <Category("TorvaVio Application")>
     <Description("This is the current executable of DX Automate on the PC")>
-    Public Shared ReadOnly Property DXExecutableApplicationPath As String = Environment.ProcessPath
+    Public Shared ReadOnly Property DXExecutableApplicationPath As String = Application.ExecutablePath
 
     Public Shared Function ApplicationMainDirectory() As String
         ' Packaged (MSIX) runs use the package's own local folder; unpackaged runs use the user's
@@ -146,8 +146,8 @@ Public Class DX
         End If
     End Function
     Public Shared Function Register(existing As Task, name As String, cts As CancellationTokenSource) As Guid
-        ArgumentNullException.ThrowIfNull(existing, NameOf(existing))
-        ArgumentNullException.ThrowIfNull(cts, NameOf(cts))
+        If existing Is Nothing Then Throw New ArgumentNullException(NameOf(existing))
+        If cts Is Nothing Then Throw New ArgumentNullException(NameOf(cts))
         Dim id = Guid.NewGuid()
         Dim tt = New TrackedTask() With {.Id = id, .Name = name, .Task = existing, .Cts = cts, .Started = Now.ToUniversalTime}
         _tasks.TryAdd(id, tt)
@@ -295,7 +295,7 @@ Public Class DX
 
         Select Case EP.ExecutionMode
 
-            Case ExecutionParameters.EnumTorvaVioApplicationMode.UserCloudObjectMaintenance
+            Case ExecutionParameters.EnumSmartDataApplicationMode.UserCloudObjectMaintenance
                 Dim cloudWorkerForm = New VMainCloudWorker
 
                 ' In cloud-maintenance mode a failed login does not abort; the window opens in
@@ -308,7 +308,7 @@ Public Class DX
                 cloudWorkerForm.Show()
                 Return True
 
-            Case ExecutionParameters.EnumTorvaVioApplicationMode.DXStartFromShortCut
+            Case ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut
                 Dim scriptworkerform = New VScriptWorker()
 
                 ' The script window is shown only after initialization succeeds; on failure no
@@ -322,7 +322,7 @@ Public Class DX
                 Return True
 
 
-            Case ExecutionParameters.EnumTorvaVioApplicationMode.DXBackgroundExecution
+            Case ExecutionParameters.EnumSmartDataApplicationMode.DXBackgroundExecution
                 ' Background mode has no window; the result is simply whether the script ran
                 ' successfully.
                 Dim result = Await InitializeScriptWorker(Nothing, EP)
@@ -387,8 +387,8 @@ Public Class DX
             End Select
 
             Select Case EP.ExecutionMode
-                Case ExecutionParameters.EnumTorvaVioApplicationMode.UserCloudObjectMaintenance,
-                 ExecutionParameters.EnumTorvaVioApplicationMode.DXStartFromShortCut
+                Case ExecutionParameters.EnumSmartDataApplicationMode.UserCloudObjectMaintenance,
+                 ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut
 
                     ' connexion to AWS
                     If Await SSAPI.IsAuthenticated Then
@@ -406,7 +406,7 @@ Public Class DX
                     Return True
 
 
-                Case ExecutionParameters.EnumTorvaVioApplicationMode.DXBackgroundExecution
+                Case ExecutionParameters.EnumSmartDataApplicationMode.DXBackgroundExecution
                     ' connexion to AWS
                     Dim result = Await SSAPI.LogIn
                     If result = False Then Return False

@@ -6,7 +6,7 @@ Public Class MainEntry
             ' When FRG8 is "AIChat" (any letter case), only the chat window opens and the
             ' processing run is skipped.
             If String.Equals(InitialGlobalExecutionParameters.FRG8, "AIChat", StringComparison.OrdinalIgnoreCase) Then V_AIChat.ShowMe("Ahri Chat for SmartData (Use Control + or Control - to zoom)"): Close() : Return
-            Await SmartDataEntry(InitialGlobalExecutionParameters)
+            Await TorvaVioEntry(InitialGlobalExecutionParameters)
         Catch ex As Exception
             ' Failures go to the status list when a worker exists, otherwise to the event log.
             If ScriptWorker IsNot Nothing AndAlso ScriptWorker.DXStatus IsNot Nothing Then

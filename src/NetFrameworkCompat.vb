@@ -2,6 +2,7 @@ Imports System.Globalization
 Imports System.Net.Http
 Imports System.Net.Mail
 Imports System.Runtime.CompilerServices
+Imports System.Runtime.InteropServices
 Imports System.Threading
 
 ''' <summary>
@@ -160,5 +161,38 @@ Public Module NetFrameworkCompat
             Await client.SendMailAsync(message)
         End Using
     End Function
+
+    ' Shared helpers for members no extension can serve (properties of .NET 5 and later WinForms).
+
+    <DllImport("user32.dll", CharSet:=CharSet.Unicode)>
+    Private Function SendMessage(hWnd As IntPtr, msg As Integer, wParam As IntPtr, lParam As String) As IntPtr
+    End Function
+
+    <DllImport("dwmapi.dll")>
+    Private Function DwmSetWindowAttribute(hwnd As IntPtr, attribute As Integer, ByRef value As Integer, size As Integer) As Integer
+    End Function
+
+    ''' <summary>
+    ''' TextBox.PlaceholderText = text: the grey hint shown while the box is empty and not focused,
+    ''' through the Windows edit control's cue banner (EM_SETCUEBANNER), set again whenever the
+    ''' handle is created. Windows draws it for single-line boxes; elsewhere it has no effect.
+    ''' </summary>
+    Public Sub SetPlaceholderText(textBox As TextBox, text As String)
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
+        Const EM_SETCUEBANNER As Integer = &H1501
+        AddHandler textBox.HandleCreated, Sub() SendMessage(textBox.Handle, EM_SETCUEBANNER, IntPtr.Zero, text)
+        If textBox.IsHandleCreated Then SendMessage(textBox.Handle, EM_SETCUEBANNER, IntPtr.Zero, text)
+    End Sub
+
+    ''' <summary>
+    ''' Form.FormCaptionBackColor = value: the title bar colour, set through the window manager
+    ''' (DWMWA_CAPTION_COLOR). Windows 11 and later honour it; elsewhere it has no effect.
+    ''' </summary>
+    Public Sub SetFormCaptionBackColor(form As Form, value As Color)
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
+        Const DWMWA_CAPTION_COLOR As Integer = 35
+        Dim colorRef As Integer = ColorTranslator.ToWin32(value)
+        DwmSetWindowAttribute(form.Handle, DWMWA_CAPTION_COLOR, colorRef, 4)
+    End Sub
 
 End Module

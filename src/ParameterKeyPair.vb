@@ -100,7 +100,7 @@ Public Class ParameterKeyPair
         Get
             'Parameters are stored under the Rule/Process/Report/ etc, so the dirty status is determined by the key of that object. If the object is Dirty, all child objects are dirty for saving.
             'ERROR=2, Dirty=1, Saved=0
-            Return If(Me.ParentSSObjectKey IsNot Nothing, Me.ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.ERROROBJECTNOTFOUND)
+            Return If(Me.ParentSSObjectKey IsNot Nothing, Me.ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.ErrorStatus)
         End Get
     End Property
 
@@ -202,7 +202,7 @@ Public Class ParameterKeyPair
         ' gives "Input_a.csv".
         TargetFilePath = If(TargetFilePath, System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "Downloads", $"{Me.Name}_{Me.Value}"))
         Dim APIStatus = Await SSAPI.DownloadFileFromS3(SSObjectkey, Me.Name, TargetFilePath, True)
-        If APIStatus <> SSAPI.EnumAPIStatus.SUCCESS Then
+        If APIStatus <> SSAPI.EnumAPIStatus.OK Then
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, String.Format("Unable To download Attachment For parameter {0}  ({1})", Me.Name, APIStatus), C_Message.InteractionLevel.TechnicalSilent)
             Return Nothing
         Else
@@ -225,7 +225,7 @@ Public Class ParameterKeyPair
             ' Name "P1" gives "my_data.csv#P1".
             Me.Value = String.Format("{0}#{1}", System.IO.Path.GetFileName(SourceFilePath).Replace("#", "_"), Me.Name.Replace("#", "_"))
         End If
-        If APIStatus <> SSAPI.EnumAPIStatus.SUCCESS Then
+        If APIStatus <> SSAPI.EnumAPIStatus.OK Then
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, String.Format("Unable to upload Attachment for parameter {0}  ({1})", Me.Name, APIStatus), C_Message.InteractionLevel.TechnicalSilent)
             Return False
         Else
@@ -236,7 +236,7 @@ Public Class ParameterKeyPair
     Public Async Function DeleteAttachment(SSObjectKey As SSObjectKey, Optional ByVal SourceFilePath As String = Nothing) As Task(Of Boolean) Implements IHasAttachment.DeleteAttachment
         If SSObjectKey Is Nothing Then Return Nothing 'Doesn't make sense to this in on a local object which is not saved
         Dim APIStatus = Await SSAPI.DeleteDocumentFromS3(SSObjectKey.GetObjectKey(SSObjectKey, Nothing, Nothing), Me.Name)
-        If APIStatus <> SSAPI.EnumAPIStatus.SUCCESS Then
+        If APIStatus <> SSAPI.EnumAPIStatus.OK Then
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, String.Format("Unable to delete Attachment for parameter {0}  ({1})", Me.Name, APIStatus), C_Message.InteractionLevel.TechnicalSilent)
             Return False
         Else

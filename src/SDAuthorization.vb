@@ -73,7 +73,7 @@ You may use multiple Statuses separated by commas use a single asterisk")>
             ' detached rule always reports Clean.
             Return If(ParentSSObjectKey IsNot Nothing,
                       ParentSSObjectKey.Dirty,
-                      SSObjectKey.SSObjectDirtyStatus.Clean)
+                      SSObjectKey.SSObjectDirtyStatus.NoChange)
         End Get
     End Property
 

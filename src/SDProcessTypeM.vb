@@ -36,7 +36,7 @@ Public Class SDParameterMetadata
         Get
             ' Dirty state belongs to the parent object; with no parent the metadata always reports
             ' Clean.
-            Return If(ParentSSObjectKey IsNot Nothing, ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.Clean)
+            Return If(ParentSSObjectKey IsNot Nothing, ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.NoChange)
         End Get
     End Property
     Public Shared Function GetDXConstantFromParameterKeyPair(PK As ParameterKeyPair) As BL_USERConstants

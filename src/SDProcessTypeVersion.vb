@@ -287,7 +287,7 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
                 DXScript.ScriptLastSavedVersion = DX.ScriptWorker.DXVersion
                 ' The local backup is removed only after a regular save has uploaded the script.
                 ' Autosave keeps it.
-                If Path.Exists(BackUpFileName) Then File.Delete(BackUpFileName)
+                If File.Exists(BackUpFileName) Then File.Delete(BackUpFileName)
             Case SDProcessTypeVersion.SaveType.AutoSave
                 Select Case Await ScriptPTVSSObjectKey.Save(False)
                     Case SSAPI.EnumAPIStatus.OK

@@ -99,14 +99,14 @@ Public Class SDView_FilteredProcessType
                         Dim ConnectionList As New List(Of CustomerConnection)
                         For Each ConnectionObjectKey As SSObjectKey In Connections.Cast(Of SSObjectKey)
                             ' Connections are loaded one at a time, in name order.
-                            ConnectionList.Add(Await ConnectionObjectKey.ToSSObjectAsync(Of CustomerConnection)())
+                            ConnectionList.Add(Await ConnectionObjectKey.ToSSObjectAsync(Of CustomerConnection)(SSObjectKey.EnumRetrievalMode.LocalOrCloud))
                         Next
                         ' Connections are loaded as full objects only to read ConnectionTypeName.
                         ' Keys that load as Nothing are dropped. For example, three connections of
                         ' type "SQL" and one of type "FTP" give two nodes, "FTP Connections" then
                         ' "SQL Connections". Each node carries the keys of its own connections.
                         For Each Connection In ConnectionList.Where(Function(x) x IsNot Nothing).GroupBy(Function(x) x.ConnectionTypeName).OrderBy(Function(x) x.Key).ToList
-                            ReturnList.AddRange(GetCollection(MySSObjectKey, Connection.Key & " Connections", EnumCollectType.SDObjectsByPartition, Nothing, "Connection", EnumChildrenMaintenance.CanAddAndRemove, Connection.Select(Function(x) x.MyObjectKey).ToList))
+                            ReturnList.AddRange(GetCollection(MySSObjectKey, Connection.Key & " Connections", EnumCollectType.SDObjectsByPartition, Nothing, "Connection", EnumChildrenMaintenance.CanAddAndRemove, Connection.Select(Of ISDGenericObject)(Function(x) x.MyObjectKey).ToList))
                         Next
                     Case "ScheduledProcess"
                         ' This reads the lists filled while the customer level was expanded,

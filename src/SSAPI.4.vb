@@ -161,7 +161,7 @@ Partial Class SSAPI
 
                 Dim sbtext As String = DXJSON.MSerialize(SSObject)
                 Using StringContent As New System.Net.Http.StringContent(sbtext)
-                    Using RequestMessage As New Http.HttpRequestMessage(HttpMethod.Post, address)
+                    Using RequestMessage As New Net.Http.HttpRequestMessage(HttpMethod.Post, address)
                         AddHeaders(RequestMessage, SSObjectKey.Partition)
                         Dim dateturned As Nullable(Of Date) = SSObject.LastRetrievedModifiedAt
                         ' With no retrieval time on record, or when IgnoreChecks is set, the

@@ -31,7 +31,7 @@ Partial Public Class SSAPI
     ''' <param name="SSObjectKey"></param>
     ''' <returns></returns>
     Public Shared Async Function CreateProcessForSSObjectAsync(ByVal SSObjectKey As SSObjectKey, Optional inputParameters As List(Of ParameterKeyPair) = Nothing) As Task(Of ResponseCreateProcess)
-        Dim httpResponse As Http.HttpResponseMessage = Nothing
+        Dim httpResponse As Net.Http.HttpResponseMessage = Nothing
         Dim content As Net.Http.HttpContent
         Using CT As Threading.CancellationTokenSource = DX.GetCT(DX.CancellationTimeOut.Cloud)
             Try
@@ -51,7 +51,7 @@ Partial Public Class SSAPI
                     ' The leading slash replaces any path already on APIAddress, so only its
                     ' scheme and host are kept.
                     Dim uri As New Uri(APIAddress, $"/default/{SSObjectKey.ObjectType}/{SSObjectKey.UID}/createProcess")
-                    Using request As New Net.Http.HttpRequestMessage(Http.HttpMethod.Post, uri)
+                    Using request As New Net.Http.HttpRequestMessage(Net.Http.HttpMethod.Post, uri)
                         Dim objInfo = New With {inputParameters, .name = SSObjectKey.KeyName}
                         SSAPI.AddHeaders(request, SSObjectKey.Partition)
                         content = New Net.Http.StringContent(DXJSON.MSerialize(objInfo))
@@ -101,7 +101,7 @@ Partial Public Class SSAPI
 
                     Dim uri As New Uri(APIAddress, $"/default/{SSObjectKey.ObjectType}/{SSObjectKey.UID}/AI")
                     Using content As Net.Http.HttpContent = New Net.Http.StringContent(AIRequest.ToString())
-                        Using request As New Net.Http.HttpRequestMessage(Http.HttpMethod.Post, uri)
+                        Using request As New Net.Http.HttpRequestMessage(Net.Http.HttpMethod.Post, uri)
                             SSAPI.AddHeaders(request, SSObjectKey.Partition)
                             request.Content = content
                             Dim APIResponse As APIResponse = Await SSAPI.CallLambdaOrGateWay(request, CT.Token)

@@ -537,17 +537,17 @@ Partial Public Class SSObjectKey
         Dim temp As New Object
         ' A request for SSObject itself returns the loaded object unchanged, which is Nothing when
         ' nothing was found.
-        If rt Is GetType(SSObject) Then
+        If rt Is GetType(_SSObject) Then
             Return DirectCast(CObj(ro), T)
         End If
 
         Dim ReturnValue As New Object
         ReturnValue = [System].Activator.CreateInstance(rt) 'renewed activator
         Dim RVObj = DirectCast(ReturnValue, T)
-        ' IsSubclassOf is false for the identical type. An object whose type is exactly T is
-        ' therefore also copied into a new T through LoadFromLowerObject, and only true subclasses
-        ' are returned as they are.
-        If Not ro.GetType.IsSubclassOf(rt) Then
+        ' An object that already is a T (the type itself or a subclass) is returned as it is, so
+        ' callers work on the key's loaded object; any other object is copied into a new T
+        ' through LoadFromLowerObject.
+        If Not rt.IsAssignableFrom(ro.GetType) Then
             ReturnValue = [System].Activator.CreateInstance(rt) 'renewed activator
             RVObj = DirectCast(ReturnValue, T)
             Call CObj(RVObj).LoadFromLowerObject(DirectCast(CObj(ro), T))
@@ -557,6 +557,22 @@ Partial Public Class SSObjectKey
         Return RVObj
 
 
+    End Function
+    ''' <summary>
+    ''' Returns as SSObject from the key, retrieved by MySSObjectNonAsync (waits for a cloud retrieval)
+    ''' </summary>
+    ''' <typeparam name="T"></typeparam>
+    ''' <param name="RetrievalMode"></param>
+    ''' <returns></returns>
+    Public Function ToSSObjectNonAsync(Of T)(RetrievalMode As EnumRetrievalMode) As T
+        Dim ro = MySSObjectNonAsync(RetrievalMode)
+        Dim rt = GetType(T)
+        If rt Is GetType(_SSObject) OrElse rt.IsAssignableFrom(ro.GetType) Then
+            Return DirectCast(CObj(ro), T)
+        End If
+        Dim RVObj = DirectCast([System].Activator.CreateInstance(rt), T)
+        Call CObj(RVObj).LoadFromLowerObject(DirectCast(CObj(ro), T))
+        Return RVObj
     End Function
     ''' <summary>
     ''' Delete an SS Object via the api

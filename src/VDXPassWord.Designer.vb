@@ -110,7 +110,7 @@ Partial Class VDXPassWord
         Me.TextBox_UserName.Location = New System.Drawing.Point(91, 0)
         Me.TextBox_UserName.Margin = New System.Windows.Forms.Padding(0)
         Me.TextBox_UserName.Name = "TextBox_UserName"
-        Me.TextBox_UserName.PlaceholderText = "<SmartData Username>"
+        SetPlaceholderText(Me.TextBox_UserName, "<SmartData Username>")
         Me.TextBox_UserName.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.TextBox_UserName.Size = New System.Drawing.Size(273, 23)
         Me.TextBox_UserName.TabIndex = 1

@@ -41,7 +41,7 @@ Partial Public Class VMainCloudWorker
         Select Case AssignType
             Case EnumAssignType.Main
                 NewSelectedPTVersionKey = Await SDViewCommon.GetSSObjectFromUserAsync("Choose Script",
-                                                                                    EnumCollectType.All,
+                                                                                    EnumCollectType.SDObjectsByStatus,
                                                                                     Nothing,
                                                                                     New List(Of String) From {"Active"},
                                                                                     New List(Of String) From {"PTM"},
@@ -51,7 +51,7 @@ Partial Public Class VMainCloudWorker
                 ' Only versions inside the current key's partition are offered, newest change
                 ' first.
                 NewSelectedPTVersionKey = Await SDViewCommon.GetSSObjectFromUserAsync("Choose Script Version",
-                                                                                    EnumCollectType.ByPartition,
+                                                                                    EnumCollectType.SDObjectsByPartition,
                                                                                     New List(Of String) From {CurrentProcessTypeVersionSSObjectKey.Partition},
                                                                                     New List(Of String) From {"Active"},
                                                                                     New List(Of String) From {"PTV"},

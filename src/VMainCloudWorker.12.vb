@@ -34,7 +34,7 @@ Partial Public Class VMainCloudWorker
         Dim tk = CType(x, SSObjectKey)
         Dim SRequest = Await SSAPI.SaveSchedule(tk, Action)
         ' On a non-OK status, the raw response text is shown and no JSON is parsed.
-        If SRequest.APIStatus <> SSAPI.APIResponse.EnumAPIResponseStatus.OK Then
+        If SRequest.APIStatus <> SSAPI.EnumAPIStatus.OK Then
             MessageBox.Show(SRequest.ResponseString)
             Return False
         End If

@@ -166,9 +166,9 @@ Partial Public Class VMainCloudWorker
             End If
             ' Whitespace is trimmed around each name, so " a , b " becomes "a,b".
             CurrentView.FilterUser = String.Join(",", u.Split(","c).Select(Function(x) x.Trim))
-        ElseIf ss = Const_ComboTorvaVioProd.ComboName Then
+        ElseIf ss = Const_ComboSmartDataProd.ComboName Then
             CurrentView.FilterUser = "TorvaVioProd"
-        ElseIf ss = Const_ComboTorvaVioScheduler.ComboName Then
+        ElseIf ss = Const_ComboSmartDataScheduler.ComboName Then
             CurrentView.FilterUser = "TorvaVioScheduler"
         End If
         ' A Nothing sender updates FilterUser without reloading the main window.

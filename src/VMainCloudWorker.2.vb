@@ -33,6 +33,9 @@ Partial Public Class VMainCloudWorker
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        ' Form.DpiChanged (.NET Framework 4.7 and later) is bound at run time, because Mono's Windows Forms has no such event.
+        Dim DpiChangedEvent = GetType(Form).GetEvent("DpiChanged")
+        If DpiChangedEvent IsNot Nothing Then DpiChangedEvent.AddEventHandler(Me, [Delegate].CreateDelegate(DpiChangedEvent.EventHandlerType, Me, GetType(VMainCloudWorker).GetMethod(NameOf(MainForm_DpiChanged), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)))
 
     End Sub
     ''' <summary>
@@ -105,7 +108,7 @@ Partial Public Class VMainCloudWorker
     ''' Fires when the form moves to a monitor with another DPI. The tree font, variant fonts and
     ''' row height are rebuilt from the rescaled form font.
     ''' </summary>
-    Private Sub MainForm_DpiChanged(Source As Object, e As Object) Handles Me.DpiChanged
+    Private Sub MainForm_DpiChanged(Source As Object, e As Object)
         '' Re-normalize the tree's font & handle for the new DPI
         NormalizeTreeViewFonts(TreeViewCustomer)
     End Sub
@@ -351,7 +354,7 @@ Partial Public Class VMainCloudWorker
 
     Private Sub OpenMainLogFolderToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles OpenMainLogFolderToolStripMenuItem.Click
         Dim P As New Process
-        P.StartInfo.FileName = DX.SmartDataMainDirectory
+        P.StartInfo.FileName = DX.TorvaVioMainDirectory
         ' The shell opens the directory in its default viewer. Without shell execute the path
         ' would be run as a program.
         P.StartInfo.UseShellExecute = True

@@ -16,7 +16,7 @@ Partial Class VMainCloudWorker
     Friend WithEvents ReloadObjectFromTheCloudToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents ShowDifferencesBetweenLocalAndCloudToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents SSAuthenticate As ToolStripButton
-    Friend WithEvents StatusStrip_smartdata As StatusStrip
+    Friend WithEvents StatusStrip_torvavio As StatusStrip
     Friend WithEvents StatusLabel As ToolStripStatusLabel
     Friend WithEvents ToolStripMenuItemDashBoards As ToolStripMenuItem
     Friend WithEvents CloudMonitoringToolStripMenuItem As ToolStripMenuItem

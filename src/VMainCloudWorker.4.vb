@@ -93,7 +93,7 @@ Partial Public Class VMainCloudWorker
             BoldFont = New Font(TreeViewCustomer.Font, FontStyle.Bold)
             DeletedFont = New Font(TreeViewCustomer.Font, FontStyle.Strikeout)
             DX.ScriptWorker.DXStatus.UpdateControl(SSAuthenticate)
-            DX.ScriptWorker.DXStatus.UpdateControl(StatusStrip_smartdata)
+            DX.ScriptWorker.DXStatus.UpdateControl(StatusStrip_torvavio)
             MiscUIUtilities.CenterAndSizeToMonitor(Me, 0.9, 0.9, 16)
             ' Sign-in runs last, after the status controls are bound, so its messages reach them.
             Await SignInFollowUp()

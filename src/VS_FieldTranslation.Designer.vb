@@ -548,7 +548,7 @@ Partial Class VS_FieldTranslation
         TextBox_TableFilter.Margin = New Padding(3, 4, 3, 4)
         TextBox_TableFilter.Multiline = True
         TextBox_TableFilter.Name = "TextBox_TableFilter"
-        TextBox_TableFilter.PlaceholderText = "Enter Extra Filter Conditions here if necessary"
+        SetPlaceholderText(TextBox_TableFilter, "Enter Extra Filter Conditions here if necessary")
         TextBox_TableFilter.ScrollBars = ScrollBars.Both
         TextBox_TableFilter.Size = New Size(2059, 204)
         TextBox_TableFilter.TabIndex = 15

@@ -361,7 +361,7 @@ Public Class VS_FieldTranslation
             Case 1
 
                 With DataGridViewSourceView.Rows(e.RowIndex).Cells(e.ColumnIndex)
-                    Dim Script = NZ(.Value, "")
+                    Dim Script As String = NZ(.Value, "")
                     If Script.Trim <> "" Then
                         Dim R = MyBL.MyScript.MyIntDataConn.CheckExpression(MyBL, Script, _BLCI_Connection_Interface.EnumExpressionType.Filter)
                         If R <> "" Then Msgs.Add(R)
@@ -389,7 +389,7 @@ Public Class VS_FieldTranslation
 
                     ' MyBL.SourceViewFields(e.RowIndex) relies on grid rows staying in list order.
                     ' A plain BindingList does not support sorting, so the order is kept.
-                    Dim Script = NZ(.Value, "")
+                    Dim Script As String = NZ(.Value, "")
                     If Script.Trim <> "" AndAlso
                     MyBL.SourceViewFields(e.RowIndex).MyTable = MyBL.MyMigration.SourceTables(0).ObjectName Then Msgs.Add("You may not use a join expression on the first Source Table!")
                     If Script.Trim <> "" Then

@@ -23,7 +23,7 @@ Public Class ViewCollection
     Public Overrides ReadOnly Property Dirty As SSObjectKey.SSObjectDirtyStatus
         Get
             ' Without a parent key it reports IdentityAttributes.
-            Return If(ParentSSObjectKey IsNot Nothing, ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.IdentityAttributes)
+            Return If(ParentSSObjectKey IsNot Nothing, ParentSSObjectKey.Dirty, SSObjectKey.SSObjectDirtyStatus.KeyOnly)
         End Get
     End Property
     ''' <summary>

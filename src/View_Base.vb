@@ -23,8 +23,8 @@ Public MustInherit Class View_Base : Implements ISDView
     ''' Builds the single collection node that groups a parent's children. ChildrenSSObjects carries
     ''' already-loaded children when the caller has them.
     ''' </summary>
-    Protected Function GetCollection(MyParent As SSObjectKey, Name As String, CollectionType As EnumCollectType, Partition As String,
-                                            NewObjectType As String, ChildrenMaintenance As EnumChildrenMaintenance, Optional ChildrenSSObjects As List(Of ISDGenericObject) = Nothing) As List(Of ISDGenericObject)
+    Protected Function GetCollection(MyParent As SSObjectKey, Name As String, CollectionType As EnumCollectType, Optional Partition As String = Nothing,
+                                            Optional NewObjectType As String = Nothing, Optional ChildrenMaintenance As EnumChildrenMaintenance = EnumChildrenMaintenance.NoMaintenance, Optional ChildrenSSObjects As List(Of ISDGenericObject) = Nothing) As List(Of ISDGenericObject)
         Dim Result As New List(Of ISDGenericObject)
         Result.Add(New ViewCollection With {.ParentSSObjectKey = MyParent, .Name = Name, .CollectionType = CollectionType, .Partition = Partition, .NewObjectType = NewObjectType, .ChildrenMaintenance = ChildrenMaintenance, .MyLoadedSSObjects = ChildrenSSObjects})
         Return Result
@@ -38,8 +38,8 @@ Public MustInherit Class View_Base : Implements ISDView
                                                UserFilterActive As Boolean,
                                                PartitionList As List(Of String),
                                                ObjectTypeList As List(Of String),
-                                               ReferencedObjects As String,
-                                               orderby As EnumOrderBy,
+                                               Optional ReferencedObjects As String = Nothing,
+                                               Optional orderby As EnumOrderBy = EnumOrderBy.ByName,
                                                Optional CustomFilter As String = Nothing) As Task(Of List(Of ISDGenericObject))
 
         Dim Filter As New List(Of String)

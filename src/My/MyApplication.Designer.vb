@@ -17,7 +17,7 @@ Namespace My
         
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.DX.MainEntry
+            Me.MainForm = Global.BririNia.MainEntry
         End Sub
         
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _

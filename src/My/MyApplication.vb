@@ -66,7 +66,6 @@ Namespace My
                 ' Set the Execution Mode to UserCloudObjectMaintenance (default)
                 DX.InitialGlobalExecutionParameters.ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.UserCloudObjectMaintenance
                 Dim uriResult As Uri = Nothing
-                Dim createOption As UriCreationOptions = Nothing
                 If e.CommandLine.Count = 0 Then
                     AddtoEventLog("No command line arguments provided.")
                 Else
