@@ -103,7 +103,7 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
     ''' Owner and script must be set before SerializationFollowUp. A failing object is logged as a
     ''' warning and the rest still run.
     ''' </summary>
-    Public Shared Sub ResolveJSONkeys(DXLIst As List(Of _BL_GENERICITem_BaseClass), DXScript As BL_Project)
+    Public Sub ResolveJSONkeys(DXLIst As List(Of _BL_GENERICITem_BaseClass), DXScript As BL_Project)
         For Each DXObject As _BL_GENERICITem_BaseClass In DXLIst
             DXObject.DXstatus.MyOwner = DXObject
             DXObject.MyScript = DXScript

@@ -223,9 +223,9 @@ Public Class ScheduledProcess
         ' With no start/finish value or no time zone, there is no local view.
         If String.IsNullOrWhiteSpace(utcValue) OrElse DXC.NZ(TimeZone, "").Trim = "" Then Return Nothing
         Try
-            ' TimeZone holds an IANA id, e.g. "America/Chicago", which is mapped to a Windows id
-            ' for TimeZoneInfo. An unknown id lands in the Catch and yields Nothing.
-            Dim timeZoneInfo = System.TimeZoneInfo.FindSystemTimeZoneById(TimeZoneConverter.TZConvert.IanaToWindows(TimeZone))
+            ' TimeZone holds an IANA id, e.g. "America/Chicago"; TZConvert maps it to a Windows id
+            ' where the system needs one. An unknown id lands in the Catch and yields Nothing.
+            Dim timeZoneInfo = TimeZoneConverter.TZConvert.GetTimeZoneInfo(TimeZone)
             ' The stored string ends in "Z", so the offset is zero and DateTime holds the UTC
             ' clock time.
             Return TimeZoneInfo.ConvertTimeFromUtc(DateTimeOffset.Parse(utcValue).DateTime, timeZoneInfo)
@@ -238,7 +238,7 @@ Public Class ScheduledProcess
         ' DateTime.MinValue from the picker is treated like a cleared value.
         If Not value.HasValue OrElse value = DateTime.MinValue Then Return Nothing
         Try
-            Dim timeZoneInfo = System.TimeZoneInfo.FindSystemTimeZoneById(TimeZoneConverter.TZConvert.IanaToWindows(TimeZone))
+            Dim timeZoneInfo = TimeZoneConverter.TZConvert.GetTimeZoneInfo(TimeZone)
             ' SpecifyKind(Unspecified) makes ConvertTimeToUtc read the value as wall time in the
             ' chosen zone. A Local kind would be rejected for any zone other than the machine's.
             ' The result is "yyyy-MM-ddTHH:mm:ss" plus "Z".

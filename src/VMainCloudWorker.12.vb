@@ -44,9 +44,9 @@ Partial Public Class VMainCloudWorker
                 Case ScheduledProcess.EnumScheduleAction.GetSchedule
 
                     Dim TimeZone = DXJSON.GetJSONParam(SRequest.ResponseString, "ScheduleExpressionTimezone")
-                    ' The response gives an IANA zone id, which is mapped to the Windows id that
-                    ' FindSystemTimeZoneById expects.
-                    Dim tz = TimeZoneInfo.FindSystemTimeZoneById(TimeZoneConverter.TZConvert.IanaToWindows(TimeZone))
+                    ' The response gives an IANA zone id, which TZConvert maps to the Windows id
+                    ' where the system needs one.
+                    Dim tz = TimeZoneConverter.TZConvert.GetTimeZoneInfo(TimeZone)
                     Dim StartDate = DXJSON.GetJSONParam(SRequest.ResponseString, "StartDate")
                     Dim StartTime As DateTime
                     If StartDate IsNot Nothing AndAlso TimeZone IsNot Nothing Then

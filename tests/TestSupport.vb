@@ -1,0 +1,104 @@
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>
+''' Shared pieces of the tests: the repository's folders, a stand-in server started under Mono on a free
+''' port, and one signed-in session against the cloud API stand-in for the whole test run.
+''' </summary>
+Public Module TestSupport
+
+    Public ReadOnly Property RepoRoot As String
+        Get
+            Dim Dir = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+            Do Until Dir Is Nothing OrElse File.Exists(Path.Combine(Dir.FullName, "BririNia.sln"))
+                Dir = Dir.Parent
+            Loop
+            Return Dir.FullName
+        End Get
+    End Property
+
+    Public Function StubExe(Project As String) As String
+        Dim Bin = Path.Combine(RepoRoot, "stubs", Project, "bin", "Debug")
+        Return If(File.Exists(Path.Combine(Bin, Project & ".exe")), Path.Combine(Bin, Project & ".exe"), Path.Combine(Bin, "net48", Project & ".exe"))
+    End Function
+
+    Public Function FreePort() As Integer
+        Dim L As New TcpListener(IPAddress.Loopback, 0)
+        L.Start()
+        Dim Port = CType(L.LocalEndpoint, IPEndPoint).Port
+        L.Stop()
+        Return Port
+    End Function
+
+    Public Function NewTempFolder() As String
+        Dim Folder = Path.Combine(Path.GetTempPath(), "dxtest-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Return Folder
+    End Function
+
+    ''' <summary>
+    ''' The cloud API stand-in with its seed data, started once, and the program signed in against it the way a
+    ''' background run signs in (EC2USER and EC2LICENCE). SSAPI reads the SmartSuiteAPI setting once, so every
+    ''' test that talks to the cloud shares this session.
+    ''' </summary>
+    Public ReadOnly CloudPort As Integer = StartCloud()
+    Public Const CloudUser As String = "test@example.com"
+    Public Const CloudPassword As String = "Test-Passw0rd!"
+    Private CloudSignedIn As Boolean
+
+    Private Function StartCloud() As Integer
+        Dim Port = FreePort()
+        Dim Server = New StubProcess(StubExe("CloudApi"), $"{Port} ""{NewTempFolder()}"" --seed ""{Path.Combine(RepoRoot, "stubs", "CloudApi", "data")}""", Port)
+        Global.BririNia.My.MySettings.Default.SmartSuiteAPI = $"http://127.0.0.1:{Port}/"
+        Return Port
+    End Function
+
+    Public Function SignInToCloud() As Boolean
+        SyncLock GetType(TestSupport)
+            If CloudPort > 0 AndAlso Not CloudSignedIn Then
+                Environment.SetEnvironmentVariable("EC2USER", CloudUser)
+                Environment.SetEnvironmentVariable("EC2LICENCE", BL_DXSecurityAES.EncryptPassword(CloudPassword, "DX"))
+                CloudSignedIn = Task.Run(Function() SSAPI.LogIn()).GetAwaiter.GetResult()
+            End If
+            Return CloudSignedIn
+        End SyncLock
+    End Function
+
+End Module
+
+''' <summary>
+''' A stand-in server (stubs/) run under Mono until the test process ends.
+''' </summary>
+Public Class StubProcess
+    Implements IDisposable
+
+    Private ReadOnly Proc As Process
+
+    Public Sub New(Exe As String, Arguments As String, Port As Integer)
+        Proc = Process.Start(New ProcessStartInfo("mono", $"""{Exe}"" {Arguments}") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        AddHandler Proc.OutputDataReceived, Sub(s, e) Return
+        AddHandler Proc.ErrorDataReceived, Sub(s, e) Return
+        Proc.BeginOutputReadLine()
+        Proc.BeginErrorReadLine()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub(s, e) Dispose()
+        Dim Until = Date.UtcNow.AddSeconds(30)
+        Do
+            Try
+                Using C As New TcpClient("127.0.0.1", Port)
+                    Exit Do
+                End Using
+            Catch ex As SocketException
+                If Proc.HasExited OrElse Date.UtcNow > Until Then Throw New InvalidOperationException($"{Exe} did not start on port {Port}")
+                Threading.Thread.Sleep(100)
+            End Try
+        Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            If Not Proc.HasExited Then Proc.Kill()
+        Catch
+        End Try
+    End Sub
+
+End Class
