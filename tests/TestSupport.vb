@@ -56,6 +56,7 @@ Public Module TestSupport
     Public Function SignInToCloud() As Boolean
         SyncLock GetType(TestSupport)
             If CloudPort > 0 AndAlso Not CloudSignedIn Then
+                Environment.SetEnvironmentVariable("DX_COGNITO_USERS", Path.Combine(RepoRoot, "stubs", "cognito-users.json"))
                 Environment.SetEnvironmentVariable("EC2USER", CloudUser)
                 Environment.SetEnvironmentVariable("EC2LICENCE", BL_DXSecurityAES.EncryptPassword(CloudPassword, "DX"))
                 CloudSignedIn = Task.Run(Function() SSAPI.LogIn()).GetAwaiter.GetResult()
