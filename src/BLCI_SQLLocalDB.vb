@@ -165,7 +165,7 @@ Public Class BLCI_SQLLocalDB
         ' there is no result table. If the execution failed, DxStatus will already return the error
         ' in case of an informational only, it will still be treated as a success
         If Result IsNot Nothing Then Result.Dispose() ' otherwise the connection will still be blocked
-        If p_migration.Translation.DXstatus.MyMostImportantMessage IsNot Nothing AndAlso p_migration.Translation.DXstatus.MyMostImportantMessage.Severity = C_Message.Level.xInformation Then Return False
+        If p_migration.Translation.DXstatus.MyMostImportantMessage IsNot Nothing AndAlso p_migration.Translation.DXstatus.MyMostImportantMessage.Severity <> C_Message.Level.xInformation Then Return False
         Return True
     End Function
 
@@ -790,8 +790,9 @@ Public Class BLCI_SQLLocalDB
                     SQLBuild1.SelectList.AddRange(p_Migration.Translation.FieldTranslations.Select(Function(x) ProcessTranslation(x, p_Migration) & " AS " & BracketF(x.TargetField & "_Expr"))) ' Add all Translations which need to be selected
 
                     ' Filters here are always written as [field] followed by the filter text;
-                    ' {AutoField} is not substituted as in AddSQLWhere.
-                    SQLBuild1.WhereList.AddRange(p_Migration.Translation.SourceViewFields.Where(Function(x) NZ(x.Filter, "") <> "").Select(Function(y) "(" & BracketF(y.FieldName) & y.Filter & ")")) 'Add filters
+                    ' {AutoField} is not substituted as in AddSQLWhere. Union view field names already
+                    ' carry their brackets ([field]).
+                    SQLBuild1.WhereList.AddRange(p_Migration.Translation.SourceViewFields.Where(Function(x) NZ(x.Filter, "") <> "").Select(Function(y) "(" & y.FieldName & y.Filter & ")")) 'Add filters
 
                     If Not p_Migration.Translation.Filter Is Nothing AndAlso p_Migration.Translation.Filter.Trim <> "" Then SQLBuild1.WhereList.Add(p_Migration.Translation.Filter)
 

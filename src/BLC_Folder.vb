@@ -198,7 +198,7 @@ Public Class BLC_Folder
 		' Case-insensitive prefix test; C:\Work\out\a.csv becomes out\a.csv, while paths
 		' outside the root and relative paths return unchanged.
 		If FilePath.StartsWith(CScriptWorker.ScriptWorkerCurrentDirectory, StringComparison.InvariantCultureIgnoreCase) Then
-			Return FilePath.Substring(CScriptWorker.ScriptWorkerCurrentDirectory.Length).TrimStart("\"c)
+			Return FilePath.Substring(CScriptWorker.ScriptWorkerCurrentDirectory.Length).TrimStart("\"c, IO.Path.DirectorySeparatorChar)
 		End If
 		Return FilePath
 	End Function

@@ -132,7 +132,7 @@ Public Class BLT_XML
             ' names a table produced by ReadXml.
             If DXC.NZ(Me.DXCP(Me.XMLSubTableName, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), "").Trim.StartsWith("/"c) Then
                 For Each nod As XmlNode In myxmlDoc.SelectNodes(Me.DXCP(Me.XMLSubTableName, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))
-                    myxmlNod.AppendChild(nod)
+                    myxmlNod.AppendChild(myxmlNod.ImportNode(nod, True))
                 Next
             Else
                 myxmlNod = myxmlDoc

@@ -64,9 +64,8 @@ Public Class VS_FieldTranslation
         TabControl_tablefilter.SelectedTab = TabControl_tablefilter.TabPages(0)
         Text = MyBL.DXParents(0).ObjectName & " Translations"
 
-        ' For one-to-many and many-to-many joins, the field menu lists only fields whose name
-        ' starts with "[" plus the second source table name. These join types therefore need at
-        ' least two source tables.
+        ' For Compare joins, the field menu lists only fields whose name starts with "[" plus the
+        ' second source table name. This join type therefore needs two source tables.
         Select Case MyBL.JoinType
             Case = BLF_JOIN.EnumJoinLogic.Compare
 
