@@ -407,7 +407,7 @@ Partial Public Class BLT_API
 
         Using httpRequestMessage = New HttpRequestMessage()
 
-            Dim stringContentHeaders As IEnumerable(Of (String, String))
+            Dim stringContentHeaders As IEnumerable(Of Tuple(Of String, String))
 
             Select Case Me.APIUploadMethod
 

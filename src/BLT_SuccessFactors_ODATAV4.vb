@@ -420,7 +420,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                                     Content.Headers.ContentType = MediaTypeHeaderValue.Parse($"multipart/mixed; boundary=""{BatchBoundary}""")
                                     Select Case RequestMethod
                                         Case HttpMethod.Delete
-                                            Using Response = Await Client.DeleteAsync(BatchURL, CT)
+                                            Using Response = Await Client.PostAsync(BatchURL, Content, CT)
                                                 ProcessResponse(Response, UploadStatus)
                                             End Using
                                         Case HttpMethod.Post

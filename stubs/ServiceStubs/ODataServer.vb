@@ -210,15 +210,22 @@ Public Class ODataServer
                             entitySet.Properties.Select(Function(p) PropertyElement(edm, p, entitySet, isV4)))
     End Function
 
-    Private Function EntitySetElement(edm As XNamespace, entitySet As ODataEntitySet) As XElement
-        Return New XElement(edm + "EntitySet",
-                            New XAttribute("Name", entitySet.Name),
-                            New XAttribute("EntityType", Store.Namespace & "." & entitySet.Name),
-                            New XAttribute(SapNs + "label", If(entitySet.Label, entitySet.Name)),
-                            New XAttribute(SapNs + "creatable", "true"),
-                            New XAttribute(SapNs + "updatable", "true"),
-                            New XAttribute(SapNs + "upsertable", "true"),
-                            New XAttribute(SapNs + "deletable", "true"))
+    ''' <summary>
+    ''' V2 entity sets carry the sap: attributes. V4 entity sets carry none: the V4 table lists an
+    ''' entity set's annotations by a rule that copes with one at most.
+    ''' </summary>
+    Private Function EntitySetElement(edm As XNamespace, entitySet As ODataEntitySet, isV4 As Boolean) As XElement
+        Dim element As New XElement(edm + "EntitySet",
+                                    New XAttribute("Name", entitySet.Name),
+                                    New XAttribute("EntityType", Store.Namespace & "." & entitySet.Name))
+        If Not isV4 Then
+            element.Add(New XAttribute(SapNs + "label", If(entitySet.Label, entitySet.Name)),
+                        New XAttribute(SapNs + "creatable", "true"),
+                        New XAttribute(SapNs + "updatable", "true"),
+                        New XAttribute(SapNs + "upsertable", "true"),
+                        New XAttribute(SapNs + "deletable", "true"))
+        End If
+        Return element
     End Function
 
     Private Function MetadataV2() As String
@@ -233,7 +240,7 @@ Public Class ODataServer
                                               New XElement(edm + "Schema", New XAttribute("Namespace", Store.Namespace),
                                                            Store.EntitySets.Select(Function(s) EntityTypeElement(edm, s, False)),
                                                            New XElement(edm + "EntityContainer", New XAttribute("Name", "EntityContainer"), New XAttribute(m + "IsDefaultEntityContainer", "true"),
-                                                                        Store.EntitySets.Select(Function(s) EntitySetElement(edm, s))))))
+                                                                        Store.EntitySets.Select(Function(s) EntitySetElement(edm, s, False))))))
         Return New XDocument(New XDeclaration("1.0", "utf-8", Nothing), root).Declaration.ToString() & vbLf & root.ToString()
     End Function
 
@@ -247,7 +254,7 @@ Public Class ODataServer
                                               New XElement(edm + "Schema", New XAttribute("Namespace", Store.Namespace),
                                                            Store.EntitySets.Select(Function(s) EntityTypeElement(edm, s, True)),
                                                            New XElement(edm + "EntityContainer", New XAttribute("Name", "EntityContainer"),
-                                                                        Store.EntitySets.Select(Function(s) EntitySetElement(edm, s))))))
+                                                                        Store.EntitySets.Select(Function(s) EntitySetElement(edm, s, True))))))
         Return New XDocument(New XDeclaration("1.0", "utf-8", Nothing), root).Declaration.ToString() & vbLf & root.ToString()
     End Function
 

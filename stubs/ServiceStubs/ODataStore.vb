@@ -124,7 +124,9 @@ Public Class ODataProperty
         End If
         If TypeOf value Is Long Then Return JsonValue.Create(CLng(value))
         If TypeOf value Is Decimal Then Return JsonValue.Create(CDec(value))
-        If TypeOf value Is Double Then Return JsonValue.Create(CDbl(value))
+        ' From its shortest round-trip text: System.Text.Json on .NET Framework writes a Double
+        ' with 17 digits (0.8 as 0.80000000000000004).
+        If TypeOf value Is Double Then Return JsonNode.Parse(CDbl(value).ToString("R", CultureInfo.InvariantCulture))
         If TypeOf value Is Boolean Then Return JsonValue.Create(CBool(value))
         Return JsonValue.Create(CStr(value))
     End Function
