@@ -232,6 +232,7 @@ Public Class BLT_SAP_TABLE
         Dim MyAction = If(Mymode = (p_mode = EnumImportMode.GetFields), "GET_FIELDS", If(Mymode = (SpecialMode = "Delete"), "DELETE", "UPLOAD_EXT"))
 
         If DXCP(SAPConn.SOAPConnection, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing) > "" Then
+            SAPConn.Connect(False, "")
             ' Only the call's effect on SAP matters here. The returned table is disposed at once
             ' and not inspected.
             Using dt = Await BL_SAP_Common.SAPSOAPAsync(Me, p_mode, "SAP TABLE", DXCP(SAPTableName, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), MyAction, "")
