@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Starts, on 127.0.0.1, the servers that the connection tests talk to: sshd (SFTP), MariaDB behind unixODBC,
-# moto_server (S3 and DynamoDB), a static web page with Chromium + ChromeDriver, and exim (SMTP with STARTTLS and AUTH).
+# moto_server (S3 and DynamoDB), a static web page with Chromium + ChromeDriver, and exim (SMTP with STARTTLS and AUTH);
+# and sets up HTTPS for the SAP SOAP stand-in, which the tests start themselves on port 18443.
 # Run as root (CI does; a person runs `sudo bash .ci/servers.sh`). Installs what is missing from Debian's packages,
 # skips what already runs, waits until each server answers and prints one line per server.
 # State (configs, keys, data, mailbox, logs) lives in $CI_SERVERS_DIR (default /tmp/ci-servers); $CI_SERVERS_DIR/env.sh
@@ -16,6 +17,7 @@ DB_PORT=3307 DB_NAME=citest DB_USER=citest DB_PASS=CiTestPw-1
 MOTO_PORT=5000 S3_BUCKET=ci-bucket DDB_TABLE=ci-table
 WEB_PORT=8088
 SMTP_PORT=587 SMTP_USER=mailer@example.test SMTP_PASS=MailPass-1
+SAP_PORT=18443
 
 up() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 wait_up() { # port name log
@@ -25,7 +27,7 @@ wait_up() { # port name log
 
 # --- packages -------------------------------------------------------------------------------------------------------
 pkgs="openssh-server openssh-client mariadb-server mariadb-client odbc-mariadb unixodbc chromium chromium-driver
-      exim4-daemon-light ca-certificates openssl curl"
+      exim4-daemon-light ca-certificates openssl curl mono-devel ca-certificates-mono"
 need=""
 for p in $pkgs; do
   dpkg-query -W -f='${Status}' "$p" 2>/dev/null | grep -q "install ok installed" || need="$need $p"
@@ -246,6 +248,15 @@ if ! up $SMTP_PORT; then
   wait_up $SMTP_PORT exim "$M/log/mainlog"
 fi
 echo "smtp    127.0.0.1:$SMTP_PORT (host name localhost) STARTTLS user=$SMTP_USER password=$SMTP_PASS maildir=$M/Maildir/new"
+
+# --- SAP SOAP stand-in (stubs/ServiceStubs, mode sap): Mono's HttpListener takes the certificate for an https
+# port from ~/.config/.mono/httplistener/PORT.cer|.pvk of the user running it (so run the tests as this user);
+# setup-tls.sh makes a CA and a certificate for localhost, installs them for SAP_PORT and has the system and
+# Mono trust the CA. The program's client checks names against DNS names only: its URL uses localhost.
+if [ ! -s "$HOME/.config/.mono/httplistener/$SAP_PORT.cer" ] || [ ! -s /usr/local/share/ca-certificates/servicestubs-test-ca.crt ]; then
+  bash "$(dirname "$0")/../stubs/ServiceStubs/setup-tls.sh" "$SAP_PORT" "$S/servicestubs-tls" >/dev/null
+fi
+echo "sap     https://localhost:$SAP_PORT certificate for ServiceStubs.exe sap (the tests start the stand-in themselves)"
 
 cat > "$S/env.sh" <<EOF
 export AWS_ACCESS_KEY_ID=test AWS_SECRET_ACCESS_KEY=test AWS_REGION=us-east-1 AWS_DEFAULT_REGION=us-east-1
