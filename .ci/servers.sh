@@ -72,6 +72,8 @@ chown -R "$SFTP_USER:" "$H/test"
 # (the program passes its password value as the key's passphrase)
 [ -s "$S/sftp/id_ed25519" ] || ssh-keygen -q -t ed25519 -N "" -C ci-ed25519 -f "$S/sftp/id_ed25519"
 [ -s "$S/sftp/id_rsa_enc" ] || ssh-keygen -q -t rsa -b 3072 -N "$SFTP_PASS" -C ci-rsa -f "$S/sftp/id_rsa_enc"
+# the tests read the client keys, also when they run as a user other than the one who ran this script
+chmod 644 "$S/sftp/id_ed25519" "$S/sftp/id_rsa_enc"
 cat "$S/sftp/id_ed25519.pub" "$S/sftp/id_rsa_enc.pub" > "$S/sftp/authorized_keys"
 chmod 644 "$S/sftp/authorized_keys"
 cat > "$S/sftp/sshd_config" <<EOF

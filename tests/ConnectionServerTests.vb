@@ -79,6 +79,17 @@ Public Class ConnectionServerTests
         Return Conn
     End Function
 
+    Private Shared Function SftpKey(Name As String) As String
+        Return File.ReadAllText(Path.Combine(ServersDir, "sftp", Name))
+    End Function
+
+    ''' <summary>The test user's folder on the server, seen through SFTP (the tests may run as another local user).</summary>
+    Private Shared Function ServerFolder() As Renci.SshNet.SftpClient
+        Dim Client As New Renci.SshNet.SftpClient("127.0.0.1", SftpPort, SftpUser, SftpPassword)
+        Client.Connect()
+        Return Client
+    End Function
+
     <Fact>
     Public Async Function SFTP_TableImport_ListsTheRemoteDirectory_WithPassword() As Task
         Dim Conn = Await SftpConnection(New Dictionary(Of String, String) From {{"EncryptedPassword", SftpPassword}})
@@ -95,8 +106,7 @@ Public Class ConnectionServerTests
 
     <Fact>
     Public Async Function SFTP_SendStep_UploadsWithKey_AndRenamesTheSource() As Task
-        Dim Conn = Await SftpConnection(New Dictionary(Of String, String) From {
-            {"EncryptedPrivateKey", File.ReadAllText(Path.Combine(ServersDir, "sftp", "id_ed25519"))}, {"EncryptedPassword", SftpPassword}})
+        Dim Conn = Await SftpConnection(New Dictionary(Of String, String) From {{"EncryptedPrivateKey", SftpKey("id_ed25519")}, {"EncryptedPassword", SftpPassword}})
         Conn.ReadOnlyConnection = False
         Dim Local = Path.Combine(NewTempFolder(), "out.csv")
         File.WriteAllText(Local, "id;name" & vbLf & "1;alpha" & vbLf)
@@ -105,40 +115,41 @@ Public Class ConnectionServerTests
             .SourceFilePath = Local, .TargetFilePath = Remote, .PostFileProcessing = BLS_NewSend_SFTPFile.PostFileProcessingMode.Rename}
         Await NewScript(Conn, SendStep)
 
-        Try
-            Assert.True(Await SendStep.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, CancellationToken.None), Errors(SendStep))
-            Assert.Equal("id;name" & vbLf & "1;alpha" & vbLf, File.ReadAllText(Remote))
-            Assert.False(File.Exists(Local))
-            Assert.Single(Directory.GetFiles(Path.GetDirectoryName(Local), "out.csv_*"))
-        Finally
-            File.Delete(Remote)
-        End Try
+        Using Server = ServerFolder()
+            Try
+                Assert.True(Await SendStep.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, CancellationToken.None), Errors(SendStep))
+                Assert.Equal("id;name" & vbLf & "1;alpha" & vbLf, Text.Encoding.UTF8.GetString(Server.ReadAllBytes(Remote)))
+                Assert.False(File.Exists(Local))
+                Assert.Single(Directory.GetFiles(Path.GetDirectoryName(Local), "out.csv_*"))
+            Finally
+                If Server.Exists(Remote) Then Server.DeleteFile(Remote)
+            End Try
+        End Using
     End Function
 
     <Fact>
     Public Async Function SFTP_SendStep_ReceivesWithEncryptedKey_AndArchivesTheRemoteFile() As Task
-        Dim Conn = Await SftpConnection(New Dictionary(Of String, String) From {
-            {"EncryptedPrivateKey", File.ReadAllText(Path.Combine(ServersDir, "sftp", "id_rsa_enc"))}, {"EncryptedPassword", SftpPassword}})
+        Dim Conn = Await SftpConnection(New Dictionary(Of String, String) From {{"EncryptedPrivateKey", SftpKey("id_rsa_enc")}, {"EncryptedPassword", SftpPassword}})
         Dim Name = $"down_{Guid.NewGuid:N}.csv"
-        File.WriteAllText($"{SftpFolder}/{Name}", "id;name" & vbLf & "2;beta" & vbLf)
         Dim Local = Path.Combine(NewTempFolder(), "in.csv")
         Dim SendStep As New BLS_NewSend_SFTPFile With {.SFTPConn = Conn, .SendOrReceive = BLS_NewSend_SFTPFile.EnumSendReceive.Receive,
             .SourceFilePath = $"{SftpFolder}/{Name}", .TargetFilePath = Local, .PostFileProcessing = BLS_NewSend_SFTPFile.PostFileProcessingMode.RenameAndArchive}
         Await NewScript(Conn, SendStep)
 
-        Dim Archived As String() = {}
-        Try
-            Assert.True(Await SendStep.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, CancellationToken.None), Errors(SendStep))
-            Assert.Equal("id;name" & vbLf & "2;beta" & vbLf, File.ReadAllText(Local))
-            Assert.False(File.Exists($"{SftpFolder}/{Name}"))
-            Archived = Directory.GetFiles($"{SftpFolder}/Archived", Name & "_*")
-            Assert.Single(Archived)
-        Finally
-            File.Delete($"{SftpFolder}/{Name}")
-            For Each F In Archived
-                File.Delete(F)
-            Next
-        End Try
+        Using Server = ServerFolder()
+            Server.WriteAllBytes($"{SftpFolder}/{Name}", Text.Encoding.UTF8.GetBytes("id;name" & vbLf & "2;beta" & vbLf))
+            Try
+                Assert.True(Await SendStep.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, CancellationToken.None), Errors(SendStep))
+                Assert.Equal("id;name" & vbLf & "2;beta" & vbLf, File.ReadAllText(Local))
+                Assert.False(Server.Exists($"{SftpFolder}/{Name}"))
+                Assert.Single(Server.ListDirectory($"{SftpFolder}/Archived"), Function(f) f.Name.StartsWith(Name & "_"))
+            Finally
+                For Each F In Server.ListDirectory($"{SftpFolder}/Archived").Where(Function(x) x.Name.StartsWith(Name)).ToList
+                    Server.DeleteFile(F.FullName)
+                Next
+                If Server.Exists($"{SftpFolder}/{Name}") Then Server.DeleteFile($"{SftpFolder}/{Name}")
+            End Try
+        End Using
     End Function
 
     <Fact>
@@ -153,7 +164,9 @@ Public Class ConnectionServerTests
         Assert.True(Conn.ReadOnlyConnection)
         Assert.False(Await SendStep.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, CancellationToken.None))
         Assert.Contains("Readonly Connection is not allowed for Target", Errors(SendStep))
-        Assert.False(File.Exists(Remote))
+        Using Server = ServerFolder()
+            Assert.False(Server.Exists(Remote))
+        End Using
     End Function
 
 #End Region
@@ -191,6 +204,19 @@ Public Class ConnectionServerTests
             Assert.Equal("alpha", Rows.Select("id = 1").Single()("name"))
             Assert.Equal(2.25D, CDec(Rows.Select("id = 2").Single()("price")))
         End Using
+    End Function
+
+    <Fact>
+    Public Async Function ODBC_TableExport_BuildsTheUpdateOnTheServer_ThenNeedsTheInternalDatabase() As Task
+        Dim Conn = OdbcConnection()
+        Conn.ReadOnlyConnection = False
+        Dim Table As New BLT_ODBC With {.ODBCConn = Conn, .ODBCTableName = "citest.items", .IsTarget = True}
+        Await NewScript(Conn, Table)
+
+        ' Connect and the command builder's UPDATE run against MariaDB; the rows to write come from the internal
+        ' SQL Server, which can't run here, so the export stops there and says so.
+        Assert.False(Await Table.Export(_BLT_Table_BaseClass.EnumImportMode.ExportAll, CancellationToken.None))
+        Assert.Contains("Internal Table Error", Errors(Table))
     End Function
 
     <Fact>
