@@ -214,8 +214,8 @@ Partial Public Class BLT_GRAPH
                     End Using
 
                 Else
-                    Dim remoteFilePath As String = "Shared Documents/Reports/report.pdf"
-                    Dim localFilePath As String = "C:\temp\downloaded.pdf"
+                    Dim remoteFilePath As String = SourceFilePath
+                    Dim localFilePath As String = TargetFilePath
 
                     '--- Get file content as a stream
                     Dim fileStream As System.IO.Stream = Await graphClient.Drives(Drive).Root.ItemWithPath(remoteFilePath).Content.GetAsync()
