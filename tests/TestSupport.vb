@@ -1,6 +1,8 @@
 Imports System.Net
 Imports System.Net.Sockets
 
+<Assembly: Xunit.TestCollectionOrderer("BririNia.Tests.StartCloudFirst", "BririNia.Tests")>
+
 ''' <summary>
 ''' Shared pieces of the tests: the repository's folders, a stand-in server started under Mono on a free
 ''' port, and one signed-in session against the cloud API stand-in for the whole test run.
@@ -101,5 +103,22 @@ Public Class StubProcess
         Catch
         End Try
     End Sub
+
+End Class
+
+''' <summary>
+''' xunit creates the assembly's collection orderer before any test runs: it starts the cloud stand-in first, so that
+''' SSAPI, which reads the SmartSuiteAPI setting once, points at it whatever test touches the program first.
+''' </summary>
+Public Class StartCloudFirst
+    Implements Xunit.ITestCollectionOrderer
+
+    Public Sub New()
+        If CloudPort = 0 Then Throw New InvalidOperationException("The cloud stand-in did not start")
+    End Sub
+
+    Public Function OrderTestCollections(TestCollections As IEnumerable(Of Xunit.Abstractions.ITestCollection)) As IEnumerable(Of Xunit.Abstractions.ITestCollection) Implements Xunit.ITestCollectionOrderer.OrderTestCollections
+        Return TestCollections
+    End Function
 
 End Class
