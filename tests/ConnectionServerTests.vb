@@ -130,24 +130,28 @@ Public Class ConnectionServerTests
     <Fact>
     Public Async Function SFTP_SendStep_ReceivesWithEncryptedKey_AndArchivesTheRemoteFile() As Task
         Dim Conn = Await SftpConnection(New Dictionary(Of String, String) From {{"EncryptedPrivateKey", SftpKey("id_rsa_enc")}, {"EncryptedPassword", SftpPassword}})
-        Dim Name = $"down_{Guid.NewGuid:N}.csv"
+        Dim Folder = $"{SftpFolder}/down_{Guid.NewGuid:N}"
         Dim Local = Path.Combine(NewTempFolder(), "in.csv")
         Dim SendStep As New BLS_NewSend_SFTPFile With {.SFTPConn = Conn, .SendOrReceive = BLS_NewSend_SFTPFile.EnumSendReceive.Receive,
-            .SourceFilePath = $"{SftpFolder}/{Name}", .TargetFilePath = Local, .PostFileProcessing = BLS_NewSend_SFTPFile.PostFileProcessingMode.RenameAndArchive}
+            .SourceFilePath = $"{Folder}/data.csv", .TargetFilePath = Local, .PostFileProcessing = BLS_NewSend_SFTPFile.PostFileProcessingMode.RenameAndArchive}
         Await NewScript(Conn, SendStep)
 
         Using Server = ServerFolder()
-            Server.WriteAllBytes($"{SftpFolder}/{Name}", Text.Encoding.UTF8.GetBytes("id;name" & vbLf & "2;beta" & vbLf))
+            Server.CreateDirectory(Folder)
+            Server.WriteAllBytes($"{Folder}/data.csv", Text.Encoding.UTF8.GetBytes("id;name" & vbLf & "2;beta" & vbLf))
             Try
                 Assert.True(Await SendStep.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, CancellationToken.None), Errors(SendStep))
                 Assert.Equal("id;name" & vbLf & "2;beta" & vbLf, File.ReadAllText(Local))
-                Assert.False(Server.Exists($"{SftpFolder}/{Name}"))
-                Assert.Single(Server.ListDirectory($"{SftpFolder}/Archived"), Function(f) f.Name.StartsWith(Name & "_"))
+                Assert.False(Server.Exists($"{Folder}/data.csv"))
+                Assert.Single(Server.ListDirectory($"{Folder}/Archived"), Function(f) f.Name.StartsWith("data.csv_"))
             Finally
-                For Each F In Server.ListDirectory($"{SftpFolder}/Archived").Where(Function(x) x.Name.StartsWith(Name)).ToList
-                    Server.DeleteFile(F.FullName)
+                For Each RemoteFolder In {$"{Folder}/Archived", Folder}
+                    If Not Server.Exists(RemoteFolder) Then Continue For
+                    For Each F In Server.ListDirectory(RemoteFolder).Where(Function(x) Not x.IsDirectory).ToList
+                        Server.DeleteFile(F.FullName)
+                    Next
+                    Server.DeleteDirectory(RemoteFolder)
                 Next
-                If Server.Exists($"{SftpFolder}/{Name}") Then Server.DeleteFile($"{SftpFolder}/{Name}")
             End Try
         End Using
     End Function
@@ -327,7 +331,7 @@ Public Class ConnectionServerTests
     Private Const WebPort As Integer = 8088
 
     <Fact>
-    Public Async Function WebAutomation_TableExport_FillsTheFormAndReadsTheResult() As Task
+    Public Async Function WebAutomation_TableScriptRow_FillsTheFormAndReadsTheResult() As Task
         RequireServer(WebPort, "the web page server")
         If Environment.GetEnvironmentVariable("SE_OFFLINE") Is Nothing Then Environment.SetEnvironmentVariable("SE_OFFLINE", "true")
         Dim Conn As New BLC_WEBAutomation
@@ -336,7 +340,7 @@ Public Class ConnectionServerTests
         Dim Table As New BLT_WebAutomation With {.WEBConn = Conn, .IsTarget = True, .BackGround = True, .WebScript = String.Join(vbLf, {
             "URL(##URL##)",
             "FIELD(ID,username,#[name]#)",
-            "FIELD(NAME,password,##EncryptedPassword##)",
+            "TYPE(NAME,password,##EncryptedPassword##)",
             "SELECTVALUE(ID,color,#[color]#)",
             "CLICK(XPATH,//input[@type='checkbox'])",
             "CLICK(CSS,button.btn.primary)",
@@ -411,6 +415,8 @@ Public Class ConnectionServerTests
     <Fact>
     Public Async Function Email_SendStep_DeliversTheMessage() As Task
         RequireServer(SmtpPort, "exim (SMTP)")
+        ' The server settings as a saved script carries them: the grid hides them and they are not read from a cloud
+        ' connection's parameters.
         Dim Conn As New BLC_Email With {.EmailServer = "localhost", .SEC___UserName = MailUser, .PWDDXSTatement = MailPassword}
         Dim SendStep As New BLS_SendStep
         Await NewScript(Conn, SendStep)
