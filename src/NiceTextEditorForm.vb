@@ -78,6 +78,7 @@ Friend Class NiceTextEditorForm
 
         '*** BUILD Script Context Menu
         Dim ts = New ToolStrip
+        Me.Controls.Add(ts)
 
         '### Menu for AvailableScript List
 
