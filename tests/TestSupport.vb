@@ -84,6 +84,7 @@ Public Class StubProcess
         Proc.BeginOutputReadLine()
         Proc.BeginErrorReadLine()
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub(s, e) Dispose()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub(s, e) Dispose()
         Dim Until = Date.UtcNow.AddSeconds(30)
         Do
             Try
