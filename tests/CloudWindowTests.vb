@@ -21,8 +21,8 @@ Public Class CloudWindowTests
     Private Shared ReadOnly Prepared As Boolean = Prepare()
 
     ''' <summary>
-    ''' Signs in once and saves the seed's script again, so it counts as changed today by the
-    ''' signed-in user (the default view lists scripts changed in the last month by the user).
+    ''' Signs in once and saves the seed's script and its version again, so they count as changed
+    ''' today by the signed-in user (the views list scripts changed lately by the user).
     ''' </summary>
     Private Shared Function Prepare() As Boolean
         Assert.True(SignInToCloud())
@@ -30,11 +30,12 @@ Public Class CloudWindowTests
         ' which would block a test host that has no message loop.
         DX.InitialGlobalExecutionParameters.Background = True
         WindowsFormsSynchronizationContext.AutoInstall = False
-        Dim Script = SSObjectKey.GetObjectKey(HelloScriptKey)
-        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Async Function()
-                                                     Await Script.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
-                                                     Return Await Script.Save(False)
-                                                 End Function))
+        For Each Script In {SSObjectKey.GetObjectKey(HelloScriptKey), SSObjectKey.GetObjectKey(HelloVersionKey)}
+            Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Async Function()
+                                                         Await Script.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
+                                                         Return Await Script.Save(False)
+                                                     End Function))
+        Next
         Return True
     End Function
 
@@ -122,10 +123,10 @@ Public Class CloudWindowTests
         Dim Scheduled = Customer.Nodes(2)
         Assert.Empty(Scheduled.Nodes)
         RunHandler(Sub() Customer.Expand())
-        Assert.Equal({"Daily Hello"}, Texts(Scheduled.Nodes))
+        Assert.Contains("Daily Hello", Texts(Scheduled.Nodes))
         Assert.Empty(Scheduled.Nodes(0).Nodes)
         RunHandler(Sub() Scheduled.Expand())
-        Assert.Equal({"Input Parameters", "Script"}, Texts(Scheduled.Nodes(0).Nodes))
+        Assert.Equal({"Input Parameters", "Script"}, Texts(Scheduled.Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Daily Hello").Nodes))
         Assert.Equal({"SFTP Connections"}, Texts(Customer.Nodes(0).Nodes))
     End Sub
 
@@ -188,15 +189,199 @@ Public Class CloudWindowTests
         ' A role listed under a user is a reference: the menu removes it instead of deleting it.
         Dim UserNode As New TreeNode With {.Tag = SSObjectKey.GetObjectKey(DemoUserKey)}
         W.TreeViewCustomer.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Users").Nodes.Add(UserNode)
-        RunHandler(Sub() Call W.FinishAddedNodeRecursive(UserNode))
+        Assert.True(Run(Function() W.FinishAddedNodeRecursive(UserNode)))
         Dim Direct = UserNode.Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Direct Assigned Roles")
-        RunHandler(Sub() Call W.FinishAddedNodeRecursive(Direct))
+        Assert.True(Run(Function() W.FinishAddedNodeRecursive(Direct)))
         Dim Referenced = Direct.Nodes(0)
         Assert.Equal("Administrator", Referenced.Text)
         Assert.True(RunMenuFor(W, Referenced))
         Assert.Equal("Remove Reference", W.DeleteObjectToolStripMenuItem.Text)
         Assert.True(W.DeleteObjectToolStripMenuItem.Available)
         Assert.False(W.EditObjectStripMenuItem.Available)
+    End Sub
+
+    <Fact>
+    Public Sub C7_ReloadTakesTheCloudVersion_AndTheComparisonsListTheChangedFields()
+        Dim W = OpenWindow(DemoCustomerKey)
+        RunHandler(Sub() W.ToolStripMenuItem_AdminView.PerformClick())
+        Dim Teams = W.TreeViewCustomer.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Teams")
+        Dim Key = AddAndSave(W, Teams)
+        Dim Node As New TreeNode With {.Tag = Key}
+        Teams.Nodes.Add(Node)
+        ' Someone else saves a newer version; this window still holds the older one.
+        Dim Local = Run(Function() Key.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOnly))
+        Dim Other = Run(Function() Key.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Other.Name = "Renamed Elsewhere"
+        Key.OverrideLocalObject(Other)
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Key.Save(False)))
+        Key.OverrideLocalObject(Local)
+        Assert.Equal(SSObjectKey.SSObjectDirtyStatus.ChangedInCloud, Key.Dirty)
+
+        ' Show Differences between Local and Cloud: the same serializations and comparison.
+        Dim Cloud = DXJSON.SerializeToJSON(Run(Function() Key.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.CloudOnly)))
+        Dim Mine = DXJSON.SerializeToJSON(Run(Function() Key.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOnly)))
+        Dim Differences = DXJSON.CompareRecursive("New Local", Mine, "Cloud:", Cloud)
+        Assert.Contains(Differences, Function(x) x.Key = "/name (changed)" AndAlso x.Value = "New Local: ""New"" | Cloud:: ""Renamed Elsewhere""")
+
+        W.TreeViewCustomer.SelectedNode = Node
+        RunHandler(Sub() W.ReloadObjectFromTheCloudToolStripMenuItem.PerformClick())
+        Assert.Equal("Renamed Elsewhere", Node.Text)
+        Assert.Equal("Renamed Elsewhere", Run(Function() Key.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOrCloud)).Name)
+        Assert.Equal(SSObjectKey.SSObjectDirtyStatus.NoChange, Key.Dirty)
+
+        ' Compare to another object: the first click keeps this object and waits for the second.
+        RunHandler(Sub() W.CompareToAnotherObjectToolStripMenuItem.PerformClick())
+        Assert.Equal("Compare to this object", W.CompareToAnotherObjectToolStripMenuItem.Text)
+        Dim Daily = Run(Function() Run(Function() SSObjectKey.GetObjectKey(DailyHelloKey).MySSObjectAsync(SSObjectKey.EnumRetrievalMode.CloudOnly)).GetComparableObjectWithName())
+        Dim Mine2 = Run(Function() Run(Function() Key.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.CloudOnly)).GetComparableObjectWithName())
+        Assert.NotEmpty(DXJSON.CompareRecursive(Daily.ToString, DXJSON.MSerialize(Daily), Mine2.ToString, DXJSON.MSerialize(Mine2)))
+    End Sub
+
+    <Fact>
+    Public Sub C8_CloneOfAConnection_IsSavedWithItsParameters_AndCopyAsKeyGivesTheKeyText()
+        Dim Source = SSObjectKey.GetObjectKey(LocalSftpKey)
+        Dim Clone = Run(Function() Source.Clone(Source.Partition, "Clone Of Local SFTP"))
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Clone.Save(False)))
+        Clone.DiscardMySSObject(SSObjectKey.EnumCloudReplicationDiscardAction.DiscardLocal)
+        Dim Cloned = Run(Function() Clone.ToSSObjectAsync(Of CustomerConnection)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.Equal("Clone Of Local SFTP", Cloned.Name)
+        Assert.Equal("SFTP", Cloned.ConnectionTypeName)
+        Assert.Equal({"URL=127.0.0.1", "UserName=demo", "Port=22"}, Cloned.Parameters.Select(Function(x) $"{x.Name}={x.Value}").ToArray)
+        Assert.NotEqual(Source.UID, Clone.UID)
+
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim Node As New TreeNode With {.Tag = Source}
+        W.TreeViewCustomer.Nodes.Add(Node)
+        Assert.True(RunMenuFor(W, Node))
+        Assert.True(W.CloneThisObjectAndItsScriptToolStripMenuItem.Available)
+        Assert.Equal($"As Key ({LocalSftpKey})", W.AsKeyToolStripMenuItem.Text)
+    End Sub
+
+    <Fact>
+    Public Sub C9_AFileParameter_IsUploadedDownloadedAndDeleted()
+        Dim W = OpenWindow(DemoCustomerKey)
+        RunHandler(Sub() W.ToolStripMenuItem_AdminView.PerformClick())
+        Dim Scheduled = W.TreeViewCustomer.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Scheduled Process Types")
+        Dim Key = AddAndSave(W, Scheduled)
+        Dim Process = Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly))
+        Process.InputParamaters.Add(New ParameterKeyPair With {.Name = "Upload", .ParameterMetadata = New SDParameterMetadata With {.ParameterType = "File", .Visibility = True}})
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Key.Save(False)))
+        Dim ProcessNode As New TreeNode With {.Tag = Key}
+        Scheduled.Nodes.Add(ProcessNode)
+        Assert.True(Run(Function() W.FinishAddedNodeRecursive(ProcessNode)))
+        Dim Inputs = ProcessNode.Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Input Parameters")
+        Assert.True(Run(Function() W.FinishAddedNodeRecursive(Inputs)))
+        Dim ParameterNode = Inputs.Nodes(0)
+        Dim Parameter = CType(ParameterNode.Tag, ParameterKeyPair)
+        Assert.True(RunMenuFor(W, ParameterNode))
+        Assert.True(W.ToolStripMenuItemUploadFile.Available)
+        Assert.True(W.ToolStripMenuItemDownloadFile.Available)
+        Assert.True(W.ToolStripMenuItemDeleteFile.Available)
+        Assert.False(W.EditParameterValueToolStripMenuItem1.Available)
+
+        ' Upload File (after the file dialog): the attachment, then the parameter's owner is saved.
+        Dim Source = Path.Combine(NewTempFolder(), "rates.csv")
+        File.WriteAllText(Source, "from;to;rate" & vbCrLf & "EUR;USD;1.1")
+        Assert.True(Run(Function() Parameter.UploadAttachment(Parameter.ParentSSObjectKey, Source)))
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Parameter.Save(True)))
+        Assert.Equal("rates.csv#Upload", Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).InputParamaters.Single.Value)
+
+        ' Download File
+        Dim Target = Path.Combine(NewTempFolder(), "copy.csv")
+        Assert.Equal(Target, Run(Function() Parameter.DownloadAttachment(Parameter.ParentSSObjectKey, Target)))
+        Assert.Equal(File.ReadAllText(Source), File.ReadAllText(Target))
+
+        ' Delete File from Cloud
+        W.TreeViewCustomer.SelectedNode = ParameterNode
+        RunHandler(Sub() W.ToolStripMenuItemDeleteFile.PerformClick())
+        Assert.Null(Parameter.Value)
+        Assert.Null(Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).InputParamaters.Single.Value)
+        Assert.Null(Run(Function() Parameter.DownloadAttachment(Parameter.ParentSSObjectKey, Path.Combine(NewTempFolder(), "gone.csv"))))
+    End Sub
+
+    <Fact>
+    Public Sub C10_ExecuteInTheCloud_SubmitsAProcess_ThatTheProcessViewListsAndThatCanBeCanceled()
+        Dim Key = NewScheduledProcess("Run Hello")
+        ' Execute In the Cloud, without the parameter dialog.
+        Dim Parameters = Run(Function() ParameterKeyPair.GetMergedParameters(Key, False, Nothing))
+        Assert.Contains(Parameters, Function(x) x.Name = "Region" AndAlso x.Value = "EU")
+        Dim Created = Run(Function() SSAPI.CreateProcessForSSObjectAsync(Key, Parameters))
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Created.APIStatus)
+        Dim Process = Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.LocalOrCloud))
+        Process.InputParamaters = Parameters
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Created.ProcessObject.Save(True)))
+        Assert.True(Run(Function() SSAPI.ExecuteSSObjectAsync(Process.MyObjectKey, Nothing)))
+        Assert.Equal(SDCustomerProcess.EnumProcessStatus.Submitted, Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).StatusEnum)
+
+        Dim W = OpenWindow(DemoCustomerKey)
+        RunHandler(Sub() W.ToolStripMenuItem_ProcessView.PerformClick())
+        Dim Active = W.TreeViewCustomer.Nodes(0)
+        RunHandler(Sub() Active.Expand())
+        Dim ProcessNode = Active.Nodes.Cast(Of TreeNode).First(Function(x) Created.ProcessObject.Equals(x.Tag))
+        Assert.StartsWith("Run Hello (", ProcessNode.Text)
+        Assert.True(RunMenuFor(W, ProcessNode))
+        Assert.True(W.CancelACloudProcessToolStripMenuItem.Available)
+        ' Cancel Cloud Process, answered Yes.
+        Process = Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Process.StatusEnum = SDCustomerProcess.EnumProcessStatus.Canceling
+        Created.ProcessObject.OverrideLocalObject(Process)
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Created.ProcessObject.Save(True)))
+        Assert.Equal("Canceling", Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).Status)
+    End Sub
+
+    <Fact>
+    Public Sub C11_ScheduleActions_ReachTheSchedulerAndTheirRepliesRead()
+        Dim Key = NewScheduledProcess("Scheduled Hello")
+        Dim Process = Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly))
+        Process.ScheduleCron = "rate(1 day)"
+        Process.TimeZone = "Europe/Berlin"
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Key.Save(False)))
+        Assert.Equal(SSAPI.EnumAPIStatus.Error_Other, Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.GetSchedule)).APIStatus)
+        For Each Step1 In {(ScheduledProcess.EnumScheduleAction.CreateSchedule, "ENABLED"), (ScheduledProcess.EnumScheduleAction.DisableSchedule, "DISABLED"), (ScheduledProcess.EnumScheduleAction.EnableSchedule, "ENABLED")}
+            Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() SSAPI.SaveSchedule(Key, Step1.Item1)).APIStatus)
+            Dim Reply = Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.GetSchedule))
+            Assert.Equal(Step1.Item2, DXJSON.GetJSONParam(Reply.ResponseString, "State"))
+        Next
+        ' Check Schedule reads the reply this way.
+        Dim Schedule = Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.GetSchedule)).ResponseString
+        Dim Zone = TimeZoneConverter.TZConvert.GetTimeZoneInfo(DXJSON.GetJSONParam(Schedule, "ScheduleExpressionTimezone"))
+        Dim StartDate = DateTimeOffset.Parse(DXJSON.GetJSONParam(Schedule, "StartDate")).DateTime
+        Dim NextRun = ScheduledProcess.GetNextScheduledDateAndTime(DXJSON.GetJSONParam(Schedule, "ScheduleExpression"), StartDate)
+        Assert.InRange(NextRun, Date.UtcNow, Date.UtcNow.AddDays(1))
+        Assert.Equal(Zone.GetUtcOffset(NextRun), TimeZoneInfo.ConvertTimeFromUtc(NextRun, Zone) - NextRun)
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.DeleteSchedule)).APIStatus)
+        Assert.Equal(SSAPI.EnumAPIStatus.Error_Other, Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.GetSchedule)).APIStatus)
+    End Sub
+
+    <Fact>
+    Public Sub C12_ScriptAssignment_FreezesTheLatestVersion_FollowsTheLatestAgain_AndDisplaysTheVersions()
+        Dim Key = NewScheduledProcess("Assigned Hello")
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() Customer.Expand())
+        Dim Node = Customer.Nodes(2).Nodes.Cast(Of TreeNode).First(Function(x) Key.Equals(x.Tag))
+        W.TreeViewCustomer.SelectedNode = Node
+        Assert.True(RunMenuFor(W, Node))
+        Assert.True(W.AssignToolStripMenuItem.Available)
+        Assert.True(W.AutomaticAssignmentToolStripMenuItem.Checked)
+
+        Assert.True(RunAssign(W, "DefaultNow"))
+        Assert.Equal(HelloVersionKey, Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).ProcessTypeSSObjectKey.ToKeyString)
+        Assert.Equal(SDProcessTypeVersion.EnumScriptAssignmentType.Latest, Run(Function() SDProcessTypeVersion.GetVersionType(SSObjectKey.GetObjectKey(HelloVersionKey))))
+        Assert.True(RunMenuFor(W, Node))
+        Assert.True(W.CurrentLatestAssignmentToolStripMenuItem.Checked)
+
+        Assert.True(RunAssign(W, "DefaultDynamic"))
+        Assert.Equal(HelloScriptKey, Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).ProcessTypeSSObjectKey.ToKeyString)
+
+        ' Display Versions
+        RunHandler(Sub() W.DisplayVersionsToolStripMenuItem.PerformClick())
+        Assert.IsType(Of SDView_Script_by_ID)(W.CurrentView)
+        Assert.Equal({"Hello Script (M)"}, Texts(W.TreeViewCustomer.Nodes))
+        Dim Versions = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() W.TreeViewCustomer.Nodes(0).Expand())
+        Assert.Equal(1, Versions.Nodes.Count)
+        Assert.StartsWith("* Version 1 (", Versions.Nodes(0).Text)
     End Sub
 
 #End Region
@@ -235,6 +420,27 @@ Public Class CloudWindowTests
         Return Run(Function() CType(W.GetType.GetMethod("ChangeMenuItemAsync", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(W, {Node}), Task(Of Boolean)))
     End Function
 
+    ''' <summary>
+    ''' A new scheduled process of the demo customer that runs the demo script, added and saved as
+    ''' the Admin view adds one.
+    ''' </summary>
+    Private Shared Function NewScheduledProcess(Name As String) As SSObjectKey
+        Dim View As New SDView_Admin
+        Dim Collection As New TreeNode With {.Tag = New ViewCollection With {.ParentSSObjectKey = SSObjectKey.GetObjectKey(DemoCustomerKey), .CollectionType = EnumCollectType.SDObjectsByPartition, .NewObjectType = "ScheduledProcess", .ChildrenMaintenance = EnumChildrenMaintenance.CanAddAndRemove}}
+        Dim Key = CType(Run(Function() View.AddNewChildToParentAsync(Collection)), SSObjectKey)
+        Dim Process = Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly))
+        Process.Name = Name
+        Process.ProcessTypeSSObjectKey = SSObjectKey.GetObjectKey(HelloScriptKey)
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Key.Save(False)))
+        Return Key
+    End Function
+
+    Private Shared Function RunAssign(W As VMainCloudWorker, AssignType As String) As Boolean
+        Dim Method = W.GetType.GetMethod("AssignLogicAsync", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim Value = [Enum].Parse(Method.GetParameters()(0).ParameterType, AssignType)
+        Return Run(Function() CType(Method.Invoke(W, {Value}), Task(Of Boolean)))
+    End Function
+
     Private Shared Function Texts(Nodes As TreeNodeCollection) As String()
         Return Nodes.Cast(Of TreeNode).Select(Function(x) x.Text).ToArray
     End Function
@@ -263,12 +469,23 @@ Public Class CloudWindowTests
     End Sub
 
     ''' <summary>
-    ''' Counts the Async Sub methods started under it; continuations go to the thread pool.
+    ''' Counts the Async Sub methods started under it, also those started by its continuations,
+    ''' which run on the thread pool under it.
     ''' </summary>
     Private Class AsyncSubTracker
         Inherits SynchronizationContext
         Private Running As Integer
         Public ReadOnly Idle As New ManualResetEventSlim(True)
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            ThreadPool.QueueUserWorkItem(Sub(s)
+                                             SetSynchronizationContext(Me)
+                                             Try
+                                                 d(s)
+                                             Finally
+                                                 SetSynchronizationContext(Nothing)
+                                             End Try
+                                         End Sub, state)
+        End Sub
         Public Overrides Sub OperationStarted()
             If Interlocked.Increment(Running) = 1 Then Idle.Reset()
         End Sub
