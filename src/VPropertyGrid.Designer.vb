@@ -32,7 +32,8 @@ Partial Class VPropertyGrid
         ' 
         ' PropertyGridDX
         ' 
-        PropertyGridDX.CommandsBorderColor = SystemColors.Control
+        ' PropertyGrid.CommandsBorderColor is set at run time where it exists: Mono's Windows Forms has no such property.
+        GetType(PropertyGrid).GetProperty("CommandsBorderColor")?.SetValue(PropertyGridDX, SystemColors.Control)
         PropertyGridDX.Dock = DockStyle.Fill
         PropertyGridDX.LineColor = SystemColors.Window
         PropertyGridDX.Location = New Point(0, 0)

@@ -100,7 +100,7 @@ Public Class V_File_Utility
         End If
 
         Dim values As String = Environment.GetEnvironmentVariable("PATH")
-        For Each dirPath As String In values.Split(";".ToCharArray())
+        For Each dirPath As String In values.Split(Path.PathSeparator)
             Dim fullPath As String = Path.Combine(dirPath, fileName)
             If File.Exists(fullPath) Then
                 Return fullPath

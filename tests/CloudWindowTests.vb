@@ -384,6 +384,30 @@ Public Class CloudWindowTests
         Assert.StartsWith("* Version 1 (", Versions.Nodes(0).Text)
     End Sub
 
+    <Fact>
+    Public Sub C14_TheLogShowsThisSessionsMessages_AndItsFolderIsUnderTheMainDirectory()
+        DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, "Cloud window log check", C_Message.InteractionLevel.TechnicalSilent)
+        Using Messages = CScriptWorker.Log.ReadLogs()
+            Assert.Contains(Messages.Rows.Cast(Of DataRow), Function(x) x("Message Short Text").ToString = "Cloud window log check")
+        End Using
+        Assert.True(Directory.Exists(DX.TorvaVioMainDirectory))
+        Assert.StartsWith(DX.TorvaVioMainDirectory, CScriptWorker.Log.MyLogDirectory)
+    End Sub
+
+    <Fact>
+    Public Sub C16_TheSettingsGrid_ListsTheWorkersSettingsByCategory()
+        Using Grid As New VPropertyGrid
+            Grid.PropertyGridDX.SelectedObject = DX.ScriptWorker
+            Dim Root = Grid.PropertyGridDX.SelectedGridItem
+            Do While Root.Parent IsNot Nothing
+                Root = Root.Parent
+            Loop
+            Dim Categories = Root.GridItems.Cast(Of GridItem).ToDictionary(Function(x) x.Label)
+            Assert.Contains("SQL Timeout in Seconds", Categories("Performance").GridItems.Cast(Of GridItem).Select(Function(x) x.Label))
+            Assert.Contains("API Gateway Address", Categories("Cloud Settings").GridItems.Cast(Of GridItem).Select(Function(x) x.Label))
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Helpers"
@@ -391,7 +415,7 @@ Public Class CloudWindowTests
     ''' A new window, loaded as when it opens (filters, sign-in follow-up, default view), with the
     ''' customer chosen in the customer box when one is given.
     ''' </summary>
-    Private Shared Function OpenWindow(CustomerKey As String) As VMainCloudWorker
+    Friend Shared Function OpenWindow(CustomerKey As String) As VMainCloudWorker
         Dim W As New VMainCloudWorker
         ' A window that is not shown gives its tool strip's combo box no binding context of its own.
         W.CustomerComboBox.ComboBox.BindingContext = W.BindingContext
@@ -445,14 +469,14 @@ Public Class CloudWindowTests
         Return Nodes.Cast(Of TreeNode).Select(Function(x) x.Text).ToArray
     End Function
 
-    Private Shared Function Run(Of T)(Work As Func(Of Task(Of T))) As T
+    Friend Shared Function Run(Of T)(Work As Func(Of Task(Of T))) As T
         Return Task.Run(Work).GetAwaiter.GetResult()
     End Function
 
     ''' <summary>
     ''' Runs a handler and waits until the Async Sub handlers it started have finished.
     ''' </summary>
-    Private Shared Sub RunHandler(Handler As Action)
+    Friend Shared Sub RunHandler(Handler As Action)
         Dim Tracker As New AsyncSubTracker
         Dim Previous = SynchronizationContext.Current
         SynchronizationContext.SetSynchronizationContext(Tracker)
@@ -495,5 +519,127 @@ Public Class CloudWindowTests
     End Class
 
 #End Region
+
+End Class
+
+''' <summary>
+''' Cloud window jobs that sign out or change the program's start parameters: they run alone,
+''' after the other tests, and leave the session signed in again.
+''' </summary>
+<Collection(CloudWindowAloneTests.Name)>
+Public Class CloudWindowAloneTests
+
+    Public Const Name As String = "Cloud window, alone"
+
+    <CollectionDefinition(Name, DisableParallelization:=True)>
+    Public Class Definition
+    End Class
+
+    Public Sub New()
+        Assert.True(SignInToCloud())
+        DX.InitialGlobalExecutionParameters.Background = True
+    End Sub
+
+    <Fact>
+    Public Sub C1_AWrongPasswordIsRefused_TheWindowStaysOffline_AndSignInFromTheButtonFillsIt()
+        Dim W = CloudWindowTests.OpenWindow(Nothing)
+        Try
+            Environment.SetEnvironmentVariable("EC2LICENCE", BL_DXSecurityAES.EncryptPassword("not the password", "DX"))
+            Assert.False(CloudWindowTests.Run(Function() SSAPI.LogIn()))
+            Assert.Equal("Not logged on", SSAPI.AuthenticationStatus())
+            Assert.True(CloudWindowTests.Run(Function() W.SignInFollowUp()))
+            Assert.False(W.TreeViewCustomer.Enabled)
+            Assert.Equal(0, W.TreeViewCustomer.Nodes.Count)
+            Assert.Same(SDViewCommon.CustomerNoneAvailable, SDViewCommon.CurrentCustomer)
+        Finally
+            Environment.SetEnvironmentVariable("EC2LICENCE", BL_DXSecurityAES.EncryptPassword(CloudPassword, "DX"))
+        End Try
+        ' Sign In (the button when signed out)
+        CloudWindowTests.RunHandler(Sub() W.SSAuthenticate.PerformClick())
+        Assert.StartsWith("EC2 Signed in as ", SSAPI.AuthenticationStatus())
+        Assert.True(W.TreeViewCustomer.Enabled)
+        Assert.Equal("Customer", W.TreeViewCustomer.Nodes(0).Text)
+        ' Sign Out (the button when signed in, after the confirmation)
+        SSAPI.LogOff()
+        Assert.True(CloudWindowTests.Run(Function() W.SignInFollowUp()))
+        Assert.False(W.TreeViewCustomer.Enabled)
+        Assert.Empty(SSObjectKey.SSObjectKeyDirectory)
+        CloudWindowTests.RunHandler(Sub() W.SSAuthenticate.PerformClick())
+        Assert.True(W.TreeViewCustomer.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub C13_MaintainScript_SavesAProcessForTheScript_WhoseLaunchUrlStartsTheScriptWindow()
+        Dim Customer = SSObjectKey.GetObjectKey(CloudWindowTests.DemoCustomerKey)
+        Dim Scheduled = SSObjectKey.GetObjectKey(CloudWindowTests.DailyHelloKey)
+        ' Maintain Script: a process of the customer for the scheduled process, saved before the launch.
+        Dim ProcessKey = CloudWindowTests.Run(Function() SDCustomerProcess.CreateProcess(Scheduled, Customer))
+        Dim Process = CloudWindowTests.Run(Function() ProcessKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly))
+        Assert.Equal(CloudWindowTests.HelloVersionKey, Process.ProcessTypeVersionSSObjectKey.ToKeyString)
+        Assert.Equal(SDProcessTypeVersion.EnumScriptAssignmentType.Latest, CloudWindowTests.Run(Function() SDProcessTypeVersion.GetVersionType(Process.ProcessTypeVersionSSObjectKey)))
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, CloudWindowTests.Run(Function() ProcessKey.Save(True)))
+        ' The launch URL, as LaunchWorker builds it, read by the program's start.
+        Dim Started = StartFrom(V_File_Utility.GetParameters(ProcessKey, Customer, Nothing, "Local", False))
+        Assert.Equal(ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut, Started.ExecutionMode)
+        Assert.Equal(ProcessKey.ToKeyString, Started.ExecutingSSObjectKeyString)
+        Assert.Equal(CloudWindowTests.DemoCustomerKey, Started.CustomerSSObjectKeyString)
+        Assert.False(Started.Background)
+        ' New Script: no process, an empty local script.
+        Started = StartFrom(V_File_Utility.GetParameters(Nothing, Customer, "", "Local", False))
+        Assert.Equal(ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut, Started.ExecutionMode)
+        Assert.Equal("", Started.LocalScript)
+    End Sub
+
+    <Fact>
+    Public Sub C15_TheInstanceIsCheckedCreatedCleanedAndRemoved_ThroughTheLocalDBTool_AndAFailedConnectionIsReported()
+        ' The LocalDB tool's stand-in on PATH, with its own list of instances.
+        Dim Tool = Path.Combine(RepoRoot, "stubs", "SqlLocalDB", "bin", "Debug", "net48")
+        Dim Instances = Path.Combine(NewTempFolder(), "instances.txt")
+        Environment.SetEnvironmentVariable("PATH", Tool & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("DX_SQLLOCALDB_INSTANCES", Instances)
+        ' The settings are set without saving them (the settings' own setters save at once).
+        Dim Settings = Global.BririNia.My.MySettings.Default
+        Dim Saved = (Settings.SQLInstanceName, Settings.InternalDBConn)
+        Dim Name = $"DX_{Guid.NewGuid.ToString("N").Substring(0, 8)}"
+        Settings.SQLInstanceName = Name
+        Settings.InternalDBConn = "(localdb)\<DX_LOCAL>;Integrated Security=True;MultipleActiveResultSets=True;"
+        Try
+            Assert.Equal(BLC_SQLLocalDB.SQLServerInstanceState.SqlLocalDb_InstanceMissingOrUnavailable, CloudWindowTests.Run(Function() BLC_SQLLocalDB.CheckMyInternalSQLServer()))
+            ' Create New
+            Assert.True(CloudWindowTests.Run(Function() BLC_SQLLocalDB.CreateLocalDbInstance()))
+            Assert.Contains(Name, File.ReadAllLines(Instances))
+            ' Check: the instance is listed, but no SQL Server answers here.
+            Assert.Equal(BLC_SQLLocalDB.SQLServerInstanceState.SqlLocalDb_UnableToConnectToInstance, CloudWindowTests.Run(Function() BLC_SQLLocalDB.CheckMyInternalSQLServer()))
+            Assert.Contains(DX.ScriptWorker.DXStatus.MyMessages, Function(x) x.MessageText = $"Unable to connect to LocalDB Instance {Name} ")
+            ' Clean
+            Assert.False(CloudWindowTests.Run(Function() BLC_SQLLocalDB.RemoveDXSQlServerDatabases()))
+            Assert.Contains(DX.ScriptWorker.DXStatus.MyMessages, Function(x) x.MessageText = $"Unable to remove Internal Databases from Instance {Name}")
+            ' Remove
+            Assert.True(CloudWindowTests.Run(Function() BLC_SQLLocalDB.RemoveDXSQlServerInstance()))
+            Dim Until = Date.UtcNow.AddSeconds(20)
+            Do While File.ReadAllLines(Instances).Contains(Name) AndAlso Date.UtcNow < Until
+                Threading.Thread.Sleep(200)
+            Loop
+            Assert.DoesNotContain(Name, File.ReadAllLines(Instances))
+        Finally
+            Settings.SQLInstanceName = Saved.SQLInstanceName
+            Settings.InternalDBConn = Saved.InternalDBConn
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The start parameters the program takes from a protocol URL with these parameters.
+    ''' </summary>
+    Private Shared Function StartFrom(Parameters As Dictionary(Of String, String)) As ExecutionParameters
+        Dim Url = $"SMARTDATA://open?{String.Join("&", Parameters.Select(Function(kv) $"{Uri.EscapeDataString(kv.Key)}={Uri.EscapeDataString(kv.Value)}"))}"
+        Dim Saved = DX.InitialGlobalExecutionParameters
+        DX.InitialGlobalExecutionParameters = New ExecutionParameters
+        Try
+            GetType(VMainCloudWorker).Assembly.GetType("BririNia.My.MyApplication").GetMethod("HandleProtocolActivation", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, {New Uri(Url)})
+            Return DX.InitialGlobalExecutionParameters
+        Finally
+            DX.InitialGlobalExecutionParameters = Saved
+        End Try
+    End Function
 
 End Class
