@@ -32,7 +32,7 @@ Partial Public Class VMainCloudWorker
                         workerCustomerProcess.InputParamaters = y
                         ' Only File-type parameters are uploaded; each one's Value is passed as
                         ' the attachment source.
-                        For Each vh In y.Where(Function(p) p.ParameterMetadata.ParameterType = BL_USERConstants.EnumInputType.File.ToString)
+                        For Each vh In y.Where(Function(p) p.ParameterMetadata?.ParameterType = BL_USERConstants.EnumInputType.File.ToString)
                             Dim vx As Boolean = Await vh.UploadAttachment(z.ProcessObject, vh.Value)
                         Next
                         ' Save comes before execution, so a failed save means the script is never
