@@ -317,9 +317,12 @@ Partial Public Class VMainCloudWorker
                 Me.ExecuteToolstripMenuitem.Visible = True
                 Me.FileAsShortCutToolStripMenuItem.Visible = True
             Else
-                Me.ExecuteToolstripMenuitem.Visible = False
+                ' A process is not executed here, but its Cancel Cloud Process item sits in this menu.
+                Me.ExecuteToolstripMenuitem.Visible = CanCancel
                 Me.FileAsShortCutToolStripMenuItem.Visible = False
             End If
+            Me.ExecuteOnline.Visible = Execution
+            Me.AssignScheduleToolStripMenuItem.Visible = Execution
             If CloneThisObjectAndScript Then
                 Me.CloneThisObjectAndItsScriptToolStripMenuItem.Visible = True
             Else

@@ -320,7 +320,9 @@ Public Class CloudWindowTests
         Dim ProcessNode = Active.Nodes.Cast(Of TreeNode).First(Function(x) Created.ProcessObject.Equals(x.Tag))
         Assert.StartsWith("Run Hello (", ProcessNode.Text)
         Assert.True(RunMenuFor(W, ProcessNode))
+        Assert.True(W.ExecuteToolstripMenuitem.Available)
         Assert.True(W.CancelACloudProcessToolStripMenuItem.Available)
+        Assert.False(W.ExecuteOnline.Available)
         ' Cancel Cloud Process, answered Yes.
         Process = Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly))
         Process.StatusEnum = SDCustomerProcess.EnumProcessStatus.Canceling
@@ -362,6 +364,9 @@ Public Class CloudWindowTests
         Dim Node = Customer.Nodes(2).Nodes.Cast(Of TreeNode).First(Function(x) Key.Equals(x.Tag))
         W.TreeViewCustomer.SelectedNode = Node
         Assert.True(RunMenuFor(W, Node))
+        Assert.True(W.ExecuteOnline.Available)
+        Assert.True(W.AssignScheduleToolStripMenuItem.Available)
+        Assert.False(W.CancelACloudProcessToolStripMenuItem.Available)
         Assert.True(W.AssignToolStripMenuItem.Available)
         Assert.True(W.AutomaticAssignmentToolStripMenuItem.Checked)
 
