@@ -12,9 +12,10 @@ Partial Public Class VMainCloudWorker
         If TypeOf oSelectedNode.Tag Is SSObjectKey Then
             Dim oSSObjectKey As SSObjectKey = oSelectedNode.Tag
             If oSSObjectKey.ObjectType = "Process" Then
-                ' Reads the process from the cloud only, so the status and counts shown in the
-                ' dialog are current rather than cached.
-                Dim oProcess As SDCustomerProcess = Await oSSObjectKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)
+                ' Reads the process from the cloud, so the status and counts shown in the dialog
+                ' are current rather than cached; it replaces the local copy, which the save below
+                ' sends.
+                Dim oProcess As SDCustomerProcess = Await oSSObjectKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.OverwriteLocalWithCloud)
                 Dim oNewStatus As SDCustomerProcess.EnumProcessStatus
                 Select Case oProcess.StatusEnum
                     Case SDCustomerProcess.EnumProcessStatus.New_, SDCustomerProcess.EnumProcessStatus.Submitted, SDCustomerProcess.EnumProcessStatus.Processing

@@ -323,10 +323,11 @@ Public Class CloudWindowTests
         Assert.True(W.ExecuteToolstripMenuitem.Available)
         Assert.True(W.CancelACloudProcessToolStripMenuItem.Available)
         Assert.False(W.ExecuteOnline.Available)
-        ' Cancel Cloud Process, answered Yes.
-        Process = Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        ' Cancel Cloud Process, answered Yes: the current cloud copy (the key already holds the one
+        ' the menu loaded) gets the new status and is saved.
+        Process = Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.OverwriteLocalWithCloud))
+        Assert.Equal(SDCustomerProcess.EnumProcessStatus.Submitted, Process.StatusEnum)
         Process.StatusEnum = SDCustomerProcess.EnumProcessStatus.Canceling
-        Created.ProcessObject.OverrideLocalObject(Process)
         Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Created.ProcessObject.Save(True)))
         Assert.Equal("Canceling", Run(Function() Created.ProcessObject.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).Status)
     End Sub
