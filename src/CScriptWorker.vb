@@ -645,7 +645,7 @@ Returns:
                 DXStatus.Add(C_Message.Level.xInformation, "Starting AutoStart Script in Background Mode", C_Message.InteractionLevel.TechnicalSilent)
                 ' Background runs use no cancellation timeout and close the project afterwards.
                 Using myCT = GetCT(CancellationTimeOut.None)
-                    Await AutoProject.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, myCT.Token)
+                    AutoStartSuccessFull = Await AutoProject.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, myCT.Token)
                 End Using
                 Await AutoProject.CloseAsync
                 Return AutoStartSuccessFull
