@@ -4,8 +4,10 @@ Imports System.ComponentModel
 Partial Public Class BLS_NewSend_Automation
     Inherits _BLS_NewSend_BaseClass
     ''' <summary>
-    ''' Explicit values; Send is the default for SendOrReceive.
+    ''' Explicit values; Send is the default for SendOrReceive. Its XML name differs from the SFTP
+    ''' step's enum of the same name, so a script holding both serializes.
     ''' </summary>
+    <Xml.Serialization.XmlType("AutomationEnumSendReceive")>
     Public Enum EnumSendReceive
         Send = 0
         Receive = 1
