@@ -4,15 +4,21 @@ Imports System.Xml
 Imports System.Xml.Serialization
 
 ''' <summary>
-''' XmlSerializer helpers. Derived types come from the classes' XmlInclude attributes; ExtraTypes
-''' adds more when given.
+''' XmlSerializer helpers. Every concrete subclass of _BL_GENERICITem_BaseClass (tables, connections,
+''' steps, send objects) is a known type, as DXJSON makes them for JSON, e.g. BLT_Text in a
+''' List(Of _BL_GENERICITem_BaseClass); ExtraTypes adds more when given.
 ''' </summary>
 Public Module DXXML
 
+    Private ReadOnly ItemTypes As Type() = GetType(_BL_GENERICITem_BaseClass).Assembly.GetTypes().Where(Function(x) x.IsSubclassOf(GetType(_BL_GENERICITem_BaseClass)) AndAlso Not x.IsAbstract).ToArray
+
+    Private ReadOnly Serializers As New Concurrent.ConcurrentDictionary(Of Type, XmlSerializer)
+
     Private Function GetSerializer(ObjectType As Type, ExtraTypes As Type()) As XmlSerializer
-        ' Only the one-argument constructor is cached by the framework, so it is used when there
-        ' are no extra types.
-        Return If(ExtraTypes Is Nothing, New XmlSerializer(ObjectType), New XmlSerializer(ObjectType, ExtraTypes))
+        ' A serializer built with extra types is not cached by the framework and each one loads a
+        ' new assembly, so one is kept per type.
+        If ExtraTypes IsNot Nothing Then Return New XmlSerializer(ObjectType, ItemTypes.Union(ExtraTypes).Where(Function(x) x IsNot ObjectType).ToArray)
+        Return Serializers.GetOrAdd(ObjectType, Function(x) New XmlSerializer(x, ItemTypes.Where(Function(y) y IsNot x).ToArray))
     End Function
 
     ''' <summary>
