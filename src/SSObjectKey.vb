@@ -535,9 +535,9 @@ Partial Public Class SSObjectKey
         Dim ro = Await MySSObjectAsync(RetrievalMode)
         Dim rt = GetType(T)
         Dim temp As New Object
-        ' A request for SSObject itself returns the loaded object unchanged, which is Nothing when
-        ' nothing was found.
-        If rt Is GetType(_SSObject) Then
+        ' A request for SSObject itself, or a key whose object was not found, returns the loaded
+        ' object unchanged (Nothing when nothing was found).
+        If rt Is GetType(_SSObject) OrElse ro Is Nothing Then
             Return DirectCast(CObj(ro), T)
         End If
 

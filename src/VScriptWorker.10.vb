@@ -62,6 +62,51 @@ Partial Public Class VScriptWorker
     ''' Enables or disables all working controls together to match the current cloud session, and
     ''' returns that session state.
     ''' </summary>
+    Private Async Sub FromLocalScriptToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FromLocalScriptToolStripMenuItem.Click
+        If MyScript Is Nothing Then Exit Sub
+        Dim LocalScriptPath = V_File_Utility.OpenFileName("Restore DX File", "DX Files|*.DXT;*.DXP;*.DXS;*.DXB;*.DXBT;*.DXB~;", CScriptWorker.ScriptWorkerCurrentDirectory & "\")
+        If DXC.NZ(LocalScriptPath, "") = "" Then Exit Sub
+        Await RestoreScript(Await ScriptWorker.LoadDXScriptFromFileAsync(LocalScriptPath))
+    End Sub
+
+    Private Async Sub FromCloudBackupToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FromCloudBackupToolStripMenuItem.Click
+        If MyScript Is Nothing OrElse MyScript.MyPTVSSKey Is Nothing Then Exit Sub
+        Try
+            ' The cloud backup is the AutoSave version that the 20-second timer saves.
+            Dim CloudBackup = Await MyScript.MyPTVSSKey.AsAutoSaveObjectKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CloudOnly)
+            If CloudBackup Is Nothing OrElse CloudBackup.APIStatus <> SSAPI.EnumAPIStatus.OK Then
+                DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, "No Cloud Backup was found for this Script Version", C_Message.InteractionLevel.TechnicalForceInteraction)
+                Exit Sub
+            End If
+            Await RestoreScript(Await CloudBackup.LoadScript)
+        Catch ex As Exception
+            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, "Unable to restore script", ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The restored script replaces the one in the window and runs on in the same process, whose
+    ''' status is closed and opened again as for a new process.
+    ''' </summary>
+    Friend Async Function RestoreScript(RestoredScript As BL_Project) As Task(Of Boolean)
+        If RestoredScript Is Nothing Then Return False
+        Dim MyProcessKey = MyScript.DXstatus.MyDXScriptStatus.MyProcessKey
+        Await MyScript.DXstatus.MyDXScriptStatus.CloseAsync
+        MyScript = RestoredScript
+        Await MyScript.DXstatus.MyDXScriptStatus.NewDXScriptStatusAsync(MyProcessKey)
+        MyScript.LastLoadedAt = Now.ToUniversalTime
+        DisplayProjectTree()
+        MyScript.DXstatus.UpdateControl(CentralStatus)
+        Await SetSelectedNode(Nothing)
+        ShowTitleInformation()
+        Return True
+    End Function
+
+    Private Sub InformationToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles InformationToolStripMenuItem1.Click
+        If MyScript Is Nothing Then Exit Sub
+        VPropertyGrid.EditMe(MyScript)
+    End Sub
+
     Private Async Function CheckUserSession() As Task(Of Boolean)
         If Await SSAPI.IsAuthenticated = False Then
             SplitContainer1.Enabled = False

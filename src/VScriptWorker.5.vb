@@ -26,7 +26,7 @@ Partial Public Class VScriptWorker
 
 #End Region
 
-    Private Async Sub ExecuteThisStep_Click(sender As Object, e As EventArgs) Handles MENU_Run.Click
+    Private Async Sub ExecuteThisStep_Click(sender As Object, e As EventArgs) Handles MENU_Run.Click, AllRecordsToolStripMenuItem.Click
         Await RUNStep(Me.SelectedItem)
     End Sub
 

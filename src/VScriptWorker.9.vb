@@ -51,6 +51,31 @@ Partial Public Class VScriptWorker
         End Try
 
     End Sub
+
+    Private Async Sub CompareToLocalScriptToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CompareToLocalScriptToolStripMenuItem.Click
+        If MyScript Is Nothing Then Exit Sub
+        Dim LocalScriptPath = V_File_Utility.OpenFileName("Compare with DX File", "DX Files|*.DXT;*.DXP;*.DXS;*.DXB;*.DXBT;*.DXB~;", CScriptWorker.ScriptWorkerCurrentDirectory & "\")
+        If DXC.NZ(LocalScriptPath, "") = "" Then Exit Sub
+        Await CompareToLocalScript(LocalScriptPath)
+    End Sub
+
+    ''' <summary>
+    ''' Compares this script with a script file on this device as the cloud comparisons do: both as
+    ''' JSON, differences under the script's own version key left out.
+    ''' </summary>
+    Friend Async Function CompareToLocalScript(LocalScriptPath As String) As Task
+        Try
+            Dim LocalScript = Await ScriptWorker.LoadDXScriptFromFileAsync(LocalScriptPath)
+            If LocalScript Is Nothing Then Exit Function
+            Dim changes = DXJSON.CompareRecursive("This Version", DXJSON.MSerialize(MyScript), "Script on this Device", DXJSON.MSerialize(LocalScript))
+            changes.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey/ssObjectKey ("))
+            Dim output = String.Join(vbCrLf, changes.Select(Function(x) $"{x.Key}:  {x.Value}"))
+            If String.IsNullOrEmpty(output) Then output = $"Versions are identical"
+            NiceTextEditorForm.ShowMe(output, $"Compare This Script Version to the Script on this Device ({LocalScriptPath})", True, New DXLanguageRawText(), Nothing)
+        Catch ex As Exception
+            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, $"Unable to compare scripts: {ex.ToString}", ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
+        End Try
+    End Function
 #End Region
 
     Private Async Sub QuickSaveToCloud_Click(sender As Object, e As EventArgs) Handles ToolStripButtonSaveToCloudQuick.Click

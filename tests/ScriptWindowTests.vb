@@ -1,0 +1,234 @@
+Imports System.Threading
+Imports System.Windows.Forms
+
+<CollectionDefinition("Script window", DisableParallelization:=True)>
+Public Class ScriptWindowCollection
+End Class
+
+''' <summary>
+''' The script window's jobs (VScriptWorker), each through the window's own menu items and the classes
+''' behind them: the window is opened on a script as a protocol URL opens it
+''' (CScriptWorker.GetScriptFromExecutionParametersAsync, signed in against the cloud stand-in), its menu
+''' items are clicked, and the dialogs they open are answered or closed. The window keeps its script in a
+''' Shared field, so these tests run alone.
+''' </summary>
+<Collection("Script window")>
+Public Class ScriptWindowTests
+    Implements IDisposable
+
+    Private Const OrgKey As String = "Org#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a01#Org#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a01"
+    Private Const PTMKey As String = "PTM#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a05#PTM#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a05"
+
+    Private Window As VScriptWorker
+    Private ReadOnly PreviousContext As SynchronizationContext = SynchronizationContext.Current
+
+    Public Sub New()
+        Assert.True(SignInToCloud())
+        ' A run without a user at the screen: the program's own messages that would ask (MessageBox)
+        ' are only logged. The dialogs the window opens itself are answered below.
+        DX.InitialGlobalExecutionParameters.Background = True
+        ' The window's Async handlers continue on this thread, as on the program's UI thread.
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        DialogWatcher.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DialogWatcher.Stop()
+        If Window IsNot Nothing Then
+            Window.TaskRefreshTimer.Enabled = False
+            Window.Hide()
+            Window.Dispose()
+        End If
+        VScriptWorker.MyScript = Nothing
+        SynchronizationContext.SetSynchronizationContext(PreviousContext)
+    End Sub
+
+#Region "Driving the window"
+
+    ''' <summary>
+    ''' Answers the dialogs the window opens while this thread pumps messages: each answer in turn is
+    ''' the text for an InputBox (its OK button is pressed; "" cancels it) or the caption of the button to
+    ''' press on a message box. Without an answer the dialog is closed. Every dialog's title and text is
+    ''' kept in Dialogs.
+    ''' </summary>
+    Private WithEvents DialogWatcher As New System.Windows.Forms.Timer With {.Interval = 50}
+    Private ReadOnly Answers As New Queue(Of String)
+    Private ReadOnly Dialogs As New List(Of String)
+    Private OnDialog As Action(Of Form)
+
+    Private Sub DialogWatcher_Tick(sender As Object, e As EventArgs) Handles DialogWatcher.Tick
+        For Each Dialog In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToList
+            DialogWatcher.Stop()
+            Try
+                Dim Text = If(TypeOf Dialog Is NiceTextEditorForm, DirectCast(Dialog, NiceTextEditorForm).textbox.Text, String.Join(" ", Dialog.Controls.OfType(Of Label).Select(Function(x) x.Text)))
+                Dialogs.Add($"{Dialog.Text}: {Text}")
+                If OnDialog IsNot Nothing Then
+                    OnDialog(Dialog)
+                ElseIf Answers.Count > 0 Then
+                    Dim Answer = Answers.Dequeue
+                    Dim Input = Dialog.Controls.OfType(Of TextBox).FirstOrDefault
+                    If Input IsNot Nothing Then Input.Text = Answer
+                    Dim Button = Dialog.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = If(Input IsNot Nothing, If(Answer = "", "Cancel", "OK"), Answer))
+                    If Button IsNot Nothing Then Button.PerformClick() Else Dialog.Close()
+                End If
+                If Dialog.Visible Then Dialog.Close()
+            Finally
+                DialogWatcher.Start()
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Pumps this thread's messages (the window's continuations, timers and dialogs) until Done.
+    ''' </summary>
+    Private Sub PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 60)
+        Dim Until = Date.UtcNow.AddSeconds(Seconds)
+        Do Until Done()
+            If Date.UtcNow > Until Then Throw New TimeoutException($"The window did not finish in time. Dialogs: {String.Join(" | ", Dialogs)} Messages: {Messages(DX.ScriptWorker)}")
+            Application.DoEvents()
+            Thread.Sleep(5)
+        Loop
+    End Sub
+
+    Private Function Pump(Of T)(Work As Task(Of T)) As T
+        PumpUntil(Function() Work.IsCompleted)
+        Return Work.GetAwaiter.GetResult()
+    End Function
+
+    Private Sub Pump(Work As Task)
+        PumpUntil(Function() Work.IsCompleted)
+        Work.GetAwaiter.GetResult()
+    End Sub
+
+    ''' <summary>
+    ''' Clicks a menu item of the window and pumps until Done, answering its dialogs in turn.
+    ''' </summary>
+    Private Sub Click(Item As ToolStripItem, Done As Func(Of Boolean), ParamArray DialogAnswers() As String)
+        For Each Answer In DialogAnswers
+            Answers.Enqueue(Answer)
+        Next
+        Item.PerformClick()
+        PumpUntil(Function() Done() AndAlso Answers.Count = 0)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the script window as DX.TorvaVioEntry does for a protocol URL: the script comes from the
+    ''' execution parameters, then the window is shown and loads it.
+    ''' </summary>
+    Private Function OpenWindow(EP As ExecutionParameters) As VScriptWorker
+        VScriptWorker.MyScript = Pump(DX.ScriptWorker.GetScriptFromExecutionParametersAsync(EP))
+        Assert.True(VScriptWorker.MyScript IsNot Nothing, Messages(DX.ScriptWorker))
+        Window = New VScriptWorker
+        Window.Show()
+        PumpUntil(Function() Window.DXProjectTreeView.Nodes.Count > 0 AndAlso Window.ConfigForm IsNot Nothing)
+        Return Window
+    End Function
+
+    Private Function OpenLocalScript(ScriptPath As String) As VScriptWorker
+        Return OpenWindow(New ExecutionParameters With {.LocalScript = ScriptPath, .CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut})
+    End Function
+
+    Private Function OpenNewScript() As VScriptWorker
+        Return OpenWindow(New ExecutionParameters With {.CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut})
+    End Function
+
+    Private Function OpenCloudScript() As VScriptWorker
+        Return OpenWindow(New ExecutionParameters With {.ExecutingSSObjectKeyString = PTMKey, .CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut})
+    End Function
+
+    Private Function Node(Name As String) As TreeNode
+        Return AllNodes(Window.DXProjectTreeView.Nodes).Single(Function(x) DirectCast(x.Tag, _BL_GENERICITem_BaseClass).ObjectName = Name)
+    End Function
+
+    Private Shared Function AllNodes(Nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        Return Nodes.Cast(Of TreeNode).SelectMany(Function(x) {x}.Concat(AllNodes(x.Nodes)))
+    End Function
+
+    ''' <summary>
+    ''' Selects a node of the step tree as a mouse click on it does.
+    ''' </summary>
+    Private Sub SelectNode(TreeNode As TreeNode)
+        Pump(Window.SetSelectedNode(TreeNode))
+        Window.DisplayHideMenuOptions()
+    End Sub
+
+    ''' <summary>
+    ''' Adds a step through the Add New menu under the selected node, naming it in the rename prompt
+    ''' that follows.
+    ''' </summary>
+    Private Function AddStep(Item As ToolStripItem, Under As TreeNode, Name As String) As _BL_GENERICITem_BaseClass
+        SelectNode(Under)
+        Dim Before = VScriptWorker.MyScript.DXObjects.Count
+        Click(Item, Function() VScriptWorker.MyScript.ObjectExists(DirectCast(Window.DXProjectTreeView.SelectedNode?.Tag, _BL_GENERICITem_BaseClass)) AndAlso DirectCast(Window.DXProjectTreeView.SelectedNode.Tag, _BL_GENERICITem_BaseClass).ObjectName = Name, Name)
+        Return DirectCast(Node(Name).Tag, _BL_GENERICITem_BaseClass)
+    End Function
+
+    Private Shared Function Messages(DXO As Object) As String
+        Return String.Join(vbLf, CType(If(TypeOf DXO Is CScriptWorker, DXO.DXStatus, DXO.DXstatus), C_DXSTATUS_BaseClass).MyMessages.Select(Function(m) $"{m.Severity} {m.MessageText} {m.TechnicalDetail}"))
+    End Function
+
+    ''' <summary>
+    ''' Each registered object of a script as JSON, by its registry key.
+    ''' </summary>
+    Private Shared Function ObjectsAsJson(Script As BL_Project) As Dictionary(Of String, String)
+        Return Script.DXObjects.ToDictionary(Function(x) x.Key, Function(x) x.Value.GetType.Name & " " & DXJSON.MSerialize(x.Value))
+    End Function
+
+    Private Shared Function TreeText(Nodes As TreeNodeCollection, Optional Indent As String = "") As String
+        Return String.Concat(Nodes.Cast(Of TreeNode).Select(Function(x) $"{Indent}{DirectCast(x.Tag, _BL_GENERICITem_BaseClass).ObjectName}{vbLf}{TreeText(x.Nodes, Indent & "  ")}"))
+    End Function
+
+#End Region
+
+#Region "W5 Step tree"
+
+    <Fact>
+    Public Sub StepTree_TheAddNewMenuBuildsTheTree_AndEachStepOpensItsConfigForm()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+
+        Assert.Equal(
+            "NewDX Project" & vbLf & "  Load" & vbLf & "    Read staff" & vbLf & "    Zip staff" & vbLf & "  Tell HR" & vbLf & "  Put on SharePoint" & vbLf & "  Put on SFTP" & vbLf,
+            TreeText(Window.DXProjectTreeView.Nodes))
+        Dim Group = DirectCast(Node("Load").Tag, BL_Group)
+        Assert.Equal({"Read staff", "Zip staff"}, Group.Children.Select(Function(x) x.ObjectName))
+        Assert.Same(Group, Group.Children(1).DXParents.Single)
+
+        For Each Expected In {("NewDX Project", GetType(VS_Project)), ("Load", GetType(VS_Group)), ("Read staff", GetType(VS_Import)), ("Zip staff", GetType(VS_GenericStep)),
+                              ("Tell HR", GetType(VS_ManualStep)), ("Put on SharePoint", GetType(VS_GenericStep)), ("Put on SFTP", GetType(VS_GenericStep))}
+            SelectNode(Node(Expected.Item1))
+            Assert.IsType(Expected.Item2, Window.ConfigForm)
+            Assert.True(Window.SplitContainer1.Panel2.Controls.Contains(Window.ConfigForm))
+        Next
+    End Sub
+
+#End Region
+
+#Region "A script built in the window"
+
+    ''' <summary>
+    ''' A script made through the window's Add New menu: a group holding an import of a text file and
+    ''' a compress step, a migration into an Excel target, a manual step and the SharePoint and SFTP send
+    ''' steps.
+    ''' </summary>
+    Private Sub BuildScriptInWindow(Folder As String)
+        Dim Root = Window.DXProjectTreeView.Nodes(0)
+        Dim Group = AddStep(Window.MENU_AddNewGroup, Root, "Load")
+        Dim Import = DirectCast(AddStep(Window.MENU_ADDNEW_IMPORT, Node("Load"), "Read staff"), BLS_Import)
+        Dim Source = New BLT_Text With {.ObjectName = "Staff", .FileName = Path.Combine(Folder, "staff.csv"), .HeaderType = BLT_Text.EnumHeaderType.SingleHeader, .Delimiter = BLT_Text.EnumDelimiters.Comma}
+        VScriptWorker.MyScript.AddToRegistry(Source, BL_Project.EnumScenario.NewObject)
+        Import.AddSourceTable(Source, CancellationToken.None)
+        Dim Compress = DirectCast(AddStep(Window.ToolStripMenuItem_COnvertFile, Node("Read staff"), "Zip staff"), BLS_NewSend_ConvertFile)
+        Compress.SourceFilePath = Source.FileName
+        Compress.TargetFilePath = Path.Combine(Folder, "staff.zip")
+        Compress.TargetCompressionMethod = DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword
+        Compress.TargetCompressionPassword = "Zip-Passw0rd"
+        AddStep(Window.MENU_AddNewManualStep, Root, "Tell HR")
+        AddStep(Window.MENU_AddNewSendGraphStep, Node("Tell HR"), "Put on SharePoint")
+        AddStep(Window.MENU_AddNewSendSFTPStep, Node("Put on SharePoint"), "Put on SFTP")
+        File.WriteAllText(Source.FileName, "Id,Name" & vbLf & "1,Ann" & vbLf & "2,Bob" & vbLf)
+    End Sub
+
+#End Region
+
+End Class
