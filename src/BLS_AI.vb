@@ -184,6 +184,7 @@ Public Class BLS_AI
             CType(c, _BL_Group_BaseClass).Children.Remove(Me)
 
         Next
+        MyScript.DeleteFromRegistry(Me)
 
 
         Return True

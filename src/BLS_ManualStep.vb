@@ -85,6 +85,7 @@ Public Class BLS_ManualStep
         For Each Group As _BL_GENERICITem_BaseClass In Me.DXParents
             DirectCast(Group, _BL_Group_BaseClass).Children.Remove(Me)
         Next
+        MyScript.DeleteFromRegistry(Me)
         Return True
     End Function
 

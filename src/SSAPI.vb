@@ -324,6 +324,7 @@ Partial Public Class SSAPI
 
             End If
             Dim SSOBJECT = DXJSON.MDeserialize(ResponseItem.ToString, objectKey.TechnicalType)
+            SSOBJECT.FollowUpDeserialization()
 
             ' Copy the object's metadata onto its key so the key reflects the server state just
             ' fetched.

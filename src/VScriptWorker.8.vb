@@ -115,10 +115,8 @@ Partial Public Class VScriptWorker
                 ' The current script is the first side and the cloud copy is the second.
                 Dim MyDiffsRAW = CompareRecursive("This Version", CurScript, "Latest Cloud Version", VerCloudScript)
 
-                'This is weird:
-                'We delete all items that have the key of "ssObjectKey ("
-                'That is a weird thing
-                MyDiffsRAW.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey/ssObjectKey ("))
+                'We delete all items under the key of "myPTVSSKey"
+                MyDiffsRAW.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey"))
 
 
                 ' Differences under the myPTVSSKey object key have already been dropped, so a

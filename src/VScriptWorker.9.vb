@@ -40,7 +40,7 @@ Partial Public Class VScriptWorker
             Dim changes = DXJSON.CompareRecursive("This Version", thisVersionJSON, "Assigned Cloud Version", currentScriptJSON)
             ' Entries under the script's own version key are dropped, so only content differences
             ' are listed and a mere key mismatch never shows up as a change.
-            changes.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey/ssObjectKey ("))
+            changes.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey"))
             Dim output = String.Join(vbCrLf, changes.Select(Function(x) $"{x.Key}:  {x.Value}"))
             ' An empty change list joins to an empty string, so this is the only path that reports
             ' identical versions.
@@ -68,7 +68,7 @@ Partial Public Class VScriptWorker
             Dim LocalScript = Await ScriptWorker.LoadDXScriptFromFileAsync(LocalScriptPath)
             If LocalScript Is Nothing Then Exit Function
             Dim changes = DXJSON.CompareRecursive("This Version", DXJSON.MSerialize(MyScript), "Script on this Device", DXJSON.MSerialize(LocalScript))
-            changes.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey/ssObjectKey ("))
+            changes.RemoveAll(Function(x) x.Key.StartsWith("/myPTVSSKey"))
             Dim output = String.Join(vbCrLf, changes.Select(Function(x) $"{x.Key}:  {x.Value}"))
             If String.IsNullOrEmpty(output) Then output = $"Versions are identical"
             NiceTextEditorForm.ShowMe(output, $"Compare This Script Version to the Script on this Device ({LocalScriptPath})", True, New DXLanguageRawText(), Nothing)

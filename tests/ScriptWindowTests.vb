@@ -1,5 +1,6 @@
 Imports System.Threading
 Imports System.Windows.Forms
+Imports System.Drawing
 
 <CollectionDefinition("Script window", DisableParallelization:=True)>
 Public Class ScriptWindowCollection
@@ -103,6 +104,12 @@ Public Class ScriptWindowTests
     ''' <summary>
     ''' Clicks a menu item of the window and pumps until Done, answering its dialogs in turn.
     ''' </summary>
+    Private Function ClickForDialog(Item As ToolStripItem) As String
+        Dim Before = Dialogs.Count
+        Click(Item, Function() Dialogs.Count > Before)
+        Return Dialogs(Before)
+    End Function
+
     Private Sub Click(Item As ToolStripItem, Done As Func(Of Boolean), ParamArray DialogAnswers() As String)
         For Each Answer In DialogAnswers
             Answers.Enqueue(Answer)
@@ -177,6 +184,114 @@ Public Class ScriptWindowTests
     Private Shared Function TreeText(Nodes As TreeNodeCollection, Optional Indent As String = "") As String
         Return String.Concat(Nodes.Cast(Of TreeNode).Select(Function(x) $"{Indent}{DirectCast(x.Tag, _BL_GENERICITem_BaseClass).ObjectName}{vbLf}{TreeText(x.Nodes, Indent & "  ")}"))
     End Function
+
+#End Region
+
+#Region "W1 Save and restore"
+
+    <Fact>
+    Public Sub SaveLocally_ThenRestoreFromThatFile_BringsBackTheScriptAsSaved()
+        Dim Folder = NewTempFolder()
+        OpenNewScript()
+        BuildScriptInWindow(Folder)
+        SelectNode(Window.DXProjectTreeView.Nodes(0))
+        Click(Window.MENU_Rename, Function() VScriptWorker.MyScript.ObjectName = "Staff Load", "Staff Load")
+        Assert.Equal(Color.Yellow, Window.ToolStripButtonBackUpLocallyQuick.BackColor)
+
+        ' The quick backup writes next to the last saved file, named after the script.
+        VScriptWorker.MyScript.LastSavedPath = Path.Combine(Folder, "earlier.dxt")
+        Dim Saved = ObjectsAsJson(VScriptWorker.MyScript)
+        Dim SavedTree = TreeText(Window.DXProjectTreeView.Nodes)
+        Click(Window.ToolStripButtonBackUpLocallyQuick, Function() File.Exists(Path.Combine(Folder, "Staff Load.dxt")))
+        Dim SavedFile = Path.Combine(Folder, "Staff Load.dxt")
+        Assert.Equal(SavedFile, VScriptWorker.MyScript.LastSavedPath)
+        Assert.Equal(CloudUser, VScriptWorker.MyScript.LastSavedBy)
+        Assert.Equal(SystemColors.Control, Window.ToolStripButtonBackUpLocallyQuick.BackColor)
+
+        ' A change after the save, then Restore > From Local Script with the saved file.
+        SelectNode(Node("Tell HR"))
+        Click(Window.MENU_Delete, Function() Not VScriptWorker.MyScript.DXObjects.ContainsKey("DX Step:Tell HR"))
+        Dim ProcessKey = VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey
+        Assert.True(Pump(Window.RestoreScript(Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(SavedFile)))))
+
+        Assert.Equal(SavedTree, TreeText(Window.DXProjectTreeView.Nodes))
+        Dim Restored = ObjectsAsJson(VScriptWorker.MyScript)
+        Assert.Equal(Saved.Keys.OrderBy(Function(x) x), Restored.Keys.OrderBy(Function(x) x))
+        For Each Item In Saved
+            Assert.Equal(Item.Value, Restored(Item.Key))
+        Next
+        Assert.Same(ProcessKey, VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey)
+        Assert.IsType(Of VS_Project)(Window.ConfigForm)
+
+        ' Compare > Script Version on this Device, with the file it was restored from.
+        Pump(Window.CompareToLocalScript(SavedFile))
+        Assert.EndsWith("Versions are identical", Dialogs.Last)
+    End Sub
+
+    <Fact>
+    Public Sub SaveToCloud_AutoSave_AndRestoreFromCloudBackup()
+        OpenCloudScript()
+        Dim FirstVersion = VScriptWorker.MyScript.MyPTVSSKey
+        AddStep(Window.MENU_AddNewManualStep, Window.DXProjectTreeView.Nodes(0), "Tell HR")
+
+        ' Quick save: a new default version of the script in the cloud.
+        Dim Started = Now.ToUniversalTime
+        Click(Window.ToolStripButtonSaveToCloudQuick, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started)
+        Dim SavedVersion = VScriptWorker.MyScript.MyPTVSSKey
+        Dim PTM = Pump(SSObjectKey.GetObjectKey(PTMKey).ToSSObjectAsync(Of SDProcessTypeM)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.True(SavedVersion.ToKeyString = PTM.DefaultProcessTypeVersionSSObjectKey?.ToKeyString, Messages(DX.ScriptWorker) & String.Join("|", Dialogs))
+        Dim Cloud = Pump(Pump(SavedVersion.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CloudOnly)).LoadScript)
+        Assert.Equal(ObjectsAsJson(VScriptWorker.MyScript), ObjectsAsJson(Cloud))
+
+        ' Save to cloud as a titled version.
+        Started = Now.ToUniversalTime
+        Click(Window.SavetoCloudToolStripMenuItem, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started, "Second version")
+        Assert.Equal("Second version", Pump(VScriptWorker.MyScript.MyPTVSSKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CloudOnly)).Name)
+
+        ' A change, then the window's 20-second timer saves a cloud backup and a local temporary backup.
+        AddStep(Window.MENU_AddNewGroup, Window.DXProjectTreeView.Nodes(0), "Later")
+        DX.InitialGlobalExecutionParameters.Background = False
+        Try
+            C_DXSTATUS_BaseClass.LastStatusActivity = Now
+            Window.TaskRefreshTimer.Interval = 50
+            PumpUntil(Function() VScriptWorker.MyScript.LastBackedUpAt IsNot Nothing AndAlso File.Exists(VScriptWorker.MyScript.BackUpFileName))
+        Finally
+            Window.TaskRefreshTimer.Interval = 20000
+            DX.InitialGlobalExecutionParameters.Background = True
+        End Try
+        Assert.Equal("Later", Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(VScriptWorker.MyScript.BackUpFileName)).GetObjects(GetType(BL_Group)).Single.ObjectName)
+
+        ' The group is deleted again; Restore > From Cloud Backup brings back the script as backed up.
+        SelectNode(Node("Later"))
+        Click(Window.MENU_Delete, Function() Not VScriptWorker.MyScript.DXObjects.ContainsKey("DX Step:Later"))
+        Dim Edited = VScriptWorker.MyScript
+        Click(Window.FromCloudBackupToolStripMenuItem, Function() Window.DXProjectTreeView.Nodes(0).Tag IsNot Edited)
+        Assert.Equal({"DX Step:Later", "DX Step:Tell HR"}, VScriptWorker.MyScript.DXObjects.Keys.OrderBy(Function(x) x))
+        Assert.Equal(Edited.DXstatus.MyDXScriptStatus.MyProcessKey, VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey)
+        Assert.Equal(VScriptWorker.MyScript.ObjectName & vbLf & "  Tell HR" & vbLf & "  Later" & vbLf, TreeText(Window.DXProjectTreeView.Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub CreateNewMainScript_ThenCompareWithTheLatestCloudVersion()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Started = Now.ToUniversalTime
+        Click(Window.CreateNewMainScriptToolStripMenuItem, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started, "Staff Export")
+        Dim PTM = Pump(VScriptWorker.MyScript.MyPTVSSKey.PartitionAsObjectKey.ToSSObjectAsync(Of SDProcessTypeM)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.True(PTM IsNot Nothing, VScriptWorker.MyScript.MyPTVSSKey.ToKeyString & " | " & VScriptWorker.MyScript.MyPTVSSKey.PartitionAsObjectKey?.ToKeyString & " | " & Messages(DX.ScriptWorker) & String.Join("|", Dialogs))
+        Assert.Equal("Staff Export", PTM.Name)
+        Assert.True(VScriptWorker.MyScript.MyPTVSSKey.ToKeyString = PTM.DefaultProcessTypeVersionSSObjectKey?.ToKeyString, Messages(DX.ScriptWorker) & String.Join("|", Dialogs))
+
+        ' The copy in the cloud is taken as the save starts: saved once more, it carries this save's stamps.
+        Started = Now.ToUniversalTime
+        Click(Window.ToolStripButtonSaveToCloudQuick, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started)
+        Assert.EndsWith("Versions are identical", ClickForDialog(Window.ShowChangesSinceLastSaveToolStripMenuItem))
+
+        SelectNode(Node("Tell HR"))
+        Click(Window.MENU_Rename, Function() VScriptWorker.MyScript.ObjectExists(New BLS_ManualStep With {.ObjectName = "Tell Payroll"}), "Tell Payroll")
+        Dim Changes = ClickForDialog(Window.ShowChangesSinceLastSaveToolStripMenuItem)
+        Assert.True(Changes.Contains("/childrenJsonKeys/1 (changed):  This Version: ""DX Step:Tell Payroll"" | Latest Cloud Version: ""DX Step:Tell HR"""), Changes)
+    End Sub
 
 #End Region
 
