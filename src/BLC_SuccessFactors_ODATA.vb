@@ -125,10 +125,16 @@ Public Class BLC_SuccessFactors_ODATA
     <TypeConverter(GetType(V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns))>
     Public Property Preface As String = "/odata/v2/"
 
+    <Xml.Serialization.XmlType("SuccessFactorsODATAAuthenticationType")>
+    Public Enum AuthenticationType
+        UserCredentials
+        Oauth2SAMLBearerAssertion
+    End Enum
+
     <DisplayName("Authentication Type")>
     <Category("Authentication")>
     <Description("User Credentials send the user (user@company) and password as Basic authentication. OAuth2 SAML Bearer Assertion signs an assertion with the private key and certificate of the registered OAuth client and exchanges it for an access token.")>
-    Public Property APIAuthenticationType As BLC_API.AuthenticationType = BLC_API.AuthenticationType.UserCredentials
+    Public Property APIAuthenticationType As AuthenticationType = AuthenticationType.UserCredentials
 
     <DisplayName("User Name")>
     <Category("Authentication")>
@@ -293,7 +299,7 @@ Public Class BLC_SuccessFactors_ODATA
     ''' are logged on DXO and give False.
     ''' </summary>
     Public Async Function GetToken(DXO As _BL_GENERICITem_BaseClass) As Task(Of Boolean)
-        If APIAuthenticationType = BLC_API.AuthenticationType.UserCredentials Then Return True
+        If APIAuthenticationType = AuthenticationType.UserCredentials Then Return True
         If Token IsNot Nothing AndAlso Date.UtcNow < TokenExpiresAt Then Return True
 
         Try
@@ -345,13 +351,13 @@ Public Class BLC_SuccessFactors_ODATA
     Public Async Function GetWebHeaders(DXO As _BL_GENERICITem_BaseClass) As Task(Of List(Of Tuple(Of String, String)))
         Dim ret As New List(Of Tuple(Of String, String))
         Select Case APIAuthenticationType
-            Case BLC_API.AuthenticationType.UserCredentials
+            Case AuthenticationType.UserCredentials
                 Dim User As String = DXO.DXCP(SEC___UserName, DXStatement.ResolutionDepth.ResolveVariablesAndPropertiesAsWell)
                 Dim Company As String = DXO.DXCP(CompanyID, DXStatement.ResolutionDepth.ResolveVariablesAndPropertiesAsWell)
                 If Not String.IsNullOrEmpty(Company) Then User = User & "@" & Company
                 Dim Credentials As String = User & ":" & DXO.DXCP(Jelszo, DXStatement.ResolutionDepth.AllIncludingSecureProperties)
                 ret.Add(New Tuple(Of String, String)("Authorization", "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(Credentials))))
-            Case BLC_API.AuthenticationType.Oauth2SAMLBearerAssertion
+            Case AuthenticationType.Oauth2SAMLBearerAssertion
                 Await GetToken(DXO)
                 ret.Add(New Tuple(Of String, String)("Authorization", "Bearer " & Token))
         End Select

@@ -85,7 +85,7 @@ Public Class ScriptWindowTests
     Private Sub PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 60)
         Dim Until = Date.UtcNow.AddSeconds(Seconds)
         Do Until Done()
-            If Date.UtcNow > Until Then Throw New TimeoutException($"The window did not finish in time. Dialogs: {String.Join(" | ", Dialogs)} Messages: {Messages(DX.ScriptWorker)}")
+            If Date.UtcNow > Until Then Throw New TimeoutException($"The window did not finish in time. Dialogs: {String.Join(" | ", Dialogs)} Messages: {Messages(DX.ScriptWorker)} Script: {If(VScriptWorker.MyScript Is Nothing, "", Messages(VScriptWorker.MyScript))} Tasks: {DX.Count}")
             Application.DoEvents()
             Thread.Sleep(5)
         Loop
@@ -319,6 +319,49 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W6 Run"
+
+    ''' <summary>
+    ''' Pumps until the runs the window started (tracked by DX) have ended.
+    ''' </summary>
+    Private Sub WaitForRuns()
+        PumpUntil(Function() DX.Count = 0)
+    End Sub
+
+    <Fact>
+    Public Sub Run_AllStopsOnTheInternalDatabase_OneStepRuns_ANewProcessReplacesTheOld()
+        Dim Folder = NewTempFolder()
+        OpenNewScript()
+        BuildScriptInWindow(Folder)
+        Dim Compress = DirectCast(Node("Zip staff").Tag, BLS_NewSend_ConvertFile)
+
+        ' Process > Run: the import reads the file and stops on the internal SQL Server, which cannot
+        ' be reached; the error stops the group, so the compress step after it does not run.
+        Click(Window.RunToolStripMenuItem, Function() VScriptWorker.MyScript.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Dim Staff = VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single
+        Assert.Contains("Faulty SQL Command: CREATE TABLE dbo.[Staff] ( [Id] NVARCHAR (MAX),[Name] NVARCHAR (MAX)  )", Messages(Staff))
+        Assert.Contains("Unable to connect To SQL Server", Messages(DX.ScriptWorker))
+        Assert.Contains("Import stopped due to Staff", Messages(Node("Read staff").Tag))
+        Assert.Equal(StatusHelper.SLevels.Errors, Staff.DXstatus.StatusEnum)
+        Assert.Contains("Group processing stopped due to error in children", Messages(Node("Load").Tag))
+        Assert.False(File.Exists(Compress.TargetFilePath))
+
+        ' Run on one step: the compress step alone.
+        SelectNode(Node("Zip staff"))
+        Click(Window.MENU_Run, Function() Compress.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Assert.True(File.Exists(Compress.TargetFilePath), Messages(Compress))
+
+        ' Process > New: a new cloud process for the same executing object.
+        Dim OldProcess = VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey
+        Click(Window.NewToolStripMenuItem, Function() VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey IsNot OldProcess)
+        Dim NewProcess = Pump(VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.Equal(Pump(OldProcess.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.LocalOrCloud)).ExecutingObjectSSObjectKey.ToKeyString, NewProcess.ExecutingObjectSSObjectKey.ToKeyString)
+    End Sub
+
+#End Region
+
 #Region "A script built in the window"
 
     ''' <summary>
@@ -331,6 +374,7 @@ Public Class ScriptWindowTests
         Dim Group = AddStep(Window.MENU_AddNewGroup, Root, "Load")
         Dim Import = DirectCast(AddStep(Window.MENU_ADDNEW_IMPORT, Node("Load"), "Read staff"), BLS_Import)
         Dim Source = New BLT_Text With {.ObjectName = "Staff", .FileName = Path.Combine(Folder, "staff.csv"), .HeaderType = BLT_Text.EnumHeaderType.SingleHeader, .Delimiter = BLT_Text.EnumDelimiters.Comma}
+        File.WriteAllText(Source.FileName, "Id,Name" & vbLf & "1,Ann" & vbLf & "2,Bob" & vbLf)
         VScriptWorker.MyScript.AddToRegistry(Source, BL_Project.EnumScenario.NewObject)
         Import.AddSourceTable(Source, CancellationToken.None)
         Dim Compress = DirectCast(AddStep(Window.ToolStripMenuItem_COnvertFile, Node("Read staff"), "Zip staff"), BLS_NewSend_ConvertFile)
@@ -341,7 +385,7 @@ Public Class ScriptWindowTests
         AddStep(Window.MENU_AddNewManualStep, Root, "Tell HR")
         AddStep(Window.MENU_AddNewSendGraphStep, Node("Tell HR"), "Put on SharePoint")
         AddStep(Window.MENU_AddNewSendSFTPStep, Node("Put on SharePoint"), "Put on SFTP")
-        File.WriteAllText(Source.FileName, "Id,Name" & vbLf & "1,Ann" & vbLf & "2,Bob" & vbLf)
+        Assert.True(Pump(Source.GetFields(CancellationToken.None)))
     End Sub
 
 #End Region
