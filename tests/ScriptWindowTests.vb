@@ -362,6 +362,51 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W10 Group"
+
+    <Fact>
+    Public Sub Group_ConditionAndLoopTableNeedTheInternalDatabase_AndTheGroupFormShowsThem()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Group = DirectCast(Node("Load").Tag, BL_Group), Compress = Node("Zip staff").Tag
+        Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, _BLT_Table_BaseClass)
+
+        ' A condition is evaluated in the internal database: it cannot be read, so the steps do not run.
+        Group.Condition = "1 = 1"
+        SelectNode(Node("Load"))
+        Dim Form = DirectCast(Window.ConfigForm, VS_Group)
+        Assert.Equal("1 = 1", Form.TextBox_Condition.Text)
+        Click(Window.MENU_Run, Function() Group.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Assert.Contains("Could not interpret Condition", Messages(Group))
+        Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+
+        ' A loop table: Execute Group with Loop takes the place of Run; the loop records come from the
+        ' internal database, which cannot be read: the table reports it and no record runs.
+        Group.Condition = Nothing
+        Group.LoopTable = Staff
+        SelectNode(Node("Load"))
+        Assert.True(Window.MENU_ExecuteGroupwithLoop.Available)
+        Assert.False(Window.MENU_Run.Available)
+        Assert.Same(Staff, DirectCast(DirectCast(Window.ConfigForm, VS_Group).ComboBox_LoopTable.SelectedItem, CBI).ComboObject)
+        Group.DXstatus.ExecutedDurationSeconds = Nothing
+        Click(Window.AllRecordsToolStripMenuItem, Function() Group.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Assert.Contains("Internal Table Error", Messages(Staff))
+        Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+
+        ' Execute Range Only: the range is kept on the group's status for the run.
+        Group.DXstatus.ExecutedDurationSeconds = Nothing
+        Click(Window.Menu_RangeOnly, Function() Group.DXstatus.ExecutedDurationSeconds IsNot Nothing, "2", "3")
+        WaitForRuns()
+        Dim GroupStatus = DirectCast(Group.DXstatus, C_DXSTATUS_Group)
+        Assert.Equal(2L, GroupStatus.LoopExecutionStartOverride)
+        Assert.Equal(3L, GroupStatus.LoopexecutionEndOverride)
+        Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+    End Sub
+
+#End Region
+
 #Region "A script built in the window"
 
     ''' <summary>
