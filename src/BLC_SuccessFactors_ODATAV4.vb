@@ -124,6 +124,7 @@ Public Class BLC_SuccessFactors_ODATAV4
     <TypeConverter(GetType(V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns))>
     Public Property Preface As String = "/learning/public-api/odatav4/"
 
+    <Xml.Serialization.XmlType("SuccessFactorsODATAV4AuthenticationType")>
     Public Enum AuthenticationType
         UserCredentials
         Oauth2SAMLBearerAssertion

@@ -1,0 +1,438 @@
+Imports System.Threading
+Imports System.Windows.Forms
+Imports System.Drawing
+
+<CollectionDefinition("Script window", DisableParallelization:=True)>
+Public Class ScriptWindowCollection
+End Class
+
+''' <summary>
+''' The script window's jobs (VScriptWorker), each through the window's own menu items and the classes
+''' behind them: the window is opened on a script as a protocol URL opens it
+''' (CScriptWorker.GetScriptFromExecutionParametersAsync, signed in against the cloud stand-in), its menu
+''' items are clicked, and the dialogs they open are answered or closed. The window keeps its script in a
+''' Shared field, so these tests run alone.
+''' </summary>
+<Collection("Script window")>
+Public Class ScriptWindowTests
+    Implements IDisposable
+
+    Private Const OrgKey As String = "Org#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a01#Org#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a01"
+    Private Const PTMKey As String = "PTM#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a05#PTM#6f1c2a40-5b7e-4c1d-9a3e-0c5d8e7f1a05"
+
+    Private Window As VScriptWorker
+    Private ReadOnly PreviousContext As SynchronizationContext = SynchronizationContext.Current
+
+    Public Sub New()
+        Assert.True(SignInToCloud())
+        ' A run without a user at the screen: the program's own messages that would ask (MessageBox)
+        ' are only logged. The dialogs the window opens itself are answered below.
+        DX.InitialGlobalExecutionParameters.Background = True
+        ' The window's Async handlers continue on this thread, as on the program's UI thread.
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        DialogWatcher.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DialogWatcher.Stop()
+        If Window IsNot Nothing Then
+            Window.TaskRefreshTimer.Enabled = False
+            Window.Hide()
+            Window.Dispose()
+        End If
+        VScriptWorker.MyScript = Nothing
+        SynchronizationContext.SetSynchronizationContext(PreviousContext)
+    End Sub
+
+#Region "Driving the window"
+
+    ''' <summary>
+    ''' Answers the dialogs the window opens while this thread pumps messages: each answer in turn is
+    ''' the text for an InputBox (its OK button is pressed; "" cancels it) or the caption of the button to
+    ''' press on a message box. Without an answer the dialog is closed. Every dialog's title and text is
+    ''' kept in Dialogs.
+    ''' </summary>
+    Private WithEvents DialogWatcher As New System.Windows.Forms.Timer With {.Interval = 50}
+    Private ReadOnly Answers As New Queue(Of String)
+    Private ReadOnly Dialogs As New List(Of String)
+    Private OnDialog As Action(Of Form)
+
+    Private Sub DialogWatcher_Tick(sender As Object, e As EventArgs) Handles DialogWatcher.Tick
+        For Each Dialog In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToList
+            DialogWatcher.Stop()
+            Try
+                Dim Text = If(TypeOf Dialog Is NiceTextEditorForm, DirectCast(Dialog, NiceTextEditorForm).textbox.Text, String.Join(" ", Dialog.Controls.OfType(Of Label).Select(Function(x) x.Text)))
+                Dialogs.Add($"{Dialog.Text}: {Text}")
+                If OnDialog IsNot Nothing Then
+                    OnDialog(Dialog)
+                ElseIf Answers.Count > 0 Then
+                    Dim Answer = Answers.Dequeue
+                    Dim Input = Dialog.Controls.OfType(Of TextBox).FirstOrDefault
+                    If Input IsNot Nothing Then Input.Text = Answer
+                    Dim Button = Dialog.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = If(Input IsNot Nothing, If(Answer = "", "Cancel", "OK"), Answer))
+                    If Button IsNot Nothing Then Button.PerformClick() Else Dialog.Close()
+                End If
+                If Dialog.Visible Then Dialog.Close()
+            Finally
+                DialogWatcher.Start()
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Pumps this thread's messages (the window's continuations, timers and dialogs) until Done.
+    ''' </summary>
+    Private Sub PumpUntil(Done As Func(Of Boolean), Optional Seconds As Integer = 60)
+        Dim Until = Date.UtcNow.AddSeconds(Seconds)
+        Do Until Done()
+            If Date.UtcNow > Until Then Throw New TimeoutException($"The window did not finish in time. Dialogs: {String.Join(" | ", Dialogs)} Messages: {Messages(DX.ScriptWorker)} Script: {If(VScriptWorker.MyScript Is Nothing, "", Messages(VScriptWorker.MyScript))} Tasks: {DX.Count}")
+            Application.DoEvents()
+            Thread.Sleep(5)
+        Loop
+    End Sub
+
+    Private Function Pump(Of T)(Work As Task(Of T)) As T
+        PumpUntil(Function() Work.IsCompleted)
+        Return Work.GetAwaiter.GetResult()
+    End Function
+
+    Private Sub Pump(Work As Task)
+        PumpUntil(Function() Work.IsCompleted)
+        Work.GetAwaiter.GetResult()
+    End Sub
+
+    ''' <summary>
+    ''' Clicks a menu item of the window and pumps until Done, answering its dialogs in turn.
+    ''' </summary>
+    Private Function ClickForDialog(Item As ToolStripItem) As String
+        Dim Before = Dialogs.Count
+        Click(Item, Function() Dialogs.Count > Before)
+        Return Dialogs(Before)
+    End Function
+
+    Private Sub Click(Item As ToolStripItem, Done As Func(Of Boolean), ParamArray DialogAnswers() As String)
+        For Each Answer In DialogAnswers
+            Answers.Enqueue(Answer)
+        Next
+        Item.PerformClick()
+        PumpUntil(Function() Done() AndAlso Answers.Count = 0)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the script window as DX.TorvaVioEntry does for a protocol URL: the script comes from the
+    ''' execution parameters, then the window is shown and loads it.
+    ''' </summary>
+    Private Function OpenWindow(EP As ExecutionParameters) As VScriptWorker
+        VScriptWorker.MyScript = Pump(DX.ScriptWorker.GetScriptFromExecutionParametersAsync(EP))
+        Assert.True(VScriptWorker.MyScript IsNot Nothing, Messages(DX.ScriptWorker))
+        Window = New VScriptWorker
+        Window.Show()
+        PumpUntil(Function() Window.DXProjectTreeView.Nodes.Count > 0 AndAlso Window.ConfigForm IsNot Nothing)
+        Return Window
+    End Function
+
+    Private Function OpenLocalScript(ScriptPath As String) As VScriptWorker
+        Return OpenWindow(New ExecutionParameters With {.LocalScript = ScriptPath, .CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut})
+    End Function
+
+    Private Function OpenNewScript() As VScriptWorker
+        Return OpenWindow(New ExecutionParameters With {.CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut})
+    End Function
+
+    Private Function OpenCloudScript() As VScriptWorker
+        Return OpenWindow(New ExecutionParameters With {.ExecutingSSObjectKeyString = PTMKey, .CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut})
+    End Function
+
+    Private Function Node(Name As String) As TreeNode
+        Return AllNodes(Window.DXProjectTreeView.Nodes).Single(Function(x) DirectCast(x.Tag, _BL_GENERICITem_BaseClass).ObjectName = Name)
+    End Function
+
+    Private Shared Function AllNodes(Nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        Return Nodes.Cast(Of TreeNode).SelectMany(Function(x) {x}.Concat(AllNodes(x.Nodes)))
+    End Function
+
+    ''' <summary>
+    ''' Selects a node of the step tree as a mouse click on it does.
+    ''' </summary>
+    Private Sub SelectNode(TreeNode As TreeNode)
+        Pump(Window.SetSelectedNode(TreeNode))
+        Window.DisplayHideMenuOptions()
+    End Sub
+
+    ''' <summary>
+    ''' Adds a step through the Add New menu under the selected node, naming it in the rename prompt
+    ''' that follows.
+    ''' </summary>
+    Private Function AddStep(Item As ToolStripItem, Under As TreeNode, Name As String) As _BL_GENERICITem_BaseClass
+        SelectNode(Under)
+        Dim Before = VScriptWorker.MyScript.DXObjects.Count
+        Click(Item, Function() VScriptWorker.MyScript.ObjectExists(DirectCast(Window.DXProjectTreeView.SelectedNode?.Tag, _BL_GENERICITem_BaseClass)) AndAlso DirectCast(Window.DXProjectTreeView.SelectedNode.Tag, _BL_GENERICITem_BaseClass).ObjectName = Name, Name)
+        Return DirectCast(Node(Name).Tag, _BL_GENERICITem_BaseClass)
+    End Function
+
+    Private Shared Function Messages(DXO As Object) As String
+        Return String.Join(vbLf, CType(If(TypeOf DXO Is CScriptWorker, DXO.DXStatus, DXO.DXstatus), C_DXSTATUS_BaseClass).MyMessages.Select(Function(m) $"{m.Severity} {m.MessageText} {m.TechnicalDetail}"))
+    End Function
+
+    ''' <summary>
+    ''' Each registered object of a script as JSON, by its registry key.
+    ''' </summary>
+    Private Shared Function ObjectsAsJson(Script As BL_Project) As Dictionary(Of String, String)
+        Return Script.DXObjects.ToDictionary(Function(x) x.Key, Function(x) x.Value.GetType.Name & " " & DXJSON.MSerialize(x.Value))
+    End Function
+
+    Private Shared Function TreeText(Nodes As TreeNodeCollection, Optional Indent As String = "") As String
+        Return String.Concat(Nodes.Cast(Of TreeNode).Select(Function(x) $"{Indent}{DirectCast(x.Tag, _BL_GENERICITem_BaseClass).ObjectName}{vbLf}{TreeText(x.Nodes, Indent & "  ")}"))
+    End Function
+
+#End Region
+
+#Region "W1 Save and restore"
+
+    <Fact>
+    Public Sub SaveLocally_ThenRestoreFromThatFile_BringsBackTheScriptAsSaved()
+        Dim Folder = NewTempFolder()
+        OpenNewScript()
+        BuildScriptInWindow(Folder)
+        SelectNode(Window.DXProjectTreeView.Nodes(0))
+        Click(Window.MENU_Rename, Function() VScriptWorker.MyScript.ObjectName = "Staff Load", "Staff Load")
+        Assert.Equal(Color.Yellow, Window.ToolStripButtonBackUpLocallyQuick.BackColor)
+
+        ' The quick backup writes next to the last saved file, named after the script.
+        VScriptWorker.MyScript.LastSavedPath = Path.Combine(Folder, "earlier.dxt")
+        Dim Saved = ObjectsAsJson(VScriptWorker.MyScript)
+        Dim SavedTree = TreeText(Window.DXProjectTreeView.Nodes)
+        Click(Window.ToolStripButtonBackUpLocallyQuick, Function() File.Exists(Path.Combine(Folder, "Staff Load.dxt")))
+        Dim SavedFile = Path.Combine(Folder, "Staff Load.dxt")
+        Assert.Equal(SavedFile, VScriptWorker.MyScript.LastSavedPath)
+        Assert.Equal(CloudUser, VScriptWorker.MyScript.LastSavedBy)
+        Assert.Equal(SystemColors.Control, Window.ToolStripButtonBackUpLocallyQuick.BackColor)
+
+        ' A change after the save, then Restore > From Local Script with the saved file.
+        SelectNode(Node("Tell HR"))
+        Click(Window.MENU_Delete, Function() Not VScriptWorker.MyScript.DXObjects.ContainsKey("DX Step:Tell HR"))
+        Dim ProcessKey = VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey
+        Assert.True(Pump(Window.RestoreScript(Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(SavedFile)))))
+
+        Assert.Equal(SavedTree, TreeText(Window.DXProjectTreeView.Nodes))
+        Dim Restored = ObjectsAsJson(VScriptWorker.MyScript)
+        Assert.Equal(Saved.Keys.OrderBy(Function(x) x), Restored.Keys.OrderBy(Function(x) x))
+        For Each Item In Saved
+            Assert.Equal(Item.Value, Restored(Item.Key))
+        Next
+        Assert.Same(ProcessKey, VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey)
+        Assert.IsType(Of VS_Project)(Window.ConfigForm)
+
+        ' Compare > Script Version on this Device, with the file it was restored from.
+        Pump(Window.CompareToLocalScript(SavedFile))
+        Assert.EndsWith("Versions are identical", Dialogs.Last)
+    End Sub
+
+    <Fact>
+    Public Sub SaveToCloud_AutoSave_AndRestoreFromCloudBackup()
+        OpenCloudScript()
+        Dim FirstVersion = VScriptWorker.MyScript.MyPTVSSKey
+        AddStep(Window.MENU_AddNewManualStep, Window.DXProjectTreeView.Nodes(0), "Tell HR")
+
+        ' Quick save: a new default version of the script in the cloud.
+        Dim Started = Now.ToUniversalTime
+        Click(Window.ToolStripButtonSaveToCloudQuick, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started)
+        Dim SavedVersion = VScriptWorker.MyScript.MyPTVSSKey
+        Dim PTM = Pump(SSObjectKey.GetObjectKey(PTMKey).ToSSObjectAsync(Of SDProcessTypeM)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.True(SavedVersion.ToKeyString = PTM.DefaultProcessTypeVersionSSObjectKey?.ToKeyString, Messages(DX.ScriptWorker) & String.Join("|", Dialogs))
+        Dim Cloud = Pump(Pump(SavedVersion.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CloudOnly)).LoadScript)
+        Assert.Equal(ObjectsAsJson(VScriptWorker.MyScript), ObjectsAsJson(Cloud))
+
+        ' Save to cloud as a titled version.
+        Started = Now.ToUniversalTime
+        Click(Window.SavetoCloudToolStripMenuItem, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started, "Second version")
+        Assert.Equal("Second version", Pump(VScriptWorker.MyScript.MyPTVSSKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CloudOnly)).Name)
+
+        ' A change, then the window's 20-second timer saves a cloud backup and a local temporary backup.
+        AddStep(Window.MENU_AddNewGroup, Window.DXProjectTreeView.Nodes(0), "Later")
+        DX.InitialGlobalExecutionParameters.Background = False
+        Try
+            C_DXSTATUS_BaseClass.LastStatusActivity = Now
+            Window.TaskRefreshTimer.Interval = 50
+            PumpUntil(Function() VScriptWorker.MyScript.LastBackedUpAt IsNot Nothing AndAlso File.Exists(VScriptWorker.MyScript.BackUpFileName))
+        Finally
+            Window.TaskRefreshTimer.Interval = 20000
+            DX.InitialGlobalExecutionParameters.Background = True
+        End Try
+        Assert.Equal("Later", Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(VScriptWorker.MyScript.BackUpFileName)).GetObjects(GetType(BL_Group)).Single.ObjectName)
+
+        ' The group is deleted again; Restore > From Cloud Backup brings back the script as backed up.
+        SelectNode(Node("Later"))
+        Click(Window.MENU_Delete, Function() Not VScriptWorker.MyScript.DXObjects.ContainsKey("DX Step:Later"))
+        Dim Edited = VScriptWorker.MyScript
+        Click(Window.FromCloudBackupToolStripMenuItem, Function() Window.DXProjectTreeView.Nodes(0).Tag IsNot Edited)
+        Assert.Equal({"DX Step:Later", "DX Step:Tell HR"}, VScriptWorker.MyScript.DXObjects.Keys.OrderBy(Function(x) x))
+        Assert.Equal(Edited.DXstatus.MyDXScriptStatus.MyProcessKey, VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey)
+        Assert.Equal(VScriptWorker.MyScript.ObjectName & vbLf & "  Tell HR" & vbLf & "  Later" & vbLf, TreeText(Window.DXProjectTreeView.Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub CreateNewMainScript_ThenCompareWithTheLatestCloudVersion()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Started = Now.ToUniversalTime
+        Click(Window.CreateNewMainScriptToolStripMenuItem, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started, "Staff Export")
+        Dim PTM = Pump(VScriptWorker.MyScript.MyPTVSSKey.PartitionAsObjectKey.ToSSObjectAsync(Of SDProcessTypeM)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.True(PTM IsNot Nothing, VScriptWorker.MyScript.MyPTVSSKey.ToKeyString & " | " & VScriptWorker.MyScript.MyPTVSSKey.PartitionAsObjectKey?.ToKeyString & " | " & Messages(DX.ScriptWorker) & String.Join("|", Dialogs))
+        Assert.Equal("Staff Export", PTM.Name)
+        Assert.True(VScriptWorker.MyScript.MyPTVSSKey.ToKeyString = PTM.DefaultProcessTypeVersionSSObjectKey?.ToKeyString, Messages(DX.ScriptWorker) & String.Join("|", Dialogs))
+
+        ' The copy in the cloud is taken as the save starts: saved once more, it carries this save's stamps.
+        Started = Now.ToUniversalTime
+        Click(Window.ToolStripButtonSaveToCloudQuick, Function() If(VScriptWorker.MyScript.LastSavedAt, Date.MinValue) >= Started)
+        Assert.EndsWith("Versions are identical", ClickForDialog(Window.ShowChangesSinceLastSaveToolStripMenuItem))
+
+        SelectNode(Node("Tell HR"))
+        Click(Window.MENU_Rename, Function() VScriptWorker.MyScript.ObjectExists(New BLS_ManualStep With {.ObjectName = "Tell Payroll"}), "Tell Payroll")
+        Dim Changes = ClickForDialog(Window.ShowChangesSinceLastSaveToolStripMenuItem)
+        Assert.True(Changes.Contains("/childrenJsonKeys/1 (changed):  This Version: ""DX Step:Tell Payroll"" | Latest Cloud Version: ""DX Step:Tell HR"""), Changes)
+    End Sub
+
+#End Region
+
+#Region "W5 Step tree"
+
+    <Fact>
+    Public Sub StepTree_TheAddNewMenuBuildsTheTree_AndEachStepOpensItsConfigForm()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+
+        Assert.Equal(
+            "NewDX Project" & vbLf & "  Load" & vbLf & "    Read staff" & vbLf & "    Zip staff" & vbLf & "  Tell HR" & vbLf & "  Put on SharePoint" & vbLf & "  Put on SFTP" & vbLf,
+            TreeText(Window.DXProjectTreeView.Nodes))
+        Dim Group = DirectCast(Node("Load").Tag, BL_Group)
+        Assert.Equal({"Read staff", "Zip staff"}, Group.Children.Select(Function(x) x.ObjectName))
+        Assert.Same(Group, Group.Children(1).DXParents.Single)
+
+        For Each Expected In {("NewDX Project", GetType(VS_Project)), ("Load", GetType(VS_Group)), ("Read staff", GetType(VS_Import)), ("Zip staff", GetType(VS_GenericStep)),
+                              ("Tell HR", GetType(VS_ManualStep)), ("Put on SharePoint", GetType(VS_GenericStep)), ("Put on SFTP", GetType(VS_GenericStep))}
+            SelectNode(Node(Expected.Item1))
+            Assert.IsType(Expected.Item2, Window.ConfigForm)
+            Assert.True(Window.SplitContainer1.Panel2.Controls.Contains(Window.ConfigForm))
+        Next
+    End Sub
+
+#End Region
+
+#Region "W6 Run"
+
+    ''' <summary>
+    ''' Pumps until the runs the window started (tracked by DX) have ended.
+    ''' </summary>
+    Private Sub WaitForRuns()
+        PumpUntil(Function() DX.Count = 0)
+    End Sub
+
+    <Fact>
+    Public Sub Run_AllStopsOnTheInternalDatabase_OneStepRuns_ANewProcessReplacesTheOld()
+        Dim Folder = NewTempFolder()
+        OpenNewScript()
+        BuildScriptInWindow(Folder)
+        Dim Compress = DirectCast(Node("Zip staff").Tag, BLS_NewSend_ConvertFile)
+
+        ' Process > Run: the import reads the file and stops on the internal SQL Server, which cannot
+        ' be reached; the error stops the group, so the compress step after it does not run.
+        Click(Window.RunToolStripMenuItem, Function() VScriptWorker.MyScript.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Dim Staff = VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single
+        Assert.Contains("Faulty SQL Command: CREATE TABLE dbo.[Staff] ( [Id] NVARCHAR (MAX),[Name] NVARCHAR (MAX)  )", Messages(Staff))
+        Assert.Contains("Unable to connect To SQL Server", Messages(DX.ScriptWorker))
+        Assert.Contains("Import stopped due to Staff", Messages(Node("Read staff").Tag))
+        Assert.Equal(StatusHelper.SLevels.Errors, Staff.DXstatus.StatusEnum)
+        Assert.Contains("Group processing stopped due to error in children", Messages(Node("Load").Tag))
+        Assert.False(File.Exists(Compress.TargetFilePath))
+
+        ' Run on one step: the compress step alone.
+        SelectNode(Node("Zip staff"))
+        Click(Window.MENU_Run, Function() Compress.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Assert.True(File.Exists(Compress.TargetFilePath), Messages(Compress))
+
+        ' Process > New: a new cloud process for the same executing object.
+        Dim OldProcess = VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey
+        Click(Window.NewToolStripMenuItem, Function() VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey IsNot OldProcess)
+        Dim NewProcess = Pump(VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.Equal(Pump(OldProcess.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.LocalOrCloud)).ExecutingObjectSSObjectKey.ToKeyString, NewProcess.ExecutingObjectSSObjectKey.ToKeyString)
+    End Sub
+
+#End Region
+
+#Region "W10 Group"
+
+    <Fact>
+    Public Sub Group_ConditionAndLoopTableNeedTheInternalDatabase_AndTheGroupFormShowsThem()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Group = DirectCast(Node("Load").Tag, BL_Group), Compress = Node("Zip staff").Tag
+        Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, _BLT_Table_BaseClass)
+
+        ' A condition is evaluated in the internal database: it cannot be read, so the steps do not run.
+        Group.Condition = "1 = 1"
+        SelectNode(Node("Load"))
+        Dim Form = DirectCast(Window.ConfigForm, VS_Group)
+        Assert.Equal("1 = 1", Form.TextBox_Condition.Text)
+        Click(Window.MENU_Run, Function() Group.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Assert.Contains("Could not interpret Condition", Messages(Group))
+        Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+
+        ' A loop table: Execute Group with Loop takes the place of Run; the loop records come from the
+        ' internal database, which cannot be read: the table reports it and no record runs.
+        Group.Condition = Nothing
+        Group.LoopTable = Staff
+        SelectNode(Node("Load"))
+        Assert.True(Window.MENU_ExecuteGroupwithLoop.Available)
+        Assert.False(Window.MENU_Run.Available)
+        Assert.Same(Staff, DirectCast(DirectCast(Window.ConfigForm, VS_Group).ComboBox_LoopTable.SelectedItem, CBI).ComboObject)
+        Group.DXstatus.ExecutedDurationSeconds = Nothing
+        Click(Window.AllRecordsToolStripMenuItem, Function() Group.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Assert.Contains("Internal Table Error", Messages(Staff))
+        Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+
+        ' Execute Range Only: the range is kept on the group's status for the run.
+        Group.DXstatus.ExecutedDurationSeconds = Nothing
+        Click(Window.Menu_RangeOnly, Function() Group.DXstatus.ExecutedDurationSeconds IsNot Nothing, "2", "3")
+        WaitForRuns()
+        Dim GroupStatus = DirectCast(Group.DXstatus, C_DXSTATUS_Group)
+        Assert.Equal(2L, GroupStatus.LoopExecutionStartOverride)
+        Assert.Equal(3L, GroupStatus.LoopexecutionEndOverride)
+        Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+    End Sub
+
+#End Region
+
+#Region "A script built in the window"
+
+    ''' <summary>
+    ''' A script made through the window's Add New menu: a group holding an import of a text file and
+    ''' a compress step, a migration into an Excel target, a manual step and the SharePoint and SFTP send
+    ''' steps.
+    ''' </summary>
+    Private Sub BuildScriptInWindow(Folder As String)
+        Dim Root = Window.DXProjectTreeView.Nodes(0)
+        Dim Group = AddStep(Window.MENU_AddNewGroup, Root, "Load")
+        Dim Import = DirectCast(AddStep(Window.MENU_ADDNEW_IMPORT, Node("Load"), "Read staff"), BLS_Import)
+        Dim Source = New BLT_Text With {.ObjectName = "Staff", .FileName = Path.Combine(Folder, "staff.csv"), .HeaderType = BLT_Text.EnumHeaderType.SingleHeader, .Delimiter = BLT_Text.EnumDelimiters.Comma}
+        File.WriteAllText(Source.FileName, "Id,Name" & vbLf & "1,Ann" & vbLf & "2,Bob" & vbLf)
+        VScriptWorker.MyScript.AddToRegistry(Source, BL_Project.EnumScenario.NewObject)
+        Import.AddSourceTable(Source, CancellationToken.None)
+        Dim Compress = DirectCast(AddStep(Window.ToolStripMenuItem_COnvertFile, Node("Read staff"), "Zip staff"), BLS_NewSend_ConvertFile)
+        Compress.SourceFilePath = Source.FileName
+        Compress.TargetFilePath = Path.Combine(Folder, "staff.zip")
+        Compress.TargetCompressionMethod = DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword
+        Compress.TargetCompressionPassword = "Zip-Passw0rd"
+        AddStep(Window.MENU_AddNewManualStep, Root, "Tell HR")
+        AddStep(Window.MENU_AddNewSendGraphStep, Node("Tell HR"), "Put on SharePoint")
+        AddStep(Window.MENU_AddNewSendSFTPStep, Node("Put on SharePoint"), "Put on SFTP")
+        Assert.True(Pump(Source.GetFields(CancellationToken.None)))
+    End Sub
+
+#End Region
+
+End Class
