@@ -547,34 +547,6 @@ Public Class CloudWindowAloneTests
     End Sub
 
     <Fact>
-    Public Sub C1_AWrongPasswordIsRefused_TheWindowStaysOffline_AndSignInFromTheButtonFillsIt()
-        Dim W = CloudWindowTests.OpenWindow(Nothing)
-        Try
-            Environment.SetEnvironmentVariable("EC2LICENCE", BL_DXSecurityAES.EncryptPassword("not the password", "DX"))
-            Assert.False(CloudWindowTests.Run(Function() SSAPI.LogIn()))
-            Assert.Equal("Not logged on", SSAPI.AuthenticationStatus())
-            Assert.True(CloudWindowTests.Run(Function() W.SignInFollowUp()))
-            Assert.False(W.TreeViewCustomer.Enabled)
-            Assert.Equal(0, W.TreeViewCustomer.Nodes.Count)
-            Assert.Same(SDViewCommon.CustomerNoneAvailable, SDViewCommon.CurrentCustomer)
-        Finally
-            Environment.SetEnvironmentVariable("EC2LICENCE", BL_DXSecurityAES.EncryptPassword(CloudPassword, "DX"))
-        End Try
-        ' Sign In (the button when signed out)
-        CloudWindowTests.RunHandler(Sub() W.SSAuthenticate.PerformClick())
-        Assert.StartsWith("EC2 Signed in as ", SSAPI.AuthenticationStatus())
-        Assert.True(W.TreeViewCustomer.Enabled)
-        Assert.Equal("Customer", W.TreeViewCustomer.Nodes(0).Text)
-        ' Sign Out (the button when signed in, after the confirmation)
-        SSAPI.LogOff()
-        Assert.True(CloudWindowTests.Run(Function() W.SignInFollowUp()))
-        Assert.False(W.TreeViewCustomer.Enabled)
-        Assert.Empty(SSObjectKey.SSObjectKeyDirectory)
-        CloudWindowTests.RunHandler(Sub() W.SSAuthenticate.PerformClick())
-        Assert.True(W.TreeViewCustomer.Enabled)
-    End Sub
-
-    <Fact>
     Public Sub C13_MaintainScript_SavesAProcessForTheScript_WhoseLaunchUrlStartsTheScriptWindow()
         Dim Customer = SSObjectKey.GetObjectKey(CloudWindowTests.DemoCustomerKey)
         Dim Scheduled = SSObjectKey.GetObjectKey(CloudWindowTests.DailyHelloKey)

@@ -2,6 +2,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 <Assembly: Xunit.TestCollectionOrderer("BririNia.Tests.StartCloudFirst", "BririNia.Tests")>
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Shared pieces of the tests: the repository's folders, a stand-in server started under Mono on a free
