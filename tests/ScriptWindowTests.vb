@@ -35,6 +35,7 @@ Public Class ScriptWindowTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         DialogWatcher.Stop()
+        Watchdog.Dispose()
         If Window IsNot Nothing Then
             Window.TaskRefreshTimer.Enabled = False
             Window.Hide()
@@ -54,28 +55,43 @@ Public Class ScriptWindowTests
     ''' </summary>
     Private WithEvents DialogWatcher As New System.Windows.Forms.Timer With {.Interval = 50}
     Private ReadOnly Answers As New Queue(Of String)
+    ' Under Mono a timer does not tick again while its own tick runs: dialogs opened from a dialog being
+    ' worked in are answered by this second one.
+    Private WithEvents NestedWatcher As New System.Windows.Forms.Timer With {.Interval = 50}
     Private ReadOnly Dialogs As New List(Of String)
     Private OnDialog As Action(Of Form)
 
-    Private Sub DialogWatcher_Tick(sender As Object, e As EventArgs) Handles DialogWatcher.Tick
-        For Each Dialog In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToList
-            DialogWatcher.Stop()
-            Try
-                Dim Text = If(TypeOf Dialog Is NiceTextEditorForm, DirectCast(Dialog, NiceTextEditorForm).textbox.Text, String.Join(" ", Dialog.Controls.OfType(Of Label).Select(Function(x) x.Text)))
-                Dialogs.Add($"{Dialog.Text}: {Text}")
-                If OnDialog IsNot Nothing Then
-                    OnDialog(Dialog)
-                ElseIf Answers.Count > 0 Then
-                    Dim Answer = Answers.Dequeue
-                    Dim Input = Dialog.Controls.OfType(Of TextBox).FirstOrDefault
-                    If Input IsNot Nothing Then Input.Text = Answer
-                    Dim Button = Dialog.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = If(Input IsNot Nothing, If(Answer = "", "Cancel", "OK"), Answer))
-                    If Button IsNot Nothing Then Button.PerformClick() Else Dialog.Close()
-                End If
-                If Dialog.Visible Then Dialog.Close()
-            Finally
-                DialogWatcher.Start()
-            End Try
+    Private ReadOnly Handled As New HashSet(Of Form)
+
+    Private Sub DialogWatcher_Tick(sender As Object, e As EventArgs) Handles DialogWatcher.Tick, NestedWatcher.Tick
+        ' The topmost dialog only; one that is being worked in (below a dialog it opened) is left alone.
+        Dim Dialog = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+        If Dialog Is Nothing OrElse Not Handled.Add(Dialog) Then Exit Sub
+        Dim Text = If(TypeOf Dialog Is NiceTextEditorForm, DirectCast(Dialog, NiceTextEditorForm).textbox.Text,
+                   If(TypeOf Dialog Is V_DXCollections, String.Join(", ", Listed(DirectCast(Dialog, V_DXCollections))),
+                   If(Dialog.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(Dialog),
+                   String.Join(" ", Dialog.Controls.OfType(Of Label).Select(Function(x) x.Text)))))
+        Dialogs.Add($"{Dialog.Text}: {Text}")
+        If OnDialog IsNot Nothing Then
+            OnDialog(Dialog)
+        ElseIf Answers.Count > 0 Then
+            Dim Answer = Answers.Dequeue
+            Dim Input = Dialog.Controls.OfType(Of TextBox).FirstOrDefault
+            If Input IsNot Nothing Then Input.Text = Answer
+            Dim Button = Dialog.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = If(Input IsNot Nothing, If(Answer = "", "Cancel", "OK"), Answer))
+            If Button IsNot Nothing Then Button.PerformClick()
+        End If
+        If Dialog.Visible Then Dialog.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Closes every dialog left open after a test failed inside one, so a failure never hangs the run.
+    ''' </summary>
+    Private ReadOnly Watchdog As New Threading.Timer(Sub() CloseStuckDialogs(), Nothing, 90000, 30000)
+
+    Private Shared Sub CloseStuckDialogs()
+        For Each Dialog In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList
+            Dialog.BeginInvoke(New Action(Sub() Dialog.Close()))
         Next
     End Sub
 
@@ -403,6 +419,77 @@ Public Class ScriptWindowTests
         Assert.Equal(2L, GroupStatus.LoopExecutionStartOverride)
         Assert.Equal(3L, GroupStatus.LoopexecutionEndOverride)
         Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
+    End Sub
+
+#End Region
+
+#Region "W3 Object lists"
+
+    ''' <summary>
+    ''' Clicks a menu item that opens a dialog, works in the dialog while it is open, then closes it.
+    ''' </summary>
+    Private Sub InDialog(Of T As Form)(Item As ToolStripItem, Work As Action(Of T))
+        Dim Done As Boolean
+        OnDialog = Sub(Dialog)
+                       OnDialog = Nothing
+                       NestedWatcher.Start()
+                       Try
+                           Work(DirectCast(Dialog, T))
+                       Finally
+                           NestedWatcher.Stop()
+                           Done = True
+                       End Try
+                   End Sub
+        Click(Item, Function() Done)
+    End Sub
+
+    Private Shared Function Listed(Dialog As V_DXCollections) As String()
+        Return Dialog.ListViewDXObjects.Items.Cast(Of ListViewItem).Select(Function(x) x.Text).ToArray
+    End Function
+
+    Private Sub SelectListed(Dialog As V_DXCollections, Name As String)
+        Dialog.ListViewDXObjects.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = Name).Selected = True
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
+    Public Sub ObjectLists_ShowTheScriptsObjects_AndCloneAddDeleteAndWhereUsedWork()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+
+        InDialog(Of V_DXCollections)(Window.StepsToolStripMenuItem1,
+            Sub(Dialog) Assert.Equal({"Load", "Read staff", "Put on SFTP", "Put on SharePoint", "Tell HR", "Zip staff"}.OrderBy(Function(x) x), Listed(Dialog).OrderBy(Function(x) x)))
+
+        InDialog(Of V_DXCollections)(Window.SourceTablesToolStripMenuItem1,
+            Sub(Dialog)
+                Assert.Equal({"Staff"}, Listed(Dialog))
+                ' Where used lists the steps that use the table.
+                SelectListed(Dialog, "Staff")
+                Dim Before = Dialogs.Count
+                Dialog.ToolStripMenuItemWhereUsed.PerformClick()
+                Assert.Equal("DX Objects using Staff: Read staff", Dialogs(Before))
+                ' Clone, then delete the unused clone; the table in use cannot be deleted.
+                Dialog.MENU_CLONE.PerformClick()
+                Assert.Equal({"Staff", "Staff 2"}, Listed(Dialog).OrderBy(Function(x) x))
+                SelectListed(Dialog, "Staff 2")
+                Dialog.MENU_DELETE.PerformClick()
+                PumpUntil(Function() Listed(Dialog).Length = 1)
+                Assert.False(VScriptWorker.MyScript.DXObjects.ContainsKey("DX Table:Staff 2"))
+                SelectListed(Dialog, "Staff")
+                Before = Dialogs.Count
+                Dialog.MENU_DELETE.PerformClick()
+                Assert.Equal(": This object is still used and cannot be deleted", Dialogs(Before))
+                Assert.True(VScriptWorker.MyScript.DXObjects.ContainsKey("DX Table:Staff"))
+            End Sub)
+
+        InDialog(Of V_DXCollections)(Window.ConnectionsToolStripMenuItem1,
+            Sub(Dialog)
+                Assert.Empty(Listed(Dialog))
+                ' Add offers one entry per connection type.
+                Dialog.AddToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) Equals(x.Tag, GetType(BLC_SFTP))).PerformClick()
+                Assert.Equal({"New SFTP"}, Listed(Dialog))
+            End Sub)
+        Assert.IsType(Of BLC_SFTP)(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP"))
     End Sub
 
 #End Region
