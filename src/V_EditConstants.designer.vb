@@ -125,6 +125,8 @@ Partial Class V_EditConstants
         Me.DataGridViewDXConstants.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
         Me.DataGridViewDXConstants.BackgroundColor = System.Drawing.SystemColors.Control
         Me.DataGridViewDXConstants.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        ' Under Mono the columns cannot be added while the grid has its new-row placeholder; V_Me_Load allows user rows again.
+        Me.DataGridViewDXConstants.AllowUserToAddRows = False
         Me.DataGridViewDXConstants.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ConstantName, Me.Constant_value, Me.InputType, Me.Required, Me.Caption, Me.ExtraProperties, Me.Visibility})
         Me.DataGridViewDXConstants.ContextMenuStrip = Me.ContextMenuConstants
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft

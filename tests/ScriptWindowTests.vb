@@ -42,6 +42,7 @@ Public Class ScriptWindowTests
             Window.Dispose()
         End If
         VScriptWorker.MyScript = Nothing
+        DX.MainForm = Nothing
         SynchronizationContext.SetSynchronizationContext(PreviousContext)
     End Sub
 
@@ -142,6 +143,7 @@ Public Class ScriptWindowTests
         VScriptWorker.MyScript = Pump(DX.ScriptWorker.GetScriptFromExecutionParametersAsync(EP))
         Assert.True(VScriptWorker.MyScript IsNot Nothing, Messages(DX.ScriptWorker))
         Window = New VScriptWorker
+        DX.MainForm = Window
         Window.Show()
         PumpUntil(Function() Window.DXProjectTreeView.Nodes.Count > 0 AndAlso Window.ConfigForm IsNot Nothing)
         Return Window
@@ -490,6 +492,50 @@ Public Class ScriptWindowTests
                 Assert.Equal({"New SFTP"}, Listed(Dialog))
             End Sub)
         Assert.IsType(Of BLC_SFTP)(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP"))
+    End Sub
+
+#End Region
+
+#Region "W4 Parameters"
+
+    <Fact>
+    Public Sub Parameters_DesignEnterDisplayResetAndInitializeFromTheProcess()
+        OpenNewScript()
+        Dim Changed = VScriptWorker.MyScript.ConfigLastChanged
+
+        ' Parameters > Design: the grid edits the script's own parameters.
+        VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = "Region", .InputType = BL_USERConstants.EnumInputType.Text, .Required = True})
+        InDialog(Of V_EditConstants)(Window.DesignParametersToolStripMenuItem,
+            Sub(Dialog)
+                Assert.Equal("Region", Dialog.DataGridViewDXConstants.Rows(0).Cells(Dialog.ConstantName.Index).Value)
+                Dialog.DataGridViewDXConstants.Rows(0).Cells(Dialog.Caption.Index).Value = "Sales region"
+            End Sub)
+        Dim Region = VScriptWorker.MyScript.UserConstants.Single
+        Assert.Equal("Sales region", Region.Caption)
+        Assert.True(VScriptWorker.MyScript.ConfigLastChanged > Changed)
+        Window.ShowTitleInformation()
+        Assert.Equal(Color.Yellow, Window.ToolStripMenuItem_EnterParameters.BackColor)
+
+        ' Parameters > Enter: one row per input parameter; OK keeps the value entered.
+        InDialog(Of VUserParameterInput)(Window.EnterParametersToolStripMenuItem,
+            Sub(Dialog)
+                Assert.Equal("Sales region", Dialog.TLP_Main.GetControlFromPosition(0, 0).Text)
+                Dialog.TLP_Main.GetControlFromPosition(1, 0).Controls(0).Text = "EMEA"
+                Dialog.ToolStripButtonOK.PerformClick()
+            End Sub)
+        PumpUntil(Function() Region._RunTimeValue = "EMEA")
+        Assert.Equal(SystemColors.Control, Window.ToolStripMenuItem_EnterParameters.BackColor)
+
+        ' Parameters > Display shows the value entered.
+        InDialog(Of VUserParameterInput)(Window.DisplayParametersToolStripMenuItem,
+            Sub(Dialog) Assert.Equal("EMEA", Dialog.TLP_Main.GetControlFromPosition(1, 0).Controls(0).Text))
+
+        ' Reset clears it; Initialize takes it again from the script's process in the cloud.
+        Click(Window.ResetParametersToolStripMenuItem, Function() Region._RunTimeValue Is Nothing)
+        Dim Process = Pump(VScriptWorker.MyScript.MyProcess)
+        Process.InputParamaters = New List(Of ParameterKeyPair) From {New ParameterKeyPair With {.Name = "Region", .Value = "APAC"}}
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Pump(Process.MyObjectKey.Save(True)))
+        Click(Window.ToolStripMenuItemResetFromExecutionObject, Function() Region._RunTimeValue = "APAC")
     End Sub
 
 #End Region
