@@ -205,29 +205,6 @@ Public Class ImportMigrationTests
         End Using
     End Sub
 
-    <Fact>
-    Public Async Function FileConnections_WorkOnARealFolder() As Task
-        ' A file under the script folder is kept relative to it and found again there.
-        Dim Root = CScriptWorker.ScriptWorkerCurrentDirectory
-        Dim Relative = BLC_Folder.GetRelativeFilePath(Path.Combine(Root, "in", "a.csv"))
-        Assert.Equal(Path.Combine("in", "a.csv"), Relative)
-        Assert.Equal(Path.Combine(CScriptWorker.ScriptWorkerCurrentDirectory, "in", "a.csv"), BLC_Folder.FinalFilePath(Relative))
-        Dim Outside = Path.Combine(NewTempFolder(), "b.csv")
-        Assert.Equal(Outside, BLC_Folder.GetRelativeFilePath(Outside))
-        Assert.Equal(Outside, BLC_Folder.FinalFilePath(Outside))
-
-        Dim Folder = NewTempFolder()
-        File.WriteAllText(Path.Combine(Folder, "one.csv"), "")
-        File.WriteAllText(Path.Combine(Folder, "two.txt"), "")
-        Dim TextFolder As New BLC_Text With {.DirectoryPath = Folder}
-        Assert.True(Await TextFolder.Check(True))
-        Assert.Equal({"one.csv", "two.txt"}, TextFolder.GetTables().OrderBy(Function(x) x))
-
-        Assert.True(Await New BLC_Folder().Check(True))
-        Assert.False(Await New BLC_Excel().Check(True))
-        Assert.True(Await New BLC_Excel With {.ExcelFilePath = Folder}.Check(True))
-    End Function
-
 #End Region
 
 #Region "W8 Migration step: the SQL it builds"
@@ -408,5 +385,40 @@ Public Class ImportMigrationTests
     End Function
 
 #End Region
+
+End Class
+
+''' <summary>
+''' Runs alone: opening a script elsewhere moves the script folder (CScriptWorker.ScriptWorkerCurrentDirectory).
+''' </summary>
+<CollectionDefinition("Script folder", DisableParallelization:=True)>
+Public Class ScriptFolderCollection
+End Class
+
+<Collection("Script folder")>
+Public Class FileConnectionTests
+
+    <Fact>
+    Public Async Function FileConnections_WorkOnARealFolder() As Task
+        ' A file under the script folder is kept relative to it and found again there.
+        Dim Root = CScriptWorker.ScriptWorkerCurrentDirectory
+        Dim Relative = BLC_Folder.GetRelativeFilePath(Path.Combine(Root, "in", "a.csv"))
+        Assert.Equal(Path.Combine("in", "a.csv"), Relative)
+        Assert.Equal(Path.Combine(CScriptWorker.ScriptWorkerCurrentDirectory, "in", "a.csv"), BLC_Folder.FinalFilePath(Relative))
+        Dim Outside = Path.Combine(NewTempFolder(), "b.csv")
+        Assert.Equal(Outside, BLC_Folder.GetRelativeFilePath(Outside))
+        Assert.Equal(Outside, BLC_Folder.FinalFilePath(Outside))
+
+        Dim Folder = NewTempFolder()
+        File.WriteAllText(Path.Combine(Folder, "one.csv"), "")
+        File.WriteAllText(Path.Combine(Folder, "two.txt"), "")
+        Dim TextFolder As New BLC_Text With {.DirectoryPath = Folder}
+        Assert.True(Await TextFolder.Check(True))
+        Assert.Equal({"one.csv", "two.txt"}, TextFolder.GetTables().OrderBy(Function(x) x))
+
+        Assert.True(Await New BLC_Folder().Check(True))
+        Assert.False(Await New BLC_Excel().Check(True))
+        Assert.True(Await New BLC_Excel With {.ExcelFilePath = Folder}.Check(True))
+    End Function
 
 End Class
