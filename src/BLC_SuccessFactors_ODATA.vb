@@ -125,6 +125,7 @@ Public Class BLC_SuccessFactors_ODATA
     <TypeConverter(GetType(V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns))>
     Public Property Preface As String = "/odata/v2/"
 
+    <Xml.Serialization.XmlType("SuccessFactorsODATAAuthenticationType")>
     Public Enum AuthenticationType
         UserCredentials
         Oauth2SAMLBearerAssertion
