@@ -315,6 +315,125 @@ Public Class ScriptWindowTests
 
 #Region "W5 Step tree"
 
+    ''' <summary>
+    ''' Drops a node of the tree on another, as a mouse drag does.
+    ''' </summary>
+    Private Sub DragNode(Dragged As TreeNode, Target As TreeNode)
+        Dim Data As New DataObject("System.Windows.Forms.TreeNode", Dragged)
+        Dim At = Window.DXProjectTreeView.PointToScreen(New Point(Target.Bounds.Left + 2, Target.Bounds.Top + Target.Bounds.Height \ 2))
+        Dim OnDragDrop = GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        OnDragDrop.Invoke(Window.DXProjectTreeView, {New DragEventArgs(Data, 0, At.X, At.Y, DragDropEffects.Move, DragDropEffects.Move)})
+    End Sub
+
+    <Fact>
+    Public Sub StepTree_RenameCloneMoveDelete_AndMigrationsWithTheirTargetType()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+
+        SelectNode(Node("Zip staff"))
+        Click(Window.MENU_Rename, Function() VScriptWorker.MyScript.DXObjects.ContainsKey("Send:Zip list"), "Zip list")
+        Assert.True(VScriptWorker.MyScript.DXObjects.ContainsKey("Send:Zip list"))
+        Assert.False(VScriptWorker.MyScript.DXObjects.ContainsKey("Send:Zip staff"))
+
+        ' Clone: a copy after the step, in the same group.
+        SelectNode(Node("Zip list"))
+        Click(Window.MENU_CLONE, Function() VScriptWorker.MyScript.DXObjects.ContainsKey("Send:Zip list 2"), "")
+        Dim Group = DirectCast(Node("Load").Tag, BL_Group)
+        Assert.Equal({"Read staff", "Zip list", "Zip list 2"}, Group.Children.Select(Function(x) x.ObjectName))
+        Assert.Equal(DirectCast(Node("Zip list").Tag, BLS_NewSend_ConvertFile).TargetFilePath, DirectCast(Node("Zip list 2").Tag, BLS_NewSend_ConvertFile).TargetFilePath)
+
+        ' Move: a step dropped on a group becomes its last step.
+        DragNode(Node("Put on SFTP"), Node("Load"))
+        Assert.Equal({"Read staff", "Zip list", "Zip list 2", "Put on SFTP"}, Group.Children.Select(Function(x) x.ObjectName))
+        Assert.Same(Node("Load"), Node("Put on SFTP").Parent)
+        Assert.DoesNotContain(VScriptWorker.MyScript.Children, Function(x) x.ObjectName = "Put on SFTP")
+
+        ' Delete.
+        SelectNode(Node("Zip list 2"))
+        Click(Window.MENU_Delete, Function() Not VScriptWorker.MyScript.DXObjects.ContainsKey("Send:Zip list 2"))
+        Assert.Equal({"Read staff", "Zip list", "Put on SFTP"}, Group.Children.Select(Function(x) x.ObjectName))
+
+        ' A migration into new local data, then one appending into that table, then the first one's
+        ' target converted to an Excel workbook.
+        Dim ToLocalData = Window.MENU_AddNewMigration.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) Equals(x.Tag, GetType(BLTI_SQLLocalDB)))
+        Dim Migration = DirectCast(AddStep(ToLocalData, Window.DXProjectTreeView.Nodes(0), "Stage staff"), BLS_Migration)
+        Assert.IsType(Of BLTI_SQLLocalDB)(Migration.TargetTable)
+        Assert.IsType(Of VS_Migration)(Window.ConfigForm)
+        SelectNode(Node("Stage staff"))
+        Window.MENU_ADDNEW.ShowDropDown()
+        Window.MENU_ADDNEW.HideDropDown()
+        Dim IntoExisting = Window.MENU_AddMigrationIntoExisting.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) x.Tag Is Migration.TargetTable)
+        Dim Appending = DirectCast(AddStep(IntoExisting, Node("Stage staff"), "Add more staff"), BLS_Migration)
+        Assert.Same(Migration.TargetTable, Appending.TargetTable)
+        Assert.Equal(BLS_Migration.EnumAppendType.Append_Only, Appending.Append)
+
+        SelectNode(Node("Stage staff"))
+        Dim ToExcel = Window.MENU_ConvertTo.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) Equals(x.Tag, GetType(BLT_Excel)))
+        Dim Before = Migration.TargetTable, TargetName = Before.ObjectName
+        Click(ToExcel, Function() Migration.TargetTable IsNot Before)
+        Assert.IsType(Of BLT_Excel)(Migration.TargetTable)
+        Assert.Equal(TargetName, Migration.TargetTable.ObjectName)
+        Assert.Same(Migration.TargetTable, VScriptWorker.MyScript.DXObjects("DX Table:" & TargetName))
+        Assert.Same(Migration.TargetTable, Appending.TargetTable)
+        Assert.DoesNotContain(VScriptWorker.MyScript.DXObjects.Keys, Function(x) x.Contains("_CONVERTED_"))
+    End Sub
+
+    ''' <summary>
+    ''' A script with a step of every kind, a nested group, and source tables whose connections have
+    ''' like-named enums (API and SuccessFactors authentication, SFTP and web automation send mode).
+    ''' </summary>
+    Private Shared Function ScriptWithEveryStep() As BL_Project
+        Dim Script = New BL_Project With {.ObjectName = "Every step", .UserConstants = New List(Of BL_USERConstants)}
+        Script.AddToRegistry(Script, BL_Project.EnumScenario.MatchObject)
+        Dim Add = Sub(Parent As _BL_Group_BaseClass, Item As _BL_GENERICITem_BaseClass)
+                      Script.AddToRegistry(Item, BL_Project.EnumScenario.NewObject)
+                      Parent.Children.Add(Item)
+                      Item.DXParents.Add(Parent)
+                  End Sub
+        Dim Group = New BL_Group
+        Add(Script, Group)
+        Add(Group, New BLS_AI)
+        Dim Import = New BLS_Import
+        Add(Group, Import)
+        For Each Table As _BLT_Table_BaseClass In {New BLT_API, New BLT_SuccessFactors_ODATA, New BLT_SuccessFactors_ODATAV4, New BLT_SFTP, New BLT_ODBC}
+            Table.GenericConnection = Table.GetNewConnection
+            Script.AddToRegistry(Table.GenericConnection, BL_Project.EnumScenario.NewObject)
+            Script.AddToRegistry(Table, BL_Project.EnumScenario.NewObject)
+            Import.SourceTables.Add(Table)
+            Table.DXParents.Add(Import)
+        Next
+        Dim Migration = New BLS_Migration With {.TargetTable = New BLT_Excel With {.IsTarget = True}}
+        Add(Script, Migration)
+        Migration.SourceTables.Add(Import.SourceTables(0))
+        For Each Item As _BL_GENERICITem_BaseClass In {New BLS_ManualStep, New BLS_SendStep, New BLS_NewSend_SFTPFile, New BLS_NewSend_GraphFile, New BLS_NewSend_ConvertFile, New BLS_NewSend_Automation With {.SendOrReceive = BLS_NewSend_SFTPFile.EnumSendReceive.Receive}}
+            Add(Script, Item)
+        Next
+        Return Script
+    End Function
+
+    <Fact>
+    Public Sub EveryStepKind_LoadsBackWhole_FromTheCloudAndFromAFile()
+        Dim Script = ScriptWithEveryStep()
+        Dim Saved = ObjectsAsJson(Script)
+        Assert.Equal(10 + 5 * 2 + 1, Saved.Count)
+
+        Dim ScriptFile = Path.Combine(NewTempFolder(), "every step.dxt")
+        DX.ScriptWorker.SerializeProject_to_File(Script, ScriptFile, "")
+        Dim FromFile = Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(ScriptFile))
+        Assert.Equal(Saved.OrderBy(Function(x) x.Key), ObjectsAsJson(FromFile).OrderBy(Function(x) x.Key))
+        Assert.Equal(TypeNames(Script.Children), TypeNames(FromFile.Children))
+
+        Dim PTM = SSObjectKey.GetObjectKey(PTMKey)
+        Dim Version = Pump(SDProcessTypeVersion.SaveScriptToCloud(Script, SDProcessTypeVersion.SaveType.SaveNonDefaultVersion, "Every step", PTM))
+        Dim FromCloud = Pump(Pump(Version.MyObjectKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CloudOnly)).LoadScript)
+        Assert.Equal(Saved.OrderBy(Function(x) x.Key), ObjectsAsJson(FromCloud).OrderBy(Function(x) x.Key))
+        Assert.Equal(TypeNames(Script.Children), TypeNames(FromCloud.Children))
+    End Sub
+
+    Private Shared Function TypeNames(Items As IEnumerable(Of _BL_GENERICITem_BaseClass)) As String
+        Return String.Join(",", Items.Select(Function(x) x.GetType.Name & If(TypeOf x Is _BL_Group_BaseClass, $"({TypeNames(DirectCast(x, _BL_Group_BaseClass).Children)})", "")))
+    End Function
+
     <Fact>
     Public Sub StepTree_TheAddNewMenuBuildsTheTree_AndEachStepOpensItsConfigForm()
         OpenNewScript()
