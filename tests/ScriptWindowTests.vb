@@ -659,6 +659,40 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W11 Table editing"
+
+    <Fact>
+    Public Sub TableEditing_FromTheImportStep_UpdatesMovesAndIncludesFields()
+        Dim Folder = NewTempFolder()
+        OpenNewScript()
+        BuildScriptInWindow(Folder)
+        Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
+        SelectNode(Node("Read staff"))
+        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
+        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
+        Application.DoEvents()
+        Dim Changed = Staff.ConfigLastChanged
+        File.WriteAllText(Staff.FileName, "Id,Name,Dept" & vbLf & "1,Ann,HR" & vbLf)
+
+        InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
+            Sub(Dialog)
+                Assert.Equal({"Id", "Name"}, Staff.Fields.Select(Function(x) x.FieldName))
+                ' Update fields reads the file's header again.
+                Dialog.UpdateFieldsToolStripMenuItem.PerformClick()
+                PumpUntil(Function() Staff.Fields.Count = 3)
+                ' The first field moved down; then no field included.
+                Dialog.BS.Position = 0
+                Dialog.ToolStripMenuItem_MoveDown.PerformClick()
+                Dialog.IncludeNoFieldsToolStripMenuItem.PerformClick()
+            End Sub)
+
+        Assert.Equal({"Name", "Id", "Dept"}, Staff.Fields.Select(Function(x) x.FieldName))
+        Assert.All(Staff.Fields, Sub(x) Assert.False(x.Include))
+        Assert.True(Staff.ConfigLastChanged > Changed)
+    End Sub
+
+#End Region
+
 #Region "A script built in the window"
 
     ''' <summary>
