@@ -366,7 +366,8 @@ Partial Class VT_Edit_Table
         'PropertyGridDX
         '
         Me.PropertyGridDX.BackColor = System.Drawing.SystemColors.Control
-        Me.PropertyGridDX.CommandsBorderColor = System.Drawing.SystemColors.Control
+        ' PropertyGrid.CommandsBorderColor is set at run time where it exists: Mono's Windows Forms has no such property.
+        GetType(PropertyGrid).GetProperty("CommandsBorderColor")?.SetValue(Me.PropertyGridDX, System.Drawing.SystemColors.Control)
         Me.PropertyGridDX.Dock = System.Windows.Forms.DockStyle.Fill
         Me.PropertyGridDX.LineColor = System.Drawing.SystemColors.Window
         Me.PropertyGridDX.Location = New System.Drawing.Point(4, 6)
