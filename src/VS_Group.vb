@@ -136,7 +136,7 @@ Partial Public Class VS_Group
         MyBL.ConfigLastChanged = Now.ToUniversalTime()
     End Sub
 
-    Private Sub Button_CheckCondition_Click(sender As Object, e As EventArgs) Handles Button_CheckCondition.Click
+    Private Async Sub Button_CheckCondition_Click(sender As Object, e As EventArgs) Handles Button_CheckCondition.Click
 
         Dim End_error As String
         Try
@@ -153,7 +153,7 @@ Partial Public Class VS_Group
                 If End_error = "" Then
                     ToolTip1.SetToolTip(TextBox_Condition, "OK")
                     TextBox_Condition.BackColor = Color.White
-                    MessageBox.Show($"Condition is {MyBL.MyScript.MyIntDataConn.GetControlCondition(MyBL, MyBL.DXCP(TextBox_Condition.Text, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))}")
+                    MessageBox.Show($"Condition is {Await MyBL.MyScript.MyIntDataConn.GetControlCondition(MyBL, MyBL.DXCP(TextBox_Condition.Text, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))}")
                 Else
                     ToolTip1.SetToolTip(TextBox_Condition, End_error)
                     TextBox_Condition.BackColor = Color.Pink

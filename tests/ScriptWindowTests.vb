@@ -542,6 +542,21 @@ Public Class ScriptWindowTests
         Assert.Null(Compress.DXstatus.ExecutedDurationSeconds)
     End Sub
 
+    <Fact>
+    Public Sub Group_CheckCondition_ShowsTheConditionsResult()
+        OpenNewScript()
+        Dim Group = DirectCast(AddStep(Window.MENU_AddNewGroup, Window.DXProjectTreeView.Nodes(0), "Load"), BL_Group)
+        Group.Condition = "1 = 1"
+        SelectNode(Node("Load"))
+        ' The condition is evaluated in the internal database, which cannot be reached: no result,
+        ' and the group reports the SQL error.
+        Dim Before = Dialogs.Count
+        DirectCast(Window.ConfigForm, VS_Group).Button_CheckCondition.PerformClick()
+        PumpUntil(Function() Dialogs.Count > Before)
+        Assert.Equal(": Condition is ", Dialogs(Before))
+        Assert.Contains("SQL error", Messages(Group))
+    End Sub
+
 #End Region
 
 #Region "W3 Object lists"
