@@ -78,7 +78,10 @@ Partial Public Class VScriptWorker
                 DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, "No Cloud Backup was found for this Script Version", C_Message.InteractionLevel.TechnicalForceInteraction)
                 Exit Sub
             End If
-            Await RestoreScript(Await CloudBackup.LoadScript)
+            Dim RestoredScript = Await CloudBackup.LoadScript
+            ' The backup's content stays the script version that was open, so later saves go where they went before.
+            If RestoredScript IsNot Nothing Then RestoredScript.MyPTVSSKey = MyScript.MyPTVSSKey
+            Await RestoreScript(RestoredScript)
         Catch ex As Exception
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, "Unable to restore script", ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
         End Try

@@ -284,6 +284,8 @@ Public Class ScriptWindowTests
         Click(Window.MENU_Delete, Function() Not VScriptWorker.MyScript.DXObjects.ContainsKey("DX Step:Later"))
         Dim Edited = VScriptWorker.MyScript
         Click(Window.FromCloudBackupToolStripMenuItem, Function() Window.DXProjectTreeView.Nodes(0).Tag IsNot Edited)
+        ' It stays the version that was open (not the AutoSave version), so a later save goes where it went before.
+        Assert.Equal(Edited.MyPTVSSKey.ToKeyString, VScriptWorker.MyScript.MyPTVSSKey.ToKeyString)
         Assert.Equal({"DX Step:Later", "DX Step:Tell HR"}, VScriptWorker.MyScript.DXObjects.Keys.OrderBy(Function(x) x))
         Assert.Equal(Edited.DXstatus.MyDXScriptStatus.MyProcessKey, VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey)
         Assert.Equal(VScriptWorker.MyScript.ObjectName & vbLf & "  Tell HR" & vbLf & "  Later" & vbLf, TreeText(Window.DXProjectTreeView.Nodes))
