@@ -169,7 +169,29 @@ Public Class VUserParameterInput
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs)
     End Sub
 
+    ''' <summary>
+    ''' Each input (the first child in column 1, tagged with its parameter) shows its parameter's
+    ''' default value again, the way BL_UserParameterInput shows a parameter without a run-time value.
+    ''' </summary>
     Private Sub ToolStripButton_reset_Click(sender As Object, e As EventArgs) Handles ToolStripButton_reset.Click
+        For Each InputControl As Control In From Cell As Control In TLP_Main.Controls Where TLP_Main.GetColumn(Cell) = 1 Select Cell.Controls(0)
+            Dim UC As BL_USERConstants = CType(InputControl.Tag, BL_USERConstants)
+            Dim DefaultValue As String = UC.GetDefaultValue(MyDXStatus?.MyOwner?.MyScript)
+            Select Case True
+                Case TypeOf InputControl Is CheckBox
+                    CType(InputControl, CheckBox).CheckState = If(DefaultValue Is Nothing, CheckState.Indeterminate, If(DefaultValue.Trim = "" Or DefaultValue.ToUpper = "FALSE" Or DefaultValue.ToUpper = "NO", CheckState.Unchecked, CheckState.Checked))
+                Case TypeOf InputControl Is ComboBox
+                    CType(InputControl, ComboBox).SelectedItem = CType(InputControl, ComboBox).Items.Cast(Of CBI).FirstOrDefault(Function(x) CStr(x.ComboObject) = DefaultValue)
+                Case TypeOf InputControl Is DateTimePicker
+                    Dim dt As Date
+                    If DXC.NZ(DefaultValue, "").Trim > "" AndAlso Date.TryParseExact(DefaultValue, UC.ExtraProperties, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AllowWhiteSpaces, dt) Then CType(InputControl, DateTimePicker).Value = dt
+                    If Not UC.Required Then CType(InputControl, DateTimePicker).Checked = DXC.NZ(DefaultValue, "").Trim > ""
+                Case Else
+                    ' Secrets are shown decrypted, as when the dialog was built.
+                    If DefaultValue IsNot Nothing AndAlso (UC.InputType = BL_USERConstants.EnumInputType.DXPassword Or UC.Key.StartsWith("ENCRYPTED", StringComparison.InvariantCultureIgnoreCase)) Then DefaultValue = BL_DXSecurityAES.DecryptPassword(DefaultValue, "DX", Nothing)
+                    InputControl.Text = DefaultValue
+            End Select
+        Next
     End Sub
 
     Sub ActivatedXStatus(sender As Object, e As EventArgs) Handles Me.Activated

@@ -674,6 +674,22 @@ Public Class ScriptWindowTests
         Click(Window.ToolStripMenuItemResetFromExecutionObject, Function() Region._RunTimeValue = "APAC")
     End Sub
 
+    <Fact>
+    Public Sub Parameters_Enter_ResetSetsEachInputBackToItsDefault()
+        OpenNewScript()
+        VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = "Region", .InputType = BL_USERConstants.EnumInputType.Text, .Value = "EMEA", ._RunTimeValue = "APAC"})
+        VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = "Full", .InputType = BL_USERConstants.EnumInputType.CheckBox, .Value = "X", ._RunTimeValue = " "})
+        Dim Shown As String = Nothing, Full As CheckState
+        InDialog(Of VUserParameterInput)(Window.EnterParametersToolStripMenuItem,
+            Sub(Dialog)
+                Dialog.ToolStripButton_reset.PerformClick()
+                Shown = Dialog.TLP_Main.GetControlFromPosition(1, 0).Controls(0).Text
+                Full = DirectCast(Dialog.TLP_Main.GetControlFromPosition(1, 1).Controls(0), CheckBox).CheckState
+            End Sub)
+        Assert.Equal("EMEA", Shown)
+        Assert.Equal(CheckState.Checked, Full)
+    End Sub
+
 #End Region
 
 #Region "W11 Table editing"
