@@ -160,7 +160,7 @@ Public Class VD_TABLEDATA_DISPLAY
             ' grid's sort, so the file matches what is on screen. The sort string is the bracketed
             ' sorted column name plus " Desc" or " Asc". CopyToDataTable throws when no rows
             ' match, and the empty Catch then ends the export without writing or opening a file.
-            Using DataTable As DataTable = CType(BS.DataSource, DataTable).Select(BS.Filter, IIf(DataGridViewDXTable.SortOrder <> SortOrder.None, BLCI_SQLLocalDB.BracketF(DataGridViewDXTable.SortedColumn?.Name) &
+            Using DataTable As DataTable = CType(BS.DataSource, DataTable).Select(BS.Filter, If(DataGridViewDXTable.SortOrder <> SortOrder.None, BLCI_SQLLocalDB.BracketF(DataGridViewDXTable.SortedColumn?.Name) &
                                                                               IIf(DataGridViewDXTable.SortOrder = SortOrder.Descending, " Desc", " Asc").ToString, "").ToString).CopyToDataTable
                 MyBL.DataTableToExcel(DataTable, FileName, "Data")
             End Using

@@ -692,6 +692,34 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W12 Table data"
+
+    <Fact>
+    Public Sub TableData_ExportToExcel_WritesTheVisibleRowsOfAnUnsortedFilteredView()
+        OpenNewScript()
+        DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, "Not an error", C_Message.InteractionLevel.TechnicalSilent)
+        DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, "An error to export", C_Message.InteractionLevel.TechnicalSilent)
+        Dim ExcelFile = Path.Combine(NewTempFolder(), "errors.xlsx")
+        ' Monitoring > Messages > Errors, then Export > Excel; the file dialog is given the file name.
+        InDialog(Of VD_TABLEDATA_DISPLAY)(Window.ErrorsToolStripMenuItem,
+            Sub(Dialog)
+                OnDialog = Sub(Save)
+                               OnDialog = Nothing
+                               Save.Controls.OfType(Of ComboBox).Single(Function(x) x.Text = "Messages (filtered)").Text = ExcelFile
+                               Save.Controls.OfType(Of Button).Single(Function(x) x.Text.Contains("Save")).PerformClick()
+                           End Sub
+                Dialog.ExcelToolStripMenuItem.PerformClick()
+            End Sub)
+        Using Workbook = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(ExcelFile, False)
+            Dim Rows = Workbook.WorkbookPart.WorksheetParts.Single.Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Row).Select(Function(r) r.Elements(Of DocumentFormat.OpenXml.Spreadsheet.Cell).Select(Function(c) c.CellValue?.Text).ToList).ToList
+            Dim Severity = Rows(0).IndexOf("Severity")
+            Assert.Contains(Rows, Function(r) r.Contains("An error to export"))
+            Assert.All(Rows.Skip(1), Sub(r) Assert.Contains(r(Severity), {"xError", "xAbort", "xExit"}))
+        End Using
+    End Sub
+
+#End Region
+
 #Region "W11 Table editing"
 
     <Fact>
