@@ -28,6 +28,9 @@ Partial Public Class VMainCloudWorker
         ElseIf FilterPeriod = Const_ComboYear.ComboName Then
             CurrentView.FilterLastModifiedAtFrom = DateTime.Now.AddYears(-1).ToUniversalTime
             CurrentView.FilterLastModifiedAtTo = Nothing
+        ElseIf FilterPeriod = Const_ComboAllTime.ComboName Then
+            CurrentView.FilterLastModifiedAtFrom = Nothing
+            CurrentView.FilterLastModifiedAtTo = Nothing
         ElseIf FilterPeriod = Const_ComboCustomerDate.ComboName Then
             ' Stored bounds are UTC, so they are shown in local time as the prompt says.
             Dim sLF As String = InputBox("Start Date (MM/dd/yyyy) [Local Time Zone]", "Start Date", Format(If(CurrentView.FilterLastModifiedAtFrom, DateTime.Now).ToLocalTime, "MM/dd/yyyy"))

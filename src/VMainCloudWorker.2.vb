@@ -323,7 +323,7 @@ Partial Public Class VMainCloudWorker
         MineCombobox.SelectedItem = Const_ComboMine
         LastModifiedCombobox.Items.Clear()
         Dim myComboList2 As New List(Of CBI) From
-                            {Const_ComboLast3Hours, Const_ComboDay, Const_ComboWeek, Const_ComboMonth, Const_ComboYear, Const_ComboCustomerDate}
+                            {Const_ComboLast3Hours, Const_ComboDay, Const_ComboWeek, Const_ComboMonth, Const_ComboYear, Const_ComboAllTime, Const_ComboCustomerDate}
         LastModifiedCombobox.Items.AddRange(myComboList2.ToArray)
         LastModifiedCombobox.SelectedItem = Const_ComboDay
         ' SelectionChangeCommitted fires only on user selection, so the defaults set above do not
