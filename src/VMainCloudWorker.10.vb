@@ -96,12 +96,11 @@ Partial Public Class VMainCloudWorker
         Select Case True
             Case TypeOf oTreeNodeTag Is SSObjectKey
                 Dim oSSObjectKey As SSObjectKey = oTreeNodeTag
-                ' Only Connection objects are cloned; the other types do nothing.
+                ' Connections, scheduled processes and script versions are cloned; the other types do
+                ' nothing.
                 Select Case oSSObjectKey.ObjectType
-                    Case "PTV"
-                    Case "ScheduledProcess"
-                    Case "Connection"
-                        Dim NewName = InputBox("New Connection Name", "Clone Connection", "Clone Of " & oSSObjectKey.KeyName)
+                    Case "PTV", "ScheduledProcess", "Connection"
+                        Dim NewName = InputBox($"New {oSSObjectKey.ObjectType} Name", $"Clone {oSSObjectKey.ObjectType}", "Clone Of " & oSSObjectKey.KeyName)
 
                         ' InputBox returns an empty string on Cancel, so Cancel and a blank name
                         ' both stop here.
@@ -109,8 +108,9 @@ Partial Public Class VMainCloudWorker
                         Dim oNewSSObject As SSObjectKey = Await oSSObjectKey.Clone(oSSObjectKey.Partition, NewName)
                         If oNewSSObject Is Nothing = False Then
                             Await oNewSSObject.Save(False)
-
-                            MessageBox.Show("New Connection has been created!")
+                            ' A version's script is a document of its own, so the copy gets the script too.
+                            If oSSObjectKey.ObjectType = "PTV" Then Await SSAPI.UploadStringToS3(oNewSSObject, SDProcessTypeVersion.ConstS3ScriptObjectName, (Await SSAPI.DownloadStringFromS3(oSSObjectKey, SDProcessTypeVersion.ConstS3ScriptObjectName)).ResponseString)
+                            MessageBox.Show($"New {oSSObjectKey.ObjectType} has been created!")
                             Await Me.StartMainWindow()
                         End If
                     Case Else

@@ -30,7 +30,10 @@ Partial Public Class VMainCloudWorker
                 ' warning compares the stored copy with the script's current definition.
                 If PSource IsNot Nothing Then PK.ParameterMetadata = PSource.ParameterMetadata
             End If
-            ' Parameters with no metadata, or of type OutputFile, are never offered for input.
+            ' A parameter with no metadata (a customer default parameter has no script to define it)
+            ' is asked for as text, as the collection branch below does. OutputFile parameters are
+            ' never offered for input.
+            If PK.ParameterMetadata Is Nothing Then PK.ParameterMetadata = New SDParameterMetadata With {.ParameterType = "Text"}
             If PK.ParameterMetadata IsNot Nothing AndAlso PK.ParameterMetadata?.ParameterType <> "OutputFile" Then
                 If Await BL_UserParameterInput.GetInput(CustKey.Partition, PK, Not IsOK, Nothing) Then
                     Await PK.Save(False)

@@ -116,6 +116,18 @@ Public Class CloudWindowTests
     End Sub
 
     <Fact>
+    Public Sub C3_TheAdminView_DoesNotFilterByDate_AndTheOtherViewsKeepTheirDateFilter()
+        Dim W = OpenWindow(DemoCustomerKey)
+        RunHandler(Sub() W.ToolStripMenuItem_AdminView.PerformClick())
+        Assert.Equal("Do Not filter by date", W.LastModifiedCombobox.SelectedItem.ToString)
+        Assert.Null(W.CurrentView.FilterLastModifiedAtFrom)
+        Assert.Null(W.CurrentView.FilterLastModifiedAtTo)
+        RunHandler(Sub() W.ToolStripMenuItemSchedulingView.PerformClick())
+        Assert.Equal("Changed last 7 days", W.LastModifiedCombobox.SelectedItem.ToString)
+        Assert.NotNull(W.CurrentView.FilterLastModifiedAtFrom)
+    End Sub
+
+    <Fact>
     Public Sub C4_ExpandingANode_LoadsTheLevelBelowItsChildren()
         Dim W = OpenWindow(DemoCustomerKey)
         Dim Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
@@ -258,6 +270,23 @@ Public Class CloudWindowTests
     End Sub
 
     <Fact>
+    Public Sub C8_CloneOfAScheduledProcess_AsksItsName_SavesTheCopyInTheSamePartition_AndShowsItInTheTree()
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() Customer.Expand())
+        W.TreeViewCustomer.SelectedNode = Customer.Nodes(2).Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Daily Hello")
+        Assert.True(RunMenuFor(W, W.TreeViewCustomer.SelectedNode))
+        Assert.True(W.CloneThisObjectAndItsScriptToolStripMenuItem.Available)
+        RunHandlerAtTheScreen(W, Sub() W.CloneThisObjectAndItsScriptToolStripMenuItem.PerformClick(), "Copy Of Daily Hello")
+        Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() Customer.Expand())
+        Dim Copy = CType(Customer.Nodes(2).Nodes.Cast(Of TreeNode).Single(Function(x) x.Text = "Copy Of Daily Hello").Tag, SSObjectKey)
+        Assert.Equal(SSObjectKey.GetObjectKey(DailyHelloKey).Partition, Copy.Partition)
+        Assert.NotEqual(SSObjectKey.GetObjectKey(DailyHelloKey).UID, Copy.UID)
+        Assert.Equal(HelloScriptKey, Run(Function() Copy.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).ProcessTypeSSObjectKey.ToKeyString)
+    End Sub
+
+    <Fact>
     Public Sub C9_AFileParameter_IsUploadedDownloadedAndDeleted()
         Dim W = OpenWindow(DemoCustomerKey)
         RunHandler(Sub() W.ToolStripMenuItem_AdminView.PerformClick())
@@ -297,6 +326,25 @@ Public Class CloudWindowTests
         Assert.Null(Parameter.Value)
         Assert.Null(Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).InputParamaters.Single.Value)
         Assert.Null(Run(Function() Parameter.DownloadAttachment(Parameter.ParentSSObjectKey, Path.Combine(NewTempFolder(), "gone.csv"))))
+    End Sub
+
+    <Fact>
+    Public Sub C9_EditingACustomerDefaultParameter_AsksItsValueAsText_AndSavesItToTheCloud()
+        ' A default parameter of the customer as its property grid adds one: without metadata.
+        Dim Org = Run(Function() SSObjectKey.GetObjectKey(DemoCustomerKey).ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.LocalOrCloud))
+        Org.InputParamaters.Add(New ParameterKeyPair With {.Name = "Currency", .Value = "EUR"})
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Org.MyObjectKey.Save(False)))
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() Customer.Expand())
+        Dim Defaults = Customer.Nodes(1)
+        W.TreeViewCustomer.SelectedNode = Defaults.Nodes.Cast(Of TreeNode).First(Function(x) CType(x.Tag, ParameterKeyPair).Name = "Currency")
+        Assert.True(RunMenuFor(W, W.TreeViewCustomer.SelectedNode))
+        Assert.True(W.EditParameterValueToolStripMenuItem1.Available)
+        RunHandlerAtTheScreen(W, Sub() W.EditParameterValueToolStripMenuItem1.PerformClick(), "USD")
+        Dim Saved = Run(Function() Org.MyObjectKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.CloudOnly)).InputParamaters.Single(Function(x) x.Name = "Currency")
+        Assert.Equal("USD", Saved.Value)
+        Assert.Equal("Text", Saved.ParameterMetadata.ParameterType)
     End Sub
 
     <Fact>
@@ -494,6 +542,50 @@ Public Class CloudWindowTests
         Assert.True(Tracker.Idle.Wait(TimeSpan.FromSeconds(60)), "the handler did not finish")
     End Sub
 
+    ''' <summary>
+    ''' RunHandler for a handler that opens dialogs: its continuations come back to this thread, as to the
+    ''' program's UI thread with the window as its main form, which pumps messages meanwhile. An input box
+    ''' or the parameter dialog takes the next of Typed as its text; every dialog is confirmed with OK.
+    ''' </summary>
+    Private Shared Sub RunHandlerAtTheScreen(W As VMainCloudWorker, Handler As Action, ParamArray Typed As String())
+        Dim Answers As New Queue(Of String)(Typed)
+        Dim Seen As New HashSet(Of Form)
+        Dim User As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler User.Tick, Sub()
+                                  Dim Dialog = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                                  If Dialog Is Nothing OrElse Not Seen.Add(Dialog) Then Return
+                                  Dim Parameters = TryCast(Dialog, VUserParameterInput)
+                                  If Parameters IsNot Nothing Then
+                                      Parameters.TLP_Main.GetControlFromPosition(1, 0).Controls(0).Text = Answers.Dequeue
+                                      Parameters.ToolStripButtonOK.PerformClick()
+                                  Else
+                                      Dim Input = Dialog.Controls.OfType(Of TextBox).FirstOrDefault
+                                      If Input IsNot Nothing Then Input.Text = Answers.Dequeue
+                                      Dialog.DialogResult = DialogResult.OK
+                                  End If
+                              End Sub
+        Dim Tracker As New AsyncSubTracker With {.UiThread = W}
+        Dim Previous = (SynchronizationContext.Current, DX.MainForm)
+        ' The continuations and the parameter dialog go through the window's handle.
+        Dim Handle = W.Handle
+        DX.MainForm = W
+        SynchronizationContext.SetSynchronizationContext(Tracker)
+        Try
+            User.Start()
+            Handler()
+            Dim Until = Date.UtcNow.AddSeconds(60)
+            Do Until Tracker.Idle.Wait(5)
+                Assert.True(Date.UtcNow < Until, "the handler did not finish")
+                Application.DoEvents()
+            Loop
+        Finally
+            User.Dispose()
+            SynchronizationContext.SetSynchronizationContext(Previous.Current)
+            DX.MainForm = Previous.MainForm
+        End Try
+        Assert.Empty(Answers)
+    End Sub
+
     Private Shared Sub RunPrivate(Target As Object, Name As String, ParamArray Arguments As Object())
         RunHandler(Sub() Target.GetType.GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Target, Arguments))
     End Sub
@@ -506,7 +598,10 @@ Public Class CloudWindowTests
         Inherits SynchronizationContext
         Private Running As Integer
         Public ReadOnly Idle As New ManualResetEventSlim(True)
+        ''' <summary>When set, the continuations run on the thread of this control instead of the pool.</summary>
+        Public UiThread As Control
         Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            If UiThread IsNot Nothing Then UiThread.BeginInvoke(d, state) : Return
             ThreadPool.QueueUserWorkItem(Sub(s)
                                              SetSynchronizationContext(Me)
                                              Try
