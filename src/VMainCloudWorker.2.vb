@@ -370,11 +370,7 @@ Partial Public Class VMainCloudWorker
         ' Every key and value is escaped on its own. A value of "a b" is sent as "a%20b".
         Dim QueryString = String.Join("&", QueryPairs.Select(Function(kv) $"{Uri.EscapeDataString(kv.Key)}={Uri.EscapeDataString(kv.Value)}"))
         Dim OpenBuilderlink = $"SMARTDATA://open?{QueryString}"
-        ' A custom-scheme URI only opens through the shell, which then passes it to the registered
-        ' protocol handler.
-        Dim StartInfo As New ProcessStartInfo(OpenBuilderlink)
-        StartInfo.UseShellExecute = True
-        Process.Start(StartInfo)
+        V_File_Utility.StartProtocolUrl(OpenBuilderlink)
 
     End Sub
     Private Sub ToolStripTextBox1_Click(sender As Object, e As EventArgs)

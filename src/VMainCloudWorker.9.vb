@@ -182,11 +182,7 @@ Partial Public Class VMainCloudWorker
         Dim paramString As String = String.Join("&", parameters.Select(Function(kv) $"{Uri.EscapeDataString(kv.Key)}={Uri.EscapeDataString(kv.Value)}"))
 
         Dim uriString As String = $"SMARTDATA://open?{paramString}"
-        Dim StartInfo = New ProcessStartInfo(uriString)
-        ' .NET defaults this to False. Without it, the URI would be treated as an executable name
-        ' instead of being passed to the registered protocol handler.
-        StartInfo.UseShellExecute = True
-        Process.Start(StartInfo)
+        V_File_Utility.StartProtocolUrl(uriString)
 
 
     End Sub

@@ -504,16 +504,11 @@ Partial Public Class VScriptWorker
         parameters.Add("FRG8", "AIChat")
         Dim baseUri As String = "SMARTDATA://open?"
         Dim joinSymbol As String = "&"
-        ' Keys and values are URI-escaped before joining. Shell execution passes the URI to
-        ' whatever handler is registered for the scheme.
+        ' Keys and values are URI-escaped before joining.
         Dim query As String = String.Join(joinSymbol, parameters.Select(Function(kv) $"{Uri.EscapeDataString(kv.Key)}={Uri.EscapeDataString(kv.Value)}"))
         Dim fullUri As String = $"{baseUri}{query}"
 
-        Dim psi As New ProcessStartInfo(fullUri) With {
-            .UseShellExecute = True
-        }
-
-        Process.Start(psi)
+        V_File_Utility.StartProtocolUrl(fullUri)
 
     End Sub
 

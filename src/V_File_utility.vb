@@ -126,6 +126,18 @@ Public Class V_File_Utility
         Return Parameters
     End Function
 
+    ''' <summary>
+    ''' Opens a SMARTDATA:// link through the shell, which passes it to the registered protocol handler. Where the
+    ''' shell can't open it (Mono), the program's own executable starts with the link as its argument, as that handler does.
+    ''' </summary>
+    Public Shared Sub StartProtocolUrl(Url As String)
+        Try
+            Process.Start(New ProcessStartInfo(Url) With {.UseShellExecute = True})
+        Catch ex As ComponentModel.Win32Exception
+            Process.Start(New ProcessStartInfo(Reflection.Assembly.GetExecutingAssembly.Location, $"""{Url}""") With {.UseShellExecute = False})
+        End Try
+    End Sub
+
     Public Shared Function GetPowerShellScript(ExecutingSSObjkey As SSObjectKey, CustomerSSObjKey As SSObjectKey, LocalScript As String, Info As String, AutoExecute As Boolean) As String
 
         Dim Parameters As Dictionary(Of String, String) = GetParameters(ExecutingSSObjkey, CustomerSSObjKey, LocalScript, Info, AutoExecute)
