@@ -120,17 +120,21 @@ Public Class CScriptWorker
         Get
             Dim Result As New List(Of String)
             ' Resolves the addresses through DNS on every read. It fails if APIAddress is not an
-            ' absolute URI or a host cannot be resolved.
-            Dim myListOfAPIs = New List(Of System.Net.IPAddress)(System.Net.Dns.GetHostAddresses(New Uri(APIAddress).Host))
-            Result.Add(New Uri(APIAddress).Host & ": ")
-            For Each IP In myListOfAPIs
-                Result.Add(String.Join(", ", IP))
-            Next
-            Result.Add("s3.us-east-2.amazonaws.com: ")
-            myListOfAPIs = myListOfAPIs.Union(New List(Of System.Net.IPAddress)(System.Net.Dns.GetHostAddresses("s3.us-east-2.amazonaws.com"))).ToList
-            For Each IP In myListOfAPIs
-                Result.Add(String.Join(", ", IP))
-            Next
+            ' absolute URI; a host that cannot be resolved shows the resolver's error instead.
+            Try
+                Dim myListOfAPIs = New List(Of System.Net.IPAddress)(System.Net.Dns.GetHostAddresses(New Uri(APIAddress).Host))
+                Result.Add(New Uri(APIAddress).Host & ": ")
+                For Each IP In myListOfAPIs
+                    Result.Add(String.Join(", ", IP))
+                Next
+                Result.Add("s3.us-east-2.amazonaws.com: ")
+                myListOfAPIs = myListOfAPIs.Union(New List(Of System.Net.IPAddress)(System.Net.Dns.GetHostAddresses("s3.us-east-2.amazonaws.com"))).ToList
+                For Each IP In myListOfAPIs
+                    Result.Add(String.Join(", ", IP))
+                Next
+            Catch ex As System.Net.Sockets.SocketException
+                Result.Add(ex.Message)
+            End Try
             Return String.Join(" | ", Result)
         End Get
     End Property
