@@ -246,11 +246,11 @@ Partial Public Class BLC_SQLLocalDB
                 Me.DatabaseName = Me.NewDBName
             End If
 
-            Dim locdir As String = System.Environment.GetEnvironmentVariable("LOCALAPPDATA")
+            Dim locdir As String = System.Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
             Dim locfile As String = FileIO.FileSystem.CombinePath(locdir, Me.DatabaseName) & ".mdf"
             ' The ] character is doubled inside the bracketed name, and ' is doubled inside
-            ' the N'...' and file-name literals. The .mdf file is placed directly in
-            ' %LOCALAPPDATA% under the database name.
+            ' the N'...' and file-name literals. The .mdf file is placed directly in the
+            ' local application data folder under the database name.
             Dim sqlString As String = String.Format("CREATE Database [{0}] ON (Name= N'{1}', FileName='{2}') ", Me.DatabaseName.Replace("]", "]]"), Me.DatabaseName.Replace("'", "''"), locfile.Replace("'", "''"))
             If Await RunSQLCommandNonQueryOnMaster(sqlString) = True Then
                 DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"New Internal Database has been created ( {Me.DatabaseName} )", C_Message.InteractionLevel.TechnicalSilent)
