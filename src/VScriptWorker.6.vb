@@ -196,9 +196,10 @@ Partial Public Class VScriptWorker
             Next
             ConfigForms.Clear()
 
-            Application.Exit()
-
+            ' Set before Application.Exit, which raises FormClosing again for this window.
             _isClosingHandled = True
+
+            Application.Exit()
 
         Catch ex As Exception
             ' A failure here is only logged, and Application.Exit is then not reached.
