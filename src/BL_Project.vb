@@ -596,8 +596,10 @@ Public Class BL_Project
 
     Protected Overrides Async Function Execute(SubStepMode As _BLS_StepType_Interface.EnumSubStep, CT As Threading.CancellationToken) As Task(Of Boolean)
         ' Status is reset with Initialize before every run, so messages from an earlier run do not
-        ' carry over.
+        ' carry over. The run's start, stamped before this call, is kept for its duration.
+        Dim Started = DXstatus.LastExecuted
         Await DXstatus.Reset(_BL_GenericItem_Interface.DXResetOptions.Initialize)
+        DXstatus.LastExecuted = Started
         Return Await MyBase.Execute(SubStepMode, CT)
     End Function
 
