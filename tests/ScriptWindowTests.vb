@@ -476,6 +476,7 @@ Public Class ScriptWindowTests
         ' be reached; the error stops the group, so the compress step after it does not run.
         Click(Window.RunToolStripMenuItem, Function() VScriptWorker.MyScript.DXstatus.ExecutedDurationSeconds IsNot Nothing)
         WaitForRuns()
+        Assert.InRange(VScriptWorker.MyScript.DXstatus.ExecutedDurationSeconds.Value, 0L, 600L)
         Dim Staff = VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single
         Assert.Contains("Faulty SQL Command: CREATE TABLE dbo.[Staff] ( [Id] NVARCHAR (MAX),[Name] NVARCHAR (MAX)  )", Messages(Staff))
         Assert.Contains("Unable to connect To SQL Server", Messages(DX.ScriptWorker))
@@ -689,6 +690,67 @@ Public Class ScriptWindowTests
         Assert.Equal({"Name", "Id", "Dept"}, Staff.Fields.Select(Function(x) x.FieldName))
         Assert.All(Staff.Fields, Sub(x) Assert.False(x.Include))
         Assert.True(Staff.ConfigLastChanged > Changed)
+    End Sub
+
+#End Region
+
+#Region "W14 Internal database, W16 Settings and chat, a bad local script"
+
+    <Fact>
+    Public Sub TheScriptsInternalDatabase_IsCreatedAsFarAsTheSqlServer()
+        OpenNewScript()
+        Dim Connection = VScriptWorker.MyScript.MyIntDataConn
+        Assert.False(Pump(Connection.CreateDB()))
+        Assert.Contains($"Could not create Internal Database ( {Connection.DatabaseName} )", Messages(DX.ScriptWorker))
+    End Sub
+
+    <Fact>
+    Public Sub ApplicationSettings_OpensTheGridOnTheApplicationsSettings()
+        OpenNewScript()
+        InDialog(Of VPropertyGrid)(Window.ApplicationSettingsToolStripMenuItem,
+            Sub(Dialog) Assert.Same(DX.ScriptWorker, Dialog.PropertyGridDX.SelectedObject))
+    End Sub
+
+    ''' <summary>
+    ''' Here the shell can't open the chat link: the program's own executable starts with it.
+    ''' </summary>
+    <Fact>
+    Public Sub ChatWithAhri_StartsTheProgramOnTheChatLink()
+        OpenNewScript()
+        Dim Before = Process.GetProcesses.Select(Function(x) x.Id).ToList
+        Window.ToolStripButtonAI.PerformClick()
+        Dim Started As List(Of Process) = Nothing
+        PumpUntil(Function()
+                      Started = Process.GetProcesses.Where(Function(x) Not Before.Contains(x.Id) AndAlso CommandLine(x.Id).Contains("SMARTDATA://open?FRG8=AIChat")).ToList
+                      Return Started.Count > 0
+                  End Function, 10)
+        Try
+            Assert.Contains(GetType(VScriptWorker).Assembly.Location, CommandLine(Assert.Single(Started).Id))
+        Finally
+            Started.ForEach(Sub(x) x.Kill())
+        End Try
+    End Sub
+
+    Private Shared Function CommandLine(Id As Integer) As String
+        Try
+            Return File.ReadAllText($"/proc/{Id}/cmdline").Replace(vbNullChar, " ")
+        Catch ex As IOException
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A local script that can't be loaded is reported; the script window opened without a script then closes and
+    ''' ends the program once (Application.Exit raises its FormClosing again).
+    ''' </summary>
+    <Fact>
+    Public Sub ABadLocalScript_IsReported_AndTheWindowWithoutAScriptClosesOnce()
+        VScriptWorker.MyScript = Pump(DX.ScriptWorker.GetScriptFromExecutionParametersAsync(New ExecutionParameters With {.LocalScript = "/no/such/file.dxt", .CustomerSSObjectKeyString = OrgKey, .ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.DXStartFromShortCut}))
+        Assert.Null(VScriptWorker.MyScript)
+        Assert.Contains("Unable To load file", Messages(DX.ScriptWorker))
+        Dim Closing As New VScriptWorker
+        Closing.Show()
+        PumpUntil(Function() Closing.IsDisposed)
     End Sub
 
 #End Region
