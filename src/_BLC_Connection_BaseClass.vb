@@ -131,7 +131,8 @@ Public MustInherit Class _BLC_Connection_BaseClass
     End Property
 
     Public Overrides Sub SerializationFollowUp(Scenario As BL_Project.EnumScenario, SerializationType As BL_Project.SerializationType)
-
+        ' XmlSerializer appends the saved parameters to those the constructor made: the saved entry of each name stays.
+        If SerializationType = BL_Project.SerializationType.XML Then UserParameterList = UserParameterList.GroupBy(Function(x) x.Name).Select(Function(x) x.Last).ToList
     End Sub
 
     Public Const Const_InternalDBName As String = "__DXI"

@@ -613,6 +613,26 @@ Public Class ScriptWindowTests
         Assert.IsType(Of BLC_SFTP)(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP"))
     End Sub
 
+    <Fact>
+    Public Sub Connections_HoldTheirParametersOnceAsSaved_AfterARestoreFromAFileAndAClone()
+        Dim SavedFile = Path.Combine(NewTempFolder(), "Sftp.dxt")
+        OpenNewScript()
+        Dim Send = DirectCast(AddStep(Window.MENU_AddNewSendSFTPStep, Window.DXProjectTreeView.Nodes(0), "Put on SFTP"), BLS_NewSend_SFTPFile)
+        Send.SFTPConn = DirectCast(VScriptWorker.MyScript.AddToRegistry(New BLC_SFTP With {.SFTPServer = "127.0.0.1", .SEC___UserName = "sftpuser"}, BL_Project.EnumScenario.NewObject), BLC_SFTP)
+        Dim Saved = DXJSON.MSerialize(Send.SFTPConn.UserParameterList)
+        DX.ScriptWorker.SerializeProject_to_File(VScriptWorker.MyScript, SavedFile, "")
+        Assert.True(Pump(Window.RestoreScript(Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(SavedFile)))))
+        Assert.Equal(Saved, DXJSON.MSerialize(DirectCast(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP"), BLC_SFTP).UserParameterList))
+
+        ' Objects > Connections > Clone.
+        InDialog(Of V_DXCollections)(Window.ConnectionsToolStripMenuItem1,
+            Sub(Dialog)
+                SelectListed(Dialog, "New SFTP")
+                Dialog.MENU_CLONE.PerformClick()
+            End Sub)
+        Assert.Equal(Saved, DXJSON.MSerialize(DirectCast(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP 2"), BLC_SFTP).UserParameterList))
+    End Sub
+
 #End Region
 
 #Region "W4 Parameters"
