@@ -186,6 +186,8 @@ Public Class VT_Edit_Table
 
     Private Sub V_EditBLFields_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         Try
+            ' Mono's grid adds its empty new row to the fields whenever that row becomes current, and never takes it back.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then MyDXTable.Fields.RemoveAll(Function(x) x.FieldName = "")
 
             ' A table may hold at most one Upload Status field. Closing is blocked until the
             ' duplicates are removed.

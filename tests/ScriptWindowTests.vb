@@ -711,6 +711,26 @@ Public Class ScriptWindowTests
         Assert.True(Staff.ConfigLastChanged > Changed)
     End Sub
 
+    <Fact>
+    Public Sub TableEditing_FieldsReadIntoANewTable_StayAsRead()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
+        Staff.Fields.Clear()
+        SelectNode(Node("Read staff"))
+        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
+        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
+        Application.DoEvents()
+
+        ' Table > Get Fields > Update Fields reads the fields and shows them on the Table Fields tab.
+        InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
+            Sub(Dialog)
+                Dialog.UpdateFieldsToolStripMenuItem.PerformClick()
+                PumpUntil(Function() Staff.Fields.Count > 0)
+            End Sub)
+        Assert.Equal({"Id", "Name"}, Staff.Fields.Select(Function(x) x.FieldName))
+    End Sub
+
 #End Region
 
 #Region "A script built in the window"
