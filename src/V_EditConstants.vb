@@ -16,6 +16,8 @@ Public Class V_EditConstants
             MyDialog.DX_BindingList = New BindingList(Of BL_USERConstants)(MyVirtualScript.UserConstants)
             MyDialog.ShowDialog()
         End Using
+        ' Mono's grid adds an empty parameter whenever its new row becomes current.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then MyVirtualScript.UserConstants.RemoveAll(Function(x) NZ(x.Key, "") = "")
         Dim DXAfter As String = DXJSON.MSerialize(MyVirtualScript.UserConstants) + DXJSON.MSerialize(MyVirtualScript.Scriplets)
         If DXOriginal <> DXAfter Then
             ' The change time is stored in UTC.
@@ -60,6 +62,12 @@ Public Class V_EditConstants
 
         MiscUIUtilities.CenterAndSizeToMonitor(Me, 0.9, 0.9, 16)
 
+    End Sub
+
+    Private Sub DataGridViewDXConstants_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridViewDXConstants.CellEndEdit
+        ' Mono's grid leaves the parameter it added for its new row pending, and cancels it (and
+        ' fails) when Return moves on to the next new row.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then BS_Constants.EndEdit()
     End Sub
 
     Private Sub V_EditConstants_Activated(sender As Object, e As EventArgs) Handles Me.Activated

@@ -677,6 +677,28 @@ Public Class ScriptWindowTests
         Click(Window.ToolStripMenuItemResetFromExecutionObject, Function() Region._RunTimeValue = "APAC")
     End Sub
 
+    <Fact>
+    Public Sub Parameters_DesignTwoNewParametersWithReturn_ThenDisplayThem()
+        OpenNewScript()
+
+        ' Parameters > Design: in the grid's new row, type a name and press Return, twice.
+        InDialog(Of V_EditConstants)(Window.DesignParametersToolStripMenuItem,
+            Sub(Dialog)
+                Dim Grid = Dialog.DataGridViewDXConstants
+                Dim ProcessDialogKey = GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Grid.CurrentCell = Grid.Rows(Grid.NewRowIndex).Cells(Dialog.ConstantName.Index)
+                For Each Name In {"Region", "Year"}
+                    Grid.BeginEdit(True)
+                    Grid.EditingControl.Text = Name
+                    ProcessDialogKey.Invoke(Grid, {Keys.Enter})
+                Next
+            End Sub)
+        Assert.Equal({"Region", "Year"}, VScriptWorker.MyScript.UserConstants.Select(Function(x) x.Key))
+
+        InDialog(Of VUserParameterInput)(Window.DisplayParametersToolStripMenuItem,
+            Sub(Dialog) Assert.Equal({"Region", "Year"}, {Dialog.TLP_Main.GetControlFromPosition(0, 0).Text, Dialog.TLP_Main.GetControlFromPosition(0, 1).Text}))
+    End Sub
+
 #End Region
 
 #Region "W11 Table editing"
