@@ -499,6 +499,38 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W9 Manual step"
+
+    <Fact>
+    Public Sub ManualStep_TheMessageTextTypedIsKeptInTheStep_AndIsTheMailBody()
+        OpenNewScript()
+        Dim Subject = $"Manual step {Guid.NewGuid:N}"
+        Dim Manual = DirectCast(AddStep(Window.MENU_AddNewManualStep, Window.DXProjectTreeView.Nodes(0), "Tell HR"), BLS_ManualStep)
+        Manual.EmailServer = "localhost" : Manual.SEC___UserName = "mailer@example.test" : Manual.PWDDXSTatement = "MailPass-1"
+        Manual.EmailAddress = "ops@example.test" : Manual.EmailSubject = Subject
+
+        ' Typed into the step's message text, then the focus moves on to the step tree.
+        Dim Form = DirectCast(Window.ConfigForm, VS_ManualStep)
+        Window.Activate()
+        Assert.True(Form.RichTextBox_description.Focus())
+        Form.RichTextBox_description.Text = "Please send the payroll"
+        Window.DXProjectTreeView.Focus()
+        Assert.Equal("Please send the payroll", Manual.Instructions)
+
+        ' Run on the step: the local SMTP server receives the text as the mail's body.
+        Click(Window.MENU_Run, Function() Manual.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Dim MailFolder = Path.Combine(If(Environment.GetEnvironmentVariable("CI_SERVERS_DIR"), "/tmp/ci-servers"), "mail", "Maildir", "new")
+        Dim Mail As String = Nothing
+        PumpUntil(Function()
+                      Mail = Directory.GetFiles(MailFolder).Select(Function(x) File.ReadAllText(x)).FirstOrDefault(Function(x) x.Contains("Subject: " & Subject))
+                      Return Mail IsNot Nothing
+                  End Function, 15)
+        Assert.EndsWith(vbLf & vbLf & "Please send the payroll", Mail.TrimEnd())
+    End Sub
+
+#End Region
+
 #Region "W10 Group"
 
     <Fact>
