@@ -502,6 +502,38 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W9 Manual step"
+
+    <Fact>
+    Public Sub ManualStep_TheMessageTextTypedIsKeptInTheStep_AndIsTheMailBody()
+        OpenNewScript()
+        Dim Subject = $"Manual step {Guid.NewGuid:N}"
+        Dim Manual = DirectCast(AddStep(Window.MENU_AddNewManualStep, Window.DXProjectTreeView.Nodes(0), "Tell HR"), BLS_ManualStep)
+        Manual.EmailServer = "localhost" : Manual.SEC___UserName = "mailer@example.test" : Manual.PWDDXSTatement = "MailPass-1"
+        Manual.EmailAddress = "ops@example.test" : Manual.EmailSubject = Subject
+
+        ' Typed into the step's message text, then the focus moves on to the step tree.
+        Dim Form = DirectCast(Window.ConfigForm, VS_ManualStep)
+        Window.Activate()
+        Assert.True(Form.RichTextBox_description.Focus())
+        Form.RichTextBox_description.Text = "Please send the payroll"
+        Window.DXProjectTreeView.Focus()
+        Assert.Equal("Please send the payroll", Manual.Instructions)
+
+        ' Run on the step: the local SMTP server receives the text as the mail's body.
+        Click(Window.MENU_Run, Function() Manual.DXstatus.ExecutedDurationSeconds IsNot Nothing)
+        WaitForRuns()
+        Dim MailFolder = Path.Combine(If(Environment.GetEnvironmentVariable("CI_SERVERS_DIR"), "/tmp/ci-servers"), "mail", "Maildir", "new")
+        Dim Mail As String = Nothing
+        PumpUntil(Function()
+                      Mail = Directory.GetFiles(MailFolder).Select(Function(x) File.ReadAllText(x)).FirstOrDefault(Function(x) x.Contains("Subject: " & Subject))
+                      Return Mail IsNot Nothing
+                  End Function, 15)
+        Assert.EndsWith(vbLf & vbLf & "Please send the payroll", Mail.TrimEnd())
+    End Sub
+
+#End Region
+
 #Region "W10 Group"
 
     <Fact>
@@ -569,17 +601,22 @@ Public Class ScriptWindowTests
     ''' </summary>
     Private Sub InDialog(Of T As Form)(Item As ToolStripItem, Work As Action(Of T))
         Dim Done As Boolean
+        ' A failed assert inside the dialog would end in the dialog's message loop: it is kept and thrown here.
+        Dim Failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
         OnDialog = Sub(Dialog)
                        OnDialog = Nothing
                        NestedWatcher.Start()
                        Try
                            Work(DirectCast(Dialog, T))
+                       Catch ex As Exception
+                           Failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
                        Finally
                            NestedWatcher.Stop()
                            Done = True
                        End Try
                    End Sub
         Click(Item, Function() Done)
+        Failure?.Throw()
     End Sub
 
     Private Shared Function Listed(Dialog As V_DXCollections) As String()
@@ -631,6 +668,26 @@ Public Class ScriptWindowTests
         Assert.IsType(Of BLC_SFTP)(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP"))
     End Sub
 
+    <Fact>
+    Public Sub Connections_HoldTheirParametersOnceAsSaved_AfterARestoreFromAFileAndAClone()
+        Dim SavedFile = Path.Combine(NewTempFolder(), "Sftp.dxt")
+        OpenNewScript()
+        Dim Send = DirectCast(AddStep(Window.MENU_AddNewSendSFTPStep, Window.DXProjectTreeView.Nodes(0), "Put on SFTP"), BLS_NewSend_SFTPFile)
+        Send.SFTPConn = DirectCast(VScriptWorker.MyScript.AddToRegistry(New BLC_SFTP With {.SFTPServer = "127.0.0.1", .SEC___UserName = "sftpuser"}, BL_Project.EnumScenario.NewObject), BLC_SFTP)
+        Dim Saved = DXJSON.MSerialize(Send.SFTPConn.UserParameterList)
+        DX.ScriptWorker.SerializeProject_to_File(VScriptWorker.MyScript, SavedFile, "")
+        Assert.True(Pump(Window.RestoreScript(Pump(DX.ScriptWorker.LoadDXScriptFromFileAsync(SavedFile)))))
+        Assert.Equal(Saved, DXJSON.MSerialize(DirectCast(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP"), BLC_SFTP).UserParameterList))
+
+        ' Objects > Connections > Clone.
+        InDialog(Of V_DXCollections)(Window.ConnectionsToolStripMenuItem1,
+            Sub(Dialog)
+                SelectListed(Dialog, "New SFTP")
+                Dialog.MENU_CLONE.PerformClick()
+            End Sub)
+        Assert.Equal(Saved, DXJSON.MSerialize(DirectCast(VScriptWorker.MyScript.DXObjects("DX Connection:New SFTP 2"), BLC_SFTP).UserParameterList))
+    End Sub
+
 #End Region
 
 #Region "W4 Parameters"
@@ -673,6 +730,28 @@ Public Class ScriptWindowTests
         Process.InputParamaters = New List(Of ParameterKeyPair) From {New ParameterKeyPair With {.Name = "Region", .Value = "APAC"}}
         Assert.Equal(SSAPI.EnumAPIStatus.OK, Pump(Process.MyObjectKey.Save(True)))
         Click(Window.ToolStripMenuItemResetFromExecutionObject, Function() Region._RunTimeValue = "APAC")
+    End Sub
+
+    <Fact>
+    Public Sub Parameters_DesignTwoNewParametersWithReturn_ThenDisplayThem()
+        OpenNewScript()
+
+        ' Parameters > Design: in the grid's new row, type a name and press Return, twice.
+        InDialog(Of V_EditConstants)(Window.DesignParametersToolStripMenuItem,
+            Sub(Dialog)
+                Dim Grid = Dialog.DataGridViewDXConstants
+                Dim ProcessDialogKey = GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Grid.CurrentCell = Grid.Rows(Grid.NewRowIndex).Cells(Dialog.ConstantName.Index)
+                For Each Name In {"Region", "Year"}
+                    Grid.BeginEdit(True)
+                    Grid.EditingControl.Text = Name
+                    ProcessDialogKey.Invoke(Grid, {Keys.Enter})
+                Next
+            End Sub)
+        Assert.Equal({"Region", "Year"}, VScriptWorker.MyScript.UserConstants.Select(Function(x) x.Key))
+
+        InDialog(Of VUserParameterInput)(Window.DisplayParametersToolStripMenuItem,
+            Sub(Dialog) Assert.Equal({"Region", "Year"}, {Dialog.TLP_Main.GetControlFromPosition(0, 0).Text, Dialog.TLP_Main.GetControlFromPosition(0, 1).Text}))
     End Sub
 
     <Fact>
@@ -751,6 +830,26 @@ Public Class ScriptWindowTests
         Assert.Equal({"Name", "Id", "Dept"}, Staff.Fields.Select(Function(x) x.FieldName))
         Assert.All(Staff.Fields, Sub(x) Assert.False(x.Include))
         Assert.True(Staff.ConfigLastChanged > Changed)
+    End Sub
+
+    <Fact>
+    Public Sub TableEditing_FieldsReadIntoANewTable_StayAsRead()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
+        Staff.Fields.Clear()
+        SelectNode(Node("Read staff"))
+        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
+        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
+        Application.DoEvents()
+
+        ' Table > Get Fields > Update Fields reads the fields and shows them on the Table Fields tab.
+        InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
+            Sub(Dialog)
+                Dialog.UpdateFieldsToolStripMenuItem.PerformClick()
+                PumpUntil(Function() Staff.Fields.Count > 0)
+            End Sub)
+        Assert.Equal({"Id", "Name"}, Staff.Fields.Select(Function(x) x.FieldName))
     End Sub
 
 #End Region
