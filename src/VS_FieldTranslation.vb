@@ -157,7 +157,13 @@ Public Class VS_FieldTranslation
         End If
     End Sub
 
+    ''' <summary>
+    ''' CellEnter lays the edit box over the cell at the first click, so the second click of a
+    ''' double-click lands on the box: it is handed to the grid's double-click handler.
+    ''' </summary>
     Private Sub EditingControlMousedown(sender As Object, e As MouseEventArgs)
+        Dim At = DataGridViewTranslations.PointToClient(CType(sender, Control).PointToScreen(e.Location))
+        If e.Clicks = 2 Then DataGridViewTranslations_MouseDoubleClick(sender, New MouseEventArgs(e.Button, e.Clicks, At.X, At.Y, e.Delta))
     End Sub
     Private Sub SourceViewfilterEditingCOntrolMouseDown(sender As Object, e As MouseEventArgs)
     End Sub
@@ -501,6 +507,7 @@ Public Class VS_FieldTranslation
         If Not DataGridViewTranslations.BeginEdit(False) Then Return
         If TypeOf DataGridViewTranslations.EditingControl IsNot TextBox Then Return
         Dim TB = DirectCast(DataGridViewTranslations.EditingControl, TextBox)
+        If TB.TextLength = 0 Then Return
         Dim CharIndex = TB.GetCharIndexFromPosition(TB.PointToClient(MousePosition))
 
         Dim GetRight = TB.GetPositionFromCharIndex(TB.TextLength - 1)
@@ -516,6 +523,7 @@ Public Class VS_FieldTranslation
         If Not DataGridViewSourceView.BeginEdit(False) Then Return
         If TypeOf DataGridViewSourceView.EditingControl IsNot TextBox Then Return
         Dim TB = DirectCast(DataGridViewSourceView.EditingControl, TextBox)
+        If TB.TextLength = 0 Then Return
         Dim CharIndex = TB.GetCharIndexFromPosition(TB.PointToClient(MousePosition))
         TB.SelectionStart = CharIndex
 

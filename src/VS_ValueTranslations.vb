@@ -17,7 +17,9 @@ Public Class VS_ValueTranslations
                 FT.ValueTranslationList = FT.ValueTranslationList.OrderBy(Function(x) String.Join("|", x.TK1, x.TK2, x.TK3, x.TK4)).ToList
                 ' The binding reads the list through FT, so any in-place edit of the list needs
                 ' ResetBindings before the grid shows it.
-                DX.BindingSource = New BindingSource(FT, "ValueTranslationList")
+                ' Mono looks a data member up among the browsable properties only, and this one is not
+                ' browsable: there the list itself is bound.
+                DX.BindingSource = If(Type.GetType("Mono.Runtime") IsNot Nothing, New BindingSource(FT.ValueTranslationList, Nothing), New BindingSource(FT, "ValueTranslationList"))
                 DX.DataGridViewValueTranslations.DataSource = DX.BindingSource
                 DX.ShowDialog()
             End Using

@@ -335,6 +335,68 @@ Public Class ImportMigrationTests
 
 #End Region
 
+#Region "W8 Migration step: the translation editor"
+
+    ''' <summary>
+    ''' Opens a dialog the way the program does and works in it while it is open: a timer of this thread ticks in the
+    ''' dialog's own message loop. The dialog is closed after the work; a failure inside is raised here.
+    ''' </summary>
+    Private Shared Sub InDialog(Of T As System.Windows.Forms.Form)(Open As Action, Work As Action(Of T))
+        Dim Failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Using Watcher As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler Watcher.Tick, Sub()
+                                         Dim Dialog = System.Windows.Forms.Application.OpenForms.OfType(Of T).LastOrDefault(Function(x) x.Visible)
+                                         If Dialog Is Nothing Then Return
+                                         Watcher.Stop()
+                                         Try
+                                             Work(Dialog)
+                                         Catch ex As Exception
+                                             Failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                                         End Try
+                                         Dialog.Close()
+                                     End Sub
+            Watcher.Start()
+            Open()
+        End Using
+        Failure?.Throw()
+    End Sub
+
+    <Fact>
+    Public Sub TranslationEditor_KeepsWhatIsTypedIntoEmptyCells()
+        Dim Translation = PayrollMigration(NewScript()).Translation
+        Translation.FieldTranslations(1).SourceField_Expr = Nothing
+        InDialog(Of VS_FieldTranslation)(Sub() VS_FieldTranslation.ShowMe(Translation),
+            Sub(Dialog)
+                Dialog.TabControl_tablefilter.SelectedIndex = 1
+                ' Entering an empty cell opens its edit box; the text typed there stays when the user moves on.
+                For Each Grid In {Dialog.DataGridViewTranslations, Dialog.DataGridViewSourceView}
+                    Grid.CurrentCell = Grid.Rows(1).Cells(1)
+                    Grid.EditingControl.Text = If(Grid Is Dialog.DataGridViewSourceView, "<> ''", "[Employees].[Name]")
+                    Grid.CurrentCell = Grid.Rows(2).Cells(1)
+                Next
+            End Sub)
+        Assert.Equal("[Employees].[Name]", Translation.FieldTranslations(1).SourceField_Expr)
+        Assert.Equal("<> ''", Translation.SourceViewFields(1).Filter)
+    End Sub
+
+    <Fact>
+    Public Sub TranslationEditor_DoubleClickOnATranslationWithKeys_OpensItsValueTranslations()
+        Dim Translation = PayrollMigration(NewScript()).Translation
+        Dim Opened As String = Nothing
+        InDialog(Of VS_FieldTranslation)(Sub() VS_FieldTranslation.ShowMe(Translation),
+            Sub(Dialog)
+                Dim Grid = Dialog.DataGridViewTranslations
+                ' The first click enters the cell, which lays its edit box over it: the second click lands on the box.
+                Grid.CurrentCell = Grid.Rows(2).Cells(1)
+                Dim OnMouseDown = GetType(System.Windows.Forms.Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                InDialog(Of VS_ValueTranslations)(Sub() OnMouseDown.Invoke(Grid.EditingControl, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 2, 5, 5, 0)}),
+                                                  Sub(Values) Opened = Values.Text)
+            End Sub)
+        Assert.Equal(" Value Translations for CountryCode (2 rows)", Opened)
+    End Sub
+
+#End Region
+
 #Region "User SQL syntax check"
 
     <Fact>
