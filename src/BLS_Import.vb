@@ -179,7 +179,7 @@ Public Class BLS_Import
                 If tbl.IsTarget Then Continue For 'Never import the target
             End If
             If Not tbl.IsTarget Then 'Never import the target
-                tasks.Add(DXExtensions.FireAndTrack(Function(token) tbl.AsyncImportExportWithLock(_BLT_Table_BaseClass.EnumImportMode.ImportAll, token), $"Importing {tbl}", Nothing))
+                tasks.Add(DXExtensions.FireAndTrack(Function(token) tbl.AsyncImportExportWithLock(_BLT_Table_BaseClass.EnumImportMode.ImportAll, token), $"Importing {tbl}", CT))
             Else 'Reset the target, so that the Import Mode can be updated on the target
                 ' The target is never imported, only reset to an empty structure.
                 Await tbl.DXstatus.Reset(_BL_GenericItem_Interface.DXResetOptions.CreateWithNoData)

@@ -123,6 +123,26 @@ Public Class ImportMigrationTests
         Assert.Contains("CREATE TABLE dbo.[" & Template.ObjectName & "] ( [Id] NVARCHAR (MAX),[Id2] NVARCHAR (MAX),[Name] NVARCHAR (MAX)", Messages(Template))
     End Function
 
+    <Fact>
+    Public Async Function ImportStep_StartsNoTableImport_OnceItsRunIsStopped() As Task
+        Dim Script = NewScript()
+        Dim TextFile = Path.Combine(NewTempFolder(), "staff.csv")
+        File.WriteAllText(TextFile, "Id,Name" & vbLf & "1,Ann" & vbLf)
+        Dim ImportStep = CType(Script.AddToRegistry(New BLS_Import, BL_Project.EnumScenario.NewObject), BLS_Import)
+        Dim Table = CType(Script.AddToRegistry(New BLT_Text With {.FileName = TextFile, .HeaderType = BLT_Text.EnumHeaderType.SingleHeader, .Delimiter = BLT_Text.EnumDelimiters.Comma}, BL_Project.EnumScenario.NewObject), BLT_Text)
+        ImportStep.AddSourceTable(Table, Nothing)
+        Assert.True(Await Table.GetFields(Nothing))
+
+        ' Stop, or Abort of the step in the running tasks, cancels the step's token: the table imports go with it.
+        Dim Before = Messages(Table)
+        Using Stopped As New Threading.CancellationTokenSource
+            Stopped.Cancel()
+            Assert.False(Await BLS_Import.ImportTablesAsync(ImportStep, _BLT_Table_BaseClass.EnumImportMode.ImportAll, False, ImportStep.SourceTables, Stopped.Token))
+        End Using
+        Assert.Equal(Before, Messages(Table))
+        Assert.Contains("Import stopped due to", Messages(ImportStep))
+    End Function
+
     ''' <summary>
     ''' An Excel-made workbook: shared strings, row and cell references, a title row above the header.
     ''' </summary>
