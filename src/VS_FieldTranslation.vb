@@ -766,8 +766,17 @@ Public Class VS_FieldTranslation
         End If
     End Sub
 
-    Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem2.Click
+    ''' <summary>
+    ''' The migration's current joins as the step holds them: each source view field that has a join,
+    ''' under the join type. The migration's Display Joins shows them too.
+    ''' </summary>
+    Public Shared Sub ShowJoins(Translation As BL_Translation)
+        MessageBox.Show(String.Join(vbLf, From x In Translation.SourceViewFields Where NZ(x.JoinName, "").Trim > "" Select $"{x.FieldName} {x.JoinName}"), $"{Translation.JoinType} Joins")
+    End Sub
 
+    Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem2.Click
+        DataGridViewSourceView.CommitEdit(DataGridViewDataErrorContexts.Commit)
+        ShowJoins(MyBL)
     End Sub
 
     ''' <summary>

@@ -185,6 +185,7 @@ Partial Public Class VS_Migration
         e.Graphics.DrawLine(Pens.Blue, New Point(e.ClipRectangle.X, e.ClipRectangle.Y), New Point(e.ClipRectangle.X + 50, e.ClipRectangle.X + 50))
     End Sub
     Private Sub DisplayCurrentJoinsToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles DisplayCurrentJoinsToolStripMenuItem.Click
+        VS_FieldTranslation.ShowJoins(MyBL.Translation)
     End Sub
 
     Private Sub ButtonTargetTable_Click(sender As Object, e As EventArgs) Handles ButtonTargetTable.Click
