@@ -208,8 +208,9 @@ Partial Public Class VScriptWorker
             CompareWithThisObjectToolStripMenuItem.Visible = False
             ToolStripMenuItem1.Visible = True
             ' Reuses the clipboard result from the line above instead of reading the clipboard a
-            ' second time.
-            DisplayObjectInClipBardToolStripMenuItem.Visible = InsertFromClipBoardToolStripMenuItem.Visible
+            ' second time. Available holds the value set there; Visible reads False while the menu
+            ' is closed.
+            DisplayObjectInClipBardToolStripMenuItem.Visible = InsertFromClipBoardToolStripMenuItem.Available
         ElseIf SelectedItem Is Nothing Then
 
             ToolStripMenuItem1.Visible = False

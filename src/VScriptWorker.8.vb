@@ -64,6 +64,11 @@ Partial Public Class VScriptWorker
 #End Region
 
 
+    Private Async Sub CheckDatabaseToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CheckToolStripMenuItem.Click
+        ' The deep check reads the internal database's tables and removes those no object uses.
+        Await MyScript.MyIntDataConn.Check(True)
+    End Sub
+
     Private Async Sub SaveDatabaseAsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportToolStripMenuItem.Click
 
         'OverRidden

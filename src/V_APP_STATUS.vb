@@ -37,10 +37,14 @@ Public Class V_APP_STATUS
         ' With normal drawing, each item shows its ToString text.
         Me.ListBoxJobRunning.DrawMode = DrawMode.Normal
         RefreshScreen()
+        ' The timer refreshes the lists every second on this form's thread.
+        RTimer.SynchronizingObject = Me
+        AddHandler RTimer.Elapsed, AddressOf TimerTick
+        RTimer.Start()
 
         MiscUIUtilities.CenterAndSizeToMonitor(Me, 0.5, 0.4, 16)
     End Sub
-    Dim RTimer As New Timers.Timer
+    Dim RTimer As New Timers.Timer(1000)
     Public Sub RefreshScreen()
 
         ' Both lists are cleared first so repeated refreshes don't duplicate entries.

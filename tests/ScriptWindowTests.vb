@@ -693,6 +693,81 @@ Public Class ScriptWindowTests
 
 #End Region
 
+#Region "W8 Migration step"
+
+    <Fact>
+    Public Sub Joins_TypedInTheTranslationEditor_AreShownThereAndFromTheMigration()
+        Dim Folder = NewTempFolder()
+        OpenNewScript()
+        Dim ToLocalData = Window.MENU_AddNewMigration.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) Equals(x.Tag, GetType(BLTI_SQLLocalDB)))
+        Dim Migration = DirectCast(AddStep(ToLocalData, Window.DXProjectTreeView.Nodes(0), "Pay staff"), BLS_Migration)
+        For Each Source In {"Staff:Id,Name", "Pay:StaffId,Amount"}
+            Dim Table = New BLT_Text With {.ObjectName = Source.Split(":")(0), .FileName = Path.Combine(Folder, Source.Split(":")(0) & ".csv"), .HeaderType = BLT_Text.EnumHeaderType.SingleHeader, .Delimiter = BLT_Text.EnumDelimiters.Comma}
+            File.WriteAllText(Table.FileName, Source.Split(":")(1) & vbLf)
+            VScriptWorker.MyScript.AddToRegistry(Table, BL_Project.EnumScenario.NewObject)
+            Assert.True(Pump(Table.GetFields(CancellationToken.None)))
+            Migration.AddSourceTable(Table, CancellationToken.None)
+        Next
+        SelectNode(Node("Pay staff"))
+        Dim Form = DirectCast(Window.ConfigForm, VS_Migration)
+        Form.LeftJoinToolStripMenuItem.PerformClick()
+
+        ' The join typed into the empty Joins cell of the second table's field, then Translations > Show Joins.
+        Dim Shown As String = Nothing
+        InDialog(Of VS_FieldTranslation)(Form.MENU_TRANSLATIONS_EDIT,
+            Sub(Dialog)
+                Dialog.TabControl_tablefilter.SelectedIndex = 1
+                Dialog.DataGridViewSourceView.CurrentCell = Dialog.DataGridViewSourceView.Rows(2).Cells(2)
+                Dialog.DataGridViewSourceView.EditingControl.Text = "= [Staff].[Id]"
+                Shown = ClickForDialog(Dialog.ToolStripMenuItem2)
+            End Sub)
+        Assert.Equal("LeftJoin Joins: [Pay].[StaffId] = [Staff].[Id]", Shown)
+        ' Join Source tables > Display Joins of the migration shows the same.
+        Assert.Equal(Shown, ClickForDialog(Form.DisplayCurrentJoinsToolStripMenuItem))
+    End Sub
+
+#End Region
+
+#Region "W13 Running tasks, W14 Internal database, W15 Clipboard"
+
+    <Fact>
+    Public Sub RunningTasks_FollowTheTasksAsTheyStartAndEnd()
+        OpenNewScript()
+        Dim Done As Boolean
+        OnDialog = Sub(Dialog)
+                       OnDialog = Nothing
+                       Dim Jobs = Function() String.Join(", ", DirectCast(Dialog, V_APP_STATUS).ListBoxJobRunning.Items.Cast(Of Object))
+                       Dim Id = DX.Start(Function(Token) Task.Delay(-1, Token), "Waiting")
+                       PumpUntil(Function() Jobs().StartsWith("Waiting"), 10)
+                       DX.Cancel(Id)
+                       PumpUntil(Function() Jobs() = "No jobs currently running", 10)
+                       Done = True
+                   End Sub
+        ' A click on the status bar opens the running tasks.
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Window.CentralStatus, {EventArgs.Empty})
+        Assert.True(Done)
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseCheck_ReadsTheInternalDatabase()
+        OpenNewScript()
+        ' Process > Database > Check: the check reads the database's tables, which stops at the SQL Server here.
+        Click(Window.CheckToolStripMenuItem, Function() Messages(VScriptWorker.MyScript.MyIntDataConn).Contains("Unable to read table names"))
+        Assert.Contains("Unable to connect To SQL Server", Messages(DX.ScriptWorker))
+    End Sub
+
+    <Fact>
+    Public Sub CopiedStep_IsOfferedAndDisplayedFromTheClipboard()
+        OpenNewScript()
+        AddStep(Window.MENU_AddNewManualStep, Window.DXProjectTreeView.Nodes(0), "Tell HR")
+        Window.CopyToClipBoardToolStripMenuItem.PerformClick()
+        SelectNode(Node("Tell HR"))
+        Assert.True(Window.DisplayObjectInClipBardToolStripMenuItem.Available)
+        Assert.Contains("Tell HR", ClickForDialog(Window.DisplayObjectInClipBardToolStripMenuItem))
+    End Sub
+
+#End Region
+
 #Region "A script built in the window"
 
     ''' <summary>
