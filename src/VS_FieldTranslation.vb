@@ -157,13 +157,16 @@ Public Class VS_FieldTranslation
         End If
     End Sub
 
+    Private LeftClickedAt As Date
     ''' <summary>
     ''' CellEnter lays the edit box over the cell at the first click, so the second click of a
-    ''' double-click lands on the box: it is handed to the grid's double-click handler.
+    ''' double-click lands on the box: as a single click within the double-click time of the grid's
+    ''' click, or as a double-click when the box was open already. It is handed to the grid's
+    ''' double-click handler.
     ''' </summary>
     Private Sub EditingControlMousedown(sender As Object, e As MouseEventArgs)
         Dim At = DataGridViewTranslations.PointToClient(CType(sender, Control).PointToScreen(e.Location))
-        If e.Clicks = 2 Then DataGridViewTranslations_MouseDoubleClick(sender, New MouseEventArgs(e.Button, e.Clicks, At.X, At.Y, e.Delta))
+        If e.Button = MouseButtons.Left AndAlso (e.Clicks = 2 OrElse Now < LeftClickedAt.AddMilliseconds(SystemInformation.DoubleClickTime)) Then DataGridViewTranslations_MouseDoubleClick(sender, New MouseEventArgs(e.Button, 2, At.X, At.Y, e.Delta))
     End Sub
     Private Sub SourceViewfilterEditingCOntrolMouseDown(sender As Object, e As MouseEventArgs)
     End Sub
@@ -263,6 +266,7 @@ Public Class VS_FieldTranslation
                     DataGridViewTranslations.CurrentCell = DataGridViewTranslations.Rows(HitTest.RowIndex).Cells(HitTest.ColumnIndex)
                     Select Case e.Button
                         Case MouseButtons.Left
+                            LeftClickedAt = Now
                         Case MouseButtons.Right
                             MENU_TranslationContext.Show(DataGridViewTranslations, New Point(e.X, e.Y))
                     End Select
