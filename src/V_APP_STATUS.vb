@@ -36,15 +36,16 @@ Public Class V_APP_STATUS
     Private Sub V_STATUS_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' With normal drawing, each item shows its ToString text.
         Me.ListBoxJobRunning.DrawMode = DrawMode.Normal
+        ' The form's text colour, ActiveCaptionText, is white under Mono: the lists would show nothing.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then ForeColor = SystemColors.WindowText
         RefreshScreen()
-        ' The timer refreshes the lists every second on this form's thread.
-        RTimer.SynchronizingObject = Me
-        AddHandler RTimer.Elapsed, AddressOf TimerTick
+        ' The timer ticks on this form's thread: the lists follow the running tasks every second.
+        AddHandler RTimer.Tick, AddressOf TimerTick
         RTimer.Start()
 
         MiscUIUtilities.CenterAndSizeToMonitor(Me, 0.5, 0.4, 16)
     End Sub
-    Dim RTimer As New Timers.Timer(1000)
+    Dim RTimer As New Windows.Forms.Timer With {.Interval = 1000}
     Public Sub RefreshScreen()
 
         ' Both lists are cleared first so repeated refreshes don't duplicate entries.
