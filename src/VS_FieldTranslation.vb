@@ -157,7 +157,16 @@ Public Class VS_FieldTranslation
         End If
     End Sub
 
+    Private LeftClickedAt As Date
+    ''' <summary>
+    ''' CellEnter lays the edit box over the cell at the first click, so the second click of a
+    ''' double-click lands on the box: as a single click within the double-click time of the grid's
+    ''' click, or as a double-click when the box was open already. It is handed to the grid's
+    ''' double-click handler.
+    ''' </summary>
     Private Sub EditingControlMousedown(sender As Object, e As MouseEventArgs)
+        Dim At = DataGridViewTranslations.PointToClient(CType(sender, Control).PointToScreen(e.Location))
+        If e.Button = MouseButtons.Left AndAlso (e.Clicks = 2 OrElse Now < LeftClickedAt.AddMilliseconds(SystemInformation.DoubleClickTime)) Then DataGridViewTranslations_MouseDoubleClick(sender, New MouseEventArgs(e.Button, 2, At.X, At.Y, e.Delta))
     End Sub
     Private Sub SourceViewfilterEditingCOntrolMouseDown(sender As Object, e As MouseEventArgs)
     End Sub
@@ -257,6 +266,7 @@ Public Class VS_FieldTranslation
                     DataGridViewTranslations.CurrentCell = DataGridViewTranslations.Rows(HitTest.RowIndex).Cells(HitTest.ColumnIndex)
                     Select Case e.Button
                         Case MouseButtons.Left
+                            LeftClickedAt = Now
                         Case MouseButtons.Right
                             MENU_TranslationContext.Show(DataGridViewTranslations, New Point(e.X, e.Y))
                     End Select
@@ -501,6 +511,7 @@ Public Class VS_FieldTranslation
         If Not DataGridViewTranslations.BeginEdit(False) Then Return
         If TypeOf DataGridViewTranslations.EditingControl IsNot TextBox Then Return
         Dim TB = DirectCast(DataGridViewTranslations.EditingControl, TextBox)
+        If TB.TextLength = 0 Then Return
         Dim CharIndex = TB.GetCharIndexFromPosition(TB.PointToClient(MousePosition))
 
         Dim GetRight = TB.GetPositionFromCharIndex(TB.TextLength - 1)
@@ -516,6 +527,7 @@ Public Class VS_FieldTranslation
         If Not DataGridViewSourceView.BeginEdit(False) Then Return
         If TypeOf DataGridViewSourceView.EditingControl IsNot TextBox Then Return
         Dim TB = DirectCast(DataGridViewSourceView.EditingControl, TextBox)
+        If TB.TextLength = 0 Then Return
         Dim CharIndex = TB.GetCharIndexFromPosition(TB.PointToClient(MousePosition))
         TB.SelectionStart = CharIndex
 
@@ -758,8 +770,17 @@ Public Class VS_FieldTranslation
         End If
     End Sub
 
-    Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem2.Click
+    ''' <summary>
+    ''' The migration's current joins as the step holds them: each source view field that has a join,
+    ''' under the join type. The migration's Display Joins shows them too.
+    ''' </summary>
+    Public Shared Sub ShowJoins(Translation As BL_Translation)
+        MessageBox.Show(String.Join(vbLf, From x In Translation.SourceViewFields Where NZ(x.JoinName, "").Trim > "" Select $"{x.FieldName} {x.JoinName}"), $"{Translation.JoinType} Joins")
+    End Sub
 
+    Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem2.Click
+        DataGridViewSourceView.CommitEdit(DataGridViewDataErrorContexts.Commit)
+        ShowJoins(MyBL)
     End Sub
 
     ''' <summary>

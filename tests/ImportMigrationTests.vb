@@ -123,6 +123,26 @@ Public Class ImportMigrationTests
         Assert.Contains("CREATE TABLE dbo.[" & Template.ObjectName & "] ( [Id] NVARCHAR (MAX),[Id2] NVARCHAR (MAX),[Name] NVARCHAR (MAX)", Messages(Template))
     End Function
 
+    <Fact>
+    Public Async Function ImportStep_StartsNoTableImport_OnceItsRunIsStopped() As Task
+        Dim Script = NewScript()
+        Dim TextFile = Path.Combine(NewTempFolder(), "staff.csv")
+        File.WriteAllText(TextFile, "Id,Name" & vbLf & "1,Ann" & vbLf)
+        Dim ImportStep = CType(Script.AddToRegistry(New BLS_Import, BL_Project.EnumScenario.NewObject), BLS_Import)
+        Dim Table = CType(Script.AddToRegistry(New BLT_Text With {.FileName = TextFile, .HeaderType = BLT_Text.EnumHeaderType.SingleHeader, .Delimiter = BLT_Text.EnumDelimiters.Comma}, BL_Project.EnumScenario.NewObject), BLT_Text)
+        ImportStep.AddSourceTable(Table, Nothing)
+        Assert.True(Await Table.GetFields(Nothing))
+
+        ' Stop, or Abort of the step in the running tasks, cancels the step's token: the table imports go with it.
+        Dim Before = Messages(Table)
+        Using Stopped As New Threading.CancellationTokenSource
+            Stopped.Cancel()
+            Assert.False(Await BLS_Import.ImportTablesAsync(ImportStep, _BLT_Table_BaseClass.EnumImportMode.ImportAll, False, ImportStep.SourceTables, Stopped.Token))
+        End Using
+        Assert.Equal(Before, Messages(Table))
+        Assert.Contains("Import stopped due to", Messages(ImportStep))
+    End Function
+
     ''' <summary>
     ''' An Excel-made workbook: shared strings, row and cell references, a title row above the header.
     ''' </summary>
@@ -332,6 +352,71 @@ Public Class ImportMigrationTests
         Assert.Contains("Could not create Table", Messages(Migration.TargetTable))
         Assert.Contains("Translation failed as Target Table could not be created", Messages(Migration.Translation))
     End Function
+
+#End Region
+
+#Region "W8 Migration step: the translation editor"
+
+    ''' <summary>
+    ''' Opens a dialog the way the program does and works in it while it is open: a timer of this thread ticks in the
+    ''' dialog's own message loop. The dialog is closed after the work; a failure inside is raised here.
+    ''' </summary>
+    Private Shared Sub InDialog(Of T As System.Windows.Forms.Form)(Open As Action, Work As Action(Of T))
+        Dim Failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Using Watcher As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler Watcher.Tick, Sub()
+                                         Dim Dialog = System.Windows.Forms.Application.OpenForms.OfType(Of T).LastOrDefault(Function(x) x.Visible)
+                                         If Dialog Is Nothing Then Return
+                                         Watcher.Stop()
+                                         Try
+                                             Work(Dialog)
+                                         Catch ex As Exception
+                                             Failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                                         End Try
+                                         Dialog.Close()
+                                     End Sub
+            Watcher.Start()
+            Open()
+        End Using
+        Failure?.Throw()
+    End Sub
+
+    <Fact>
+    Public Sub TranslationEditor_KeepsWhatIsTypedIntoEmptyCells()
+        Dim Translation = PayrollMigration(NewScript()).Translation
+        Translation.FieldTranslations(1).SourceField_Expr = Nothing
+        InDialog(Of VS_FieldTranslation)(Sub() VS_FieldTranslation.ShowMe(Translation),
+            Sub(Dialog)
+                Dialog.TabControl_tablefilter.SelectedIndex = 1
+                ' Entering an empty cell opens its edit box; the text typed there stays when the user moves on.
+                For Each Grid In {Dialog.DataGridViewTranslations, Dialog.DataGridViewSourceView}
+                    Grid.CurrentCell = Grid.Rows(1).Cells(1)
+                    Grid.EditingControl.Text = If(Grid Is Dialog.DataGridViewSourceView, "<> ''", "[Employees].[Name]")
+                    Grid.CurrentCell = Grid.Rows(2).Cells(1)
+                Next
+            End Sub)
+        Assert.Equal("[Employees].[Name]", Translation.FieldTranslations(1).SourceField_Expr)
+        Assert.Equal("<> ''", Translation.SourceViewFields(1).Filter)
+    End Sub
+
+    <Fact>
+    Public Sub TranslationEditor_DoubleClickOnATranslationWithKeys_OpensItsValueTranslations()
+        Dim Translation = PayrollMigration(NewScript()).Translation
+        Dim Opened As String = Nothing
+        InDialog(Of VS_FieldTranslation)(Sub() VS_FieldTranslation.ShowMe(Translation),
+            Sub(Dialog)
+                Dim Grid = Dialog.DataGridViewTranslations
+                Dim Raise = Sub(Target As System.Windows.Forms.Control, Name As String, X As Integer, Y As Integer)
+                                GetType(System.Windows.Forms.Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, X, Y, 0)})
+                            End Sub
+                ' The first click enters the cell, which lays its edit box over it: the second click lands on the box.
+                Dim Cell = Grid.GetCellDisplayRectangle(1, 2, False)
+                Grid.CurrentCell = Grid.Rows(2).Cells(1)
+                Raise(Grid, "OnMouseClick", Cell.X + 5, Cell.Y + 5)
+                InDialog(Of VS_ValueTranslations)(Sub() Raise(Grid.EditingControl, "OnMouseDown", 5, 5), Sub(Values) Opened = Values.Text)
+            End Sub)
+        Assert.Equal(" Value Translations for CountryCode (2 rows)", Opened)
+    End Sub
 
 #End Region
 
