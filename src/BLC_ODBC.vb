@@ -91,7 +91,16 @@ Public Class BLC_ODBC
     <ComponentModel.Category("ODBC")>
     <ComponentModel.TypeConverter(GetType(V_PropertyGridCombo_ODBC_Connections))>
     <System.ComponentModel.Description("Enter and ODBC Connectionstring here. There are several sample strings in the dropdown list that can be used to connect to the ODBC servers.")>
+    <Xml.Serialization.XmlIgnore>
+    <Text.Json.Serialization.JsonIgnore>
     Public Property SEC___ConnectionString As String
+        Get
+            Return GetConnectionPropertiesfromCloud("EncryptedConnectionString")
+        End Get
+        Set(value As String)
+            SetConnectionProperties("EncryptedConnectionString", value)
+        End Set
+    End Property
 
     <Xml.Serialization.XmlIgnore>
     <Text.Json.Serialization.JsonIgnore>
@@ -108,7 +117,16 @@ Public Class BLC_ODBC
     <ComponentModel.DisplayName("Autoexecution #DX Statement for Password")>
     <ComponentModel.Category("ODBC")>
     <System.ComponentModel.Description("Do not enter password here! This is the #DX Statement that retrieves the Password for the SAP User during autoexecution, or if it is left empty, DX will ask the user to supply the password the first time it needs it.")>
+    <Xml.Serialization.XmlIgnore>
+    <Text.Json.Serialization.JsonIgnore>
     Public Property PWDDXSTatement As String
+        Get
+            Return GetConnectionPropertiesfromCloud("EncryptedPassword")
+        End Get
+        Set(value As String)
+            SetConnectionProperties("EncryptedPassword", value)
+        End Set
+    End Property
 
     <Xml.Serialization.XmlIgnore>
     <Text.Json.Serialization.JsonIgnore>
@@ -125,8 +143,7 @@ Public Class BLC_ODBC
                 Return SEC___ConnectionString
 
             Case "ENCRYPTEDPASSWORD"
-                ' This returns the password statement text exactly as stored, not a resolved
-                ' password.
+                ' This returns the password as entered in the connection's parameters.
                 Return Jelszo
 
             Case Else
@@ -146,14 +163,10 @@ Public Class BLC_ODBC
         ConnectionType = EnumConnectiontype.ODBC
         ConnectionKind = EnumConnectionKind.LocalDatabase
 
-        UserParameterList = {New ParameterKeyPair With {.Name = "URL", .ParameterMetadata = New SDParameterMetadata With {.Caption = "SFTP Server Address", .ParameterType = "Text", .Required = True, .DefaultValue = ""}},
-                    New ParameterKeyPair With {.Name = "UserName", .ParameterMetadata = New SDParameterMetadata With {.Caption = "Username", .ParameterType = "Text", .Required = True, .DefaultValue = ""}},
-                    New ParameterKeyPair With {.Name = "EncryptedPrivateKey", .ParameterMetadata = New SDParameterMetadata With {.Caption = "Private Key", .ParameterType = "Text", .Required = False, .DefaultValue = ""}},
-                    New ParameterKeyPair With {.Name = "Port", .ParameterMetadata = New SDParameterMetadata With {.Caption = "Port Number", .ParameterType = "Number", .Required = False, .DefaultValue = "22"}}}.ToList
+        ' The parameter names are the keys the connection string and password properties read.
+        UserParameterList = {New ParameterKeyPair With {.Name = "EncryptedConnectionString", .ParameterMetadata = New SDParameterMetadata With {.Caption = "ODBC Connection String", .ParameterType = "Text", .Required = True, .DefaultValue = ""}},
+                    New ParameterKeyPair With {.Name = "EncryptedPassword", .ParameterMetadata = New SDParameterMetadata With {.Caption = "Password part of the Connection String (e.g. Pwd=...)", .ParameterType = BL_USERConstants.EnumInputType.DXPassword.ToString, .Required = False, .DefaultValue = ""}}}.ToList
 
-        ' The defaults are #DX statements, which are resolved when used, not at construction.
-        SEC___ConnectionString = "#DX(ODBCConnection,EncryptedConnectionString)"
-        PWDDXSTatement = "#DX(ODBCConnection,EncryptedPassword)"
         ObjectName = "New " & TypeName
     End Sub
 
@@ -170,9 +183,8 @@ Public Class BLC_ODBC
     Public Overrides Function Connect(ConnectToServerOnly As Boolean, Optional ConnStringOverride As String = "") As Boolean
         Try
             ODBCConn = Nothing
-            ' The password statement text from Jelszo is appended unresolved after a semicolon.
-            ' For example, "DSN=Sales" and "#DX(ODBCConnection,EncryptedPassword)" become
-            ' "DSN=Sales;#DX(ODBCConnection,EncryptedPassword)".
+            ' The password part from Jelszo is appended after a semicolon. For example,
+            ' "DSN=Sales" and "Pwd=secret" become "DSN=Sales;Pwd=secret".
             ODBCConn = New OdbcConnection(String.Join(";", DXCP(SEC___ConnectionString, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), Jelszo))
             ODBCConn.ConnectionTimeout = DX.ScriptWorker.ConnectionTimeOutInSeconds
             ODBCConn.Open()

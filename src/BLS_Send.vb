@@ -352,9 +352,9 @@ Public Class BLS_Send_ODBC_SQL
                 MyCMD.Connection = Me.ODBCConn.ODBCConn
                 ' The timeout comes from a shared setting and is given in seconds.
                 MyCMD.CommandTimeout = DX.ScriptWorker.SQLTImeOutInSeconds
-                ' This check is case-sensitive. Any driver name not starting with "myodbc" is
-                ' treated as SQL Server.
-                IsMySQL = MyCMD.Connection.Driver.StartsWith("myodbc")
+                ' This check is case-sensitive. Any driver other than MySQL's ("myodbc...") and
+                ' MariaDB's ("...maodbc...") is treated as SQL Server.
+                IsMySQL = MyCMD.Connection.Driver.StartsWith("myodbc") OrElse MyCMD.Connection.Driver.Contains("maodbc")
                 If IsMySQL Then
                     SQLParts = New BLD_SQLParts(Me.MySendStep.MyScript, BLD_SQLParts.DBProvider.MySQL)
                 Else

@@ -175,10 +175,10 @@ Partial Public Class BLT_ODBC
                 Dim _SQLp As BLD_SQLParts
                 Dim _sp As String
                 Select Case True
-                    ' The prefix test is case-sensitive, so only drivers whose name starts with
-                    ' lowercase "myodbc" get MySQL syntax; every other driver gets SQL Server
-                    ' syntax.
-                    Case _sqlcmd.Connection.Driver.StartsWith("myodbc", StringComparison.CurrentCulture)
+                    ' MySQL's driver (name starting with lowercase "myodbc") and MariaDB's
+                    ' ("maodbc.dll", "libmaodbc.so") get MySQL syntax; every other driver gets SQL
+                    ' Server syntax.
+                    Case _sqlcmd.Connection.Driver.StartsWith("myodbc", StringComparison.CurrentCulture), _sqlcmd.Connection.Driver.Contains("maodbc")
                         _SQLp = New BLD_SQLParts(MyScript, BLD_SQLParts.DBProvider.MySQL)
                         _sp = "CALL " ' CALL STOREDPROCEDURE(parameterlist)
                     Case Else
@@ -238,7 +238,7 @@ Partial Public Class BLT_ODBC
                 Else
                     Dim _SQLPG As BLD_SQLParts
                     Select Case True
-                        Case _sqlcmd.Connection.Driver.StartsWith("myodbc", StringComparison.CurrentCulture)
+                        Case _sqlcmd.Connection.Driver.StartsWith("myodbc", StringComparison.CurrentCulture), _sqlcmd.Connection.Driver.Contains("maodbc")
                             _SQLPG = New BLD_SQLParts(MyScript, BLD_SQLParts.DBProvider.MySQL)
                         Case Else
                             _SQLPG = New BLD_SQLParts(MyScript, BLD_SQLParts.DBProvider.MSSQLServer)

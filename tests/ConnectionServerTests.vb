@@ -180,10 +180,16 @@ Public Class ConnectionServerTests
     Private Const OdbcPort As Integer = 3307
     Private Const OdbcConnectionString As String = "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3307;Database=citest;Uid=citest"
 
-    ''' <summary>The connection as a script keeps it: the connection string, and the password statement Connect appends.</summary>
-    Private Shared Function OdbcConnection() As BLC_ODBC
+    ''' <summary>
+    ''' The connection as Edit Input Parameters leaves it: its connection string, and the password part Connect
+    ''' appends, both stored encrypted in its parameter list.
+    ''' </summary>
+    Private Shared Function OdbcConnection(Optional ConnectionString As String = OdbcConnectionString, Optional Password As String = "Pwd=CiTestPw-1") As BLC_ODBC
         RequireServer(OdbcPort, "MariaDB (ODBC)")
-        Return New BLC_ODBC With {.SEC___ConnectionString = OdbcConnectionString, .PWDDXSTatement = "Pwd=CiTestPw-1"}
+        Dim Conn As New BLC_ODBC
+        Conn.SetConnectionProperties("EncryptedConnectionString", BL_DXSecurityAES.EncryptPassword(ConnectionString, "DX"))
+        If Password IsNot Nothing Then Conn.SetConnectionProperties("EncryptedPassword", BL_DXSecurityAES.EncryptPassword(Password, "DX"))
+        Return Conn
     End Function
 
     Private Shared Function QueryItems(SQL As String) As Object
@@ -211,6 +217,29 @@ Public Class ConnectionServerTests
     End Function
 
     <Fact>
+    Public Async Function ODBC_ConnectionStringOfTheInputParameters_ConnectsWithoutAPassword() As Task
+        Dim Conn = OdbcConnection(OdbcConnectionString & ";Pwd=CiTestPw-1", Nothing)
+        Await NewScript(Conn)
+
+        Assert.Equal({"EncryptedConnectionString", "EncryptedPassword"}, Conn.UserParameterList.Select(Function(p) p.Name))
+        Assert.True(Await Conn.Check(), Errors(Conn))
+        Assert.True(Conn.Connect(False), Errors(Conn))
+    End Function
+
+    <Fact>
+    Public Async Function ODBC_FieldsAndPreview_TakeMySQLSyntaxOnMariaDB() As Task
+        Dim Conn = OdbcConnection()
+        Dim Table As New BLT_ODBC With {.ODBCConn = Conn, .ODBCTableName = "citest.items"}
+        Await NewScript(Conn, Table)
+
+        Assert.True(Await Table.GetFields(CancellationToken.None), Errors(Table))
+        Assert.Equal({"id", "name", "qty", "price"}, Table.Fields.Select(Function(f) f.FieldName))
+        Using Rows = Await Table.Import(_BLT_Table_BaseClass.EnumImportMode.Preview, CancellationToken.None)
+            Assert.True(Rows IsNot Nothing AndAlso Rows.Rows.Count > 0, Errors(Table))
+        End Using
+    End Function
+
+    <Fact>
     Public Async Function ODBC_TableExport_BuildsTheUpdateOnTheServer_ThenNeedsTheInternalDatabase() As Task
         Dim Conn = OdbcConnection()
         Conn.ReadOnlyConnection = False
@@ -225,8 +254,7 @@ Public Class ConnectionServerTests
 
     <Fact>
     Public Async Function ODBC_WrongPassword_ConnectFailsAndTheImportGivesNothing() As Task
-        Dim Conn = OdbcConnection()
-        Conn.PWDDXSTatement = "Pwd=wrong"
+        Dim Conn = OdbcConnection(Password:="Pwd=wrong")
         Dim Table As New BLT_ODBC With {.ODBCConn = Conn, .ODBCTableName = "citest.items"}
         Await NewScript(Conn, Table)
 
