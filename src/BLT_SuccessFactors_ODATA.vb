@@ -319,6 +319,10 @@ Public Class BLT_SuccessFactors_ODATA
                         ' Reads the "Entity Name" column produced by GetSimpleMetadataFromModel.
                         ' Distinct after OrderBy keeps the sorted order.
                         MyColl.AddRange((From x In DT.Rows.OfType(Of DataRow)() Select EntityName = x("Entity Name").ToString).ToList.OrderBy(Function(x) x).Distinct)
+                    Else
+                        ' A failed fetch gives Nothing, not an empty list, so the dropdown does not
+                        ' keep it as the current list and fetches again.
+                        Return Nothing
                     End If
                 End Using
             End If
@@ -631,7 +635,7 @@ Public Class BLT_SuccessFactors_ODATA
             ' mode.
             Await GetFields(NewList, False, CT)
             Return Nothing
-        ElseIf IsMetadata = (p_mode = _BLT_Table_BaseClass.EnumImportMode.CheckOnly OrElse DXCP(Entity, DXStatement.ResolutionDepth.DxStatementsOnly, Nothing).StartsWith("$metadata", StringComparison.InvariantCultureIgnoreCase)) Then
+        ElseIf IsMetadata = (p_mode = _BLT_Table_BaseClass.EnumImportMode.CheckOnly OrElse NZ(DXCP(Entity, DXStatement.ResolutionDepth.DxStatementsOnly, Nothing), "").StartsWith("$metadata", StringComparison.InvariantCultureIgnoreCase)) Then
 
             Dim OdataSchema As IEdmModel = Await Me.ReadModelData(p_mode, CT)
             If OdataSchema Is Nothing Then Return Nothing

@@ -199,6 +199,13 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         Return True
     End Function
 
+    Public Overrides Sub PrepareForMaintenance()
+        ' Loads the dropdown values in the background; this returns without waiting for them.
+        DXExtensions.FireAndTrack(Function(token)
+                                      Return V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns.InitializeValuesAsync(Me)
+                                  End Function, "Get Metadata from SuccessFacotrs", Nothing)
+    End Sub
+
     <DebuggerStepThrough>
     Public Overrides Async Function GetFields(CT As CancellationToken) As Task(Of Boolean)
 
@@ -594,7 +601,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         If ODATAConnection Is Nothing Then Return Nothing
         ' Every Entity segment except the last is appended to the service root. For example,
         ' "a/b/EmpJob" gives SuccessFactorsURL + Preface + "a/b".
-        Dim x = DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).Split("/")
+        Dim x = DXC.NZ(DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").Split("/")
         Dim files As String = ""
         If x IsNot Nothing AndAlso x.Length > 1 Then files = String.Join("/", x.SkipLast(1))
         Dim MyUrl = BL_WebServices_Common.URLHelper(DXCP(ODATAConnection.SuccessFactorsURL, DXStatement.ResolutionDepth.DXStatementsOnly), DXCP(ODATAConnection.Preface, DXStatement.ResolutionDepth.DXStatementsOnly), files)

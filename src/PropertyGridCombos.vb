@@ -141,11 +141,11 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns
                     ' "*Job" ends with, "Emp*" starts with. "Emp*" matches "EmpJob" and
                     ' "EmpEmployment". A lone "*" trims to empty and matches everything.
                     Select Case True
-                        Case TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).StartsWith("*") And TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).EndsWith("*")
+                        Case NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), "").StartsWith("*") And NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), "").EndsWith("*")
                             MyList.AddRange(_cachedValues.Where(Function(x) UCase(x).Contains(UCase(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).Trim("*".ToCharArray())))).ToList)
-                        Case TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).StartsWith("*")
+                        Case NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), "").StartsWith("*")
                             MyList.AddRange(_cachedValues.Where(Function(x) UCase(x).EndsWith(UCase(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).TrimStart("*".ToCharArray())))).ToList)
-                        Case TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).EndsWith("*")
+                        Case NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), "").EndsWith("*")
                             MyList.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing).TrimEnd("*".ToCharArray())))).ToList)
                         Case Else
                             MyList.AddRange(_cachedValues)

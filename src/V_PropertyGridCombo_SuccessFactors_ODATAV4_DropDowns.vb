@@ -117,16 +117,16 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns
                     ' Cases are tested in order, so "*emp*" must be checked first or it would fall
                     ' into one of the single-star cases below.
                     Select Case True
-                        Case DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).StartsWith("*") And DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).EndsWith("*")
+                        Case DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").StartsWith("*") And DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").EndsWith("*")
                             ' Matching is case-insensitive through UCase; "*emp*" keeps every
                             ' cached name containing "EMP".
                             ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).Contains(UCase(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).Trim("*".ToCharArray())))).ToList)
                         ' A single leading or a single trailing star both filter by prefix once
                         ' the star is trimmed: "*Emp" and "Emp*" each keep names starting with
                         ' "EMP".
-                        Case DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).StartsWith("*")
+                        Case DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").StartsWith("*")
                             ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimStart("*".ToCharArray())))).ToList)
-                        Case DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).EndsWith("*")
+                        Case DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").EndsWith("*")
                             ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimEnd("*".ToCharArray())))).ToList)
                         ' With no star, the whole cached list is offered unfiltered.
                         Case Else
@@ -149,7 +149,7 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns
     Private Shared _cachedValues As List(Of String)
     Private Shared LastConnectionChange As DateTime
     Public Shared Async Function InitializeValuesAsync(ByVal DXObject As _BL_GENERICITem_BaseClass) As Task
-        If _cachedValues IsNot Nothing And LastConnectionChange = DirectCast(DXObject, BLT_SuccessFactors_ODATA).GenericConnection.ConfigLastChanged Then
+        If _cachedValues IsNot Nothing And LastConnectionChange = DirectCast(DXObject, BLT_SuccessFactors_ODATAV4).GenericConnection.ConfigLastChanged Then
 
         End If
         ' Records the connection's last configuration change time before fetching.
@@ -166,7 +166,6 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns
                 ' throws.
                 kr.Dispose()
             End Try
-            _cachedValues = Nothing
         End If
 
     End Function

@@ -115,6 +115,28 @@ Public Class ReplacementServerTests
         Conn.SetConnectionProperties("EncryptedPassword", BL_DXSecurityAES.EncryptPassword("Pw1", "DX"))
     End Sub
 
+    ''' <summary>
+    ''' The EntitySet choices the table's property grid offers once the table is opened for maintenance (VT_Edit_Table
+    ''' calls PrepareForMaintenance, whose metadata fetch runs in the background). A message box the list shows on
+    ''' an error is closed.
+    ''' </summary>
+    Private Shared Function EntitySets(Table As _BLT_Table_BaseClass) As List(Of String)
+        Table.PrepareForMaintenance()
+        Dim Until = Date.UtcNow.AddSeconds(30)
+        Do While DX.Count() > 0 AndAlso Date.UtcNow < Until
+            Thread.Sleep(50)
+        Loop
+        Using Closer As New Timer(Sub() System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList.ForEach(Sub(f) f.BeginInvoke(New Action(AddressOf f.Close))), Nothing, 3000, 1000),
+              Grid As New System.Windows.Forms.PropertyGrid With {.SelectedObject = Table}
+            Dim Root = Grid.SelectedGridItem
+            Do While Root.Parent IsNot Nothing
+                Root = Root.Parent
+            Loop
+            Dim Entity = Root.GridItems.Cast(Of System.Windows.Forms.GridItem).SelectMany(Function(c) c.GridItems.Cast(Of System.Windows.Forms.GridItem)).Single(Function(x) x.Label = "EntitySet")
+            Return Entity.PropertyDescriptor.Converter.GetStandardValues(CType(Entity, System.ComponentModel.ITypeDescriptorContext)).Cast(Of String).ToList
+        End Using
+    End Function
+
     Private Shared Function ODataTable(Script As BL_Project, Port As Integer, Entity As String) As BLT_SuccessFactors_ODATA
         Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATA, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATA)
         SetODataConnection(Conn, Port)
@@ -146,6 +168,23 @@ Public Class ReplacementServerTests
                 Assert.Equal({"userId", "lastName", "salary"}, DT.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
                 Assert.Equal({"u1001", "u1002", "u1004", "u1005"}, Column(DT, "userId"))
                 Assert.Equal("4100.50", DT.Rows(1)("salary"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ODataV2_NewTable_OffersTheEntitySetsOnceItsConnectionIsSet_AndImportsTheChosenOne()
+        Dim Port = FreePort()
+        Using Server = StartServer("odata", Port, "--user sfadmin --password Pw1 --company ACME")
+            Dim Table = ODataTable(NewScript(), Port, Nothing)
+            Table.ODATAConnection.SuccessFactorsURL = Nothing
+            Assert.Empty(EntitySets(Table))
+
+            SetODataConnection(Table.ODATAConnection, Port)
+            Assert.Equal({"EmpJob", "User"}, EntitySets(Table))
+            Table.Entity = "EmpJob"
+            Using DT = Run(Function() Table.Import(_BLT_Table_BaseClass.EnumImportMode.ImportAll, CancellationToken.None))
+                Assert.True(DT IsNot Nothing AndAlso DT.Rows.Count > 0, Messages(Table))
             End Using
         End Using
     End Sub
@@ -222,6 +261,20 @@ Public Class ReplacementServerTests
                 Assert.Equal({"u1002"}, Column(DT, "userId"))
                 Assert.Equal("0.8", DT.Rows(0)("fte"))
             End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ODataV4_NewTable_OffersTheEntitySets()
+        Dim Port = FreePort()
+        Using Server = StartServer("odata", Port, "--user sfadmin --password Pw1 --company ACME")
+            Dim Script = NewScript()
+            Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATAV4)
+            SetODataConnection(Conn, Port)
+            Dim Table = CType(Script.AddToRegistry(New BLT_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLT_SuccessFactors_ODATAV4)
+            Table.ODATAConnection = Conn
+
+            Assert.Equal({"<No metadata accessed yet>", "EmpJob", "User"}, EntitySets(Table))
         End Using
     End Sub
 
