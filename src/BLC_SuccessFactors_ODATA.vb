@@ -7,36 +7,18 @@ Imports System.Text.Json.Serialization
 Imports System.Xml.Serialization
 
 ''' <summary>
-''' Connection to a SuccessFactors OData V2 service. Server, user and credentials come from the
-''' cloud Connection object's parameters; the service path (Preface) and the authentication type
-''' are kept in the script. Requests authenticate either with Basic user credentials or with an
-''' OAuth2 SAML 2.0 bearer assertion that is built and signed locally and exchanged at
-''' /oauth/token for an access token.
+''' What the SuccessFactors OData V2 and V4 connections share (BLC_SuccessFactors_ODATA below,
+''' BLC_SuccessFactors_ODATAV4). Server, user and credentials come from the cloud Connection
+''' object's parameters; the service path (Preface) and the authentication type are kept in the
+''' script. Requests authenticate either with Basic user credentials or with an OAuth2 SAML 2.0
+''' bearer assertion that is built and signed locally and exchanged at /oauth/token for an access
+''' token. Each version gives its own object type, type name, connection type and Preface (default
+''' and dropdown); the two stay separate types, so a table's connection list offers only its own.
 ''' </summary>
-Public Class BLC_SuccessFactors_ODATA
+Public MustInherit Class _BLC_SuccessFactors_ODATA_BaseClass
     Inherits _BLC_Connection_BaseClass
 
 #Region "Base properties"
-    <Browsable(False)>
-    <JsonIgnore()>
-    <XmlIgnore()>
-    Public Overrides ReadOnly Property objecttype As String
-        Get
-            Return ConstObjectType
-        End Get
-    End Property
-
-    Public Const ConstObjectType As String = "DXCODATA"
-    Public Const ConstTypeName As String = "SuccessFactors OData Connection"
-
-    <Browsable(False)>
-    <JsonIgnore()>
-    Public Overrides ReadOnly Property TypeName As String
-        Get
-            Return _Typename
-        End Get
-    End Property
-
     <Browsable(False)>
     <JsonIgnore()>
     Public Overrides ReadOnly Property Version As String
@@ -90,7 +72,6 @@ Public Class BLC_SuccessFactors_ODATA
         End Set
     End Property
 
-    Private _Typename As String
     Private _Version As String
     Private _image As Image
     Private _ConnectionType As EnumConnectiontype
@@ -119,11 +100,7 @@ Public Class BLC_SuccessFactors_ODATA
         End Set
     End Property
 
-    <DisplayName("Preface")>
-    <Category("SuccessFactors ODATA")>
-    <Description("Path of the OData service on the API Server, e.g. '/odata/v2/'")>
-    <TypeConverter(GetType(V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns))>
-    Public Property Preface As String = "/odata/v2/"
+    Public MustOverride Property Preface As String
 
     <Xml.Serialization.XmlType("SuccessFactorsODATAAuthenticationType")>
     Public Enum AuthenticationType
@@ -245,11 +222,9 @@ Public Class BLC_SuccessFactors_ODATA
 #End Region
 
 #Region "Constructors"
-    Public Sub New()
-        _Typename = ConstTypeName
+    Protected Sub New()
         _Version = "2016/001"
         _image = My.Resources.SDResources.Successfactors
-        ConnectionType = EnumConnectiontype.OData
         ConnectionKind = EnumConnectionKind.CloudObject
         ' Each Name is the key the property accessors above read and write.
         UserParameterList = New List(Of ParameterKeyPair) From {
@@ -261,7 +236,7 @@ Public Class BLC_SuccessFactors_ODATA
             New ParameterKeyPair With {.Name = "Certificate", .ParameterMetadata = New SDParameterMetadata With {.Caption = "OAuth Certificate", .ParameterType = "Text", .Required = False, .DefaultValue = ""}},
             New ParameterKeyPair With {.Name = "EncryptedPrivateKey", .ParameterMetadata = New SDParameterMetadata With {.Caption = "OAuth Private Key", .ParameterType = "Text", .Required = False, .DefaultValue = ""}}
         }
-        ' TypeName reads _Typename, so this must come after it is set.
+        ' TypeName is the version's constant, so it can be read before its constructor runs.
         ObjectName = "New " & TypeName
     End Sub
 #End Region
@@ -377,4 +352,41 @@ Public Class BLC_SuccessFactors_ODATA
         End Property
     End Class
 #End Region
+End Class
+
+''' <summary>
+''' Connection to a SuccessFactors OData V2 service.
+''' </summary>
+Public Class BLC_SuccessFactors_ODATA
+    Inherits _BLC_SuccessFactors_ODATA_BaseClass
+
+    <Browsable(False)>
+    <JsonIgnore()>
+    <XmlIgnore()>
+    Public Overrides ReadOnly Property objecttype As String
+        Get
+            Return ConstObjectType
+        End Get
+    End Property
+
+    Public Const ConstObjectType As String = "DXCODATA"
+    Public Const ConstTypeName As String = "SuccessFactors OData Connection"
+
+    <Browsable(False)>
+    <JsonIgnore()>
+    Public Overrides ReadOnly Property TypeName As String
+        Get
+            Return ConstTypeName
+        End Get
+    End Property
+
+    <DisplayName("Preface")>
+    <Category("SuccessFactors ODATA")>
+    <Description("Path of the OData service on the API Server, e.g. '/odata/v2/'")>
+    <TypeConverter(GetType(V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns))>
+    Public Overrides Property Preface As String = "/odata/v2/"
+
+    Public Sub New()
+        ConnectionType = EnumConnectiontype.OData
+    End Sub
 End Class

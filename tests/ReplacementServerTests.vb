@@ -278,6 +278,20 @@ Public Class ReplacementServerTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ODataV2AndV4_Connections_StayApartByType()
+        Dim Script = NewScript()
+        Dim V2 = Script.AddToRegistry(New BLC_SuccessFactors_ODATA With {.ObjectName = "SF2"}, BL_Project.EnumScenario.NewObject)
+        Dim V4 = Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4 With {.ObjectName = "SF4"}, BL_Project.EnumScenario.NewObject)
+
+        ' A table's connection list (V_DXCollections) lists the script's objects of its connection property's type.
+        Assert.Same(V2, Script.GetObjects(GetType(BLC_SuccessFactors_ODATA)).Single)
+        Assert.Same(V4, Script.GetObjects(GetType(BLC_SuccessFactors_ODATAV4)).Single)
+        Assert.Equal({"BLC_SuccessFactors_ODATA", "BLC_SuccessFactors_ODATAV4"}, BL_Reflection.FindClassesByNameAndMethod("BLC", "Connect").Select(Function(t) t.Name).Where(Function(n) n.Contains("SuccessFactors")).OrderBy(Function(n) n))
+        Dim Back = CType(DXXML.DeSerializeDXObject_from_String(DXXML.SerializeDXObject_to_String(V4), GetType(BLC_SuccessFactors_ODATAV4)), BLC_SuccessFactors_ODATAV4)
+        Assert.Equal({"/learning/public-api/odatav4/", "DXCODATAV4"}, {Back.Preface, Back.objecttype})
+    End Sub
+
 #End Region
 
 #Region "SAP"
