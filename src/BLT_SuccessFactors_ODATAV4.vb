@@ -200,10 +200,10 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
     End Function
 
     Public Overrides Sub PrepareForMaintenance()
-        ' Loads the dropdown values in the background; this returns without waiting for them.
-        DXExtensions.FireAndTrack(Function(token)
-                                      Return V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns.InitializeValuesAsync(Me)
-                                  End Function, "Get Metadata from SuccessFacotrs", Nothing)
+        ' Loads the dropdown values; this returns without waiting for them. It starts on the caller,
+        ' which holds the table's lock while it is maintained (VT_Edit_Table), so the lock
+        ' InitializeValuesAsync takes is granted (a background task would be refused it).
+        Dim Loading As Task = V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns.InitializeValuesAsync(Me)
     End Sub
 
     <DebuggerStepThrough>

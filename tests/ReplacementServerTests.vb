@@ -116,16 +116,19 @@ Public Class ReplacementServerTests
     End Sub
 
     ''' <summary>
-    ''' The EntitySet choices the table's property grid offers once the table is opened for maintenance (VT_Edit_Table
-    ''' calls PrepareForMaintenance, whose metadata fetch runs in the background). A message box the list shows on
-    ''' an error is closed.
+    ''' The EntitySet choices the table's property grid offers once the table is opened for maintenance: VT_Edit_Table
+    ''' locks the table and calls PrepareForMaintenance, whose metadata fetch runs in the background (V2) or under the
+    ''' table's lock (V4). A message box the list shows on an error is closed.
     ''' </summary>
     Private Shared Function EntitySets(Table As _BLT_Table_BaseClass) As List(Of String)
+        Dim Lock As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
+        Assert.True(LockManagement.LockObject(Table, Lock, TaskContext.GetCurrentTaskId))
         Table.PrepareForMaintenance()
         Dim Until = Date.UtcNow.AddSeconds(30)
-        Do While DX.Count() > 0 AndAlso Date.UtcNow < Until
+        Do While (DX.Count() > 0 OrElse LockManagement.GetLockDetails(Table).Recursion > 1) AndAlso Date.UtcNow < Until
             Thread.Sleep(50)
         Loop
+        Lock.Dispose()
         Using Closer As New Timer(Sub() System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList.ForEach(Sub(f) f.BeginInvoke(New Action(AddressOf f.Close))), Nothing, 3000, 1000),
               Grid As New System.Windows.Forms.PropertyGrid With {.SelectedObject = Table}
             Dim Root = Grid.SelectedGridItem
