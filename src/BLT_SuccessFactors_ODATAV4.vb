@@ -199,6 +199,13 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         Return True
     End Function
 
+    Public Overrides Sub PrepareForMaintenance()
+        ' Loads the dropdown values; this returns without waiting for them. It starts on the caller,
+        ' which holds the table's lock while it is maintained (VT_Edit_Table), so the lock
+        ' InitializeValuesAsync takes is granted (a background task would be refused it).
+        Dim Loading As Task = V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns.InitializeValuesAsync(Me)
+    End Sub
+
     <DebuggerStepThrough>
     Public Overrides Async Function GetFields(CT As CancellationToken) As Task(Of Boolean)
 
@@ -594,7 +601,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         If ODATAConnection Is Nothing Then Return Nothing
         ' Every Entity segment except the last is appended to the service root. For example,
         ' "a/b/EmpJob" gives SuccessFactorsURL + Preface + "a/b".
-        Dim x = DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).Split("/")
+        Dim x = DXC.NZ(DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").Split("/")
         Dim files As String = ""
         If x IsNot Nothing AndAlso x.Length > 1 Then files = String.Join("/", x.SkipLast(1))
         Dim MyUrl = BL_WebServices_Common.URLHelper(DXCP(ODATAConnection.SuccessFactorsURL, DXStatement.ResolutionDepth.DXStatementsOnly), DXCP(ODATAConnection.Preface, DXStatement.ResolutionDepth.DXStatementsOnly), files)

@@ -115,6 +115,31 @@ Public Class ReplacementServerTests
         Conn.SetConnectionProperties("EncryptedPassword", BL_DXSecurityAES.EncryptPassword("Pw1", "DX"))
     End Sub
 
+    ''' <summary>
+    ''' The EntitySet choices the table's property grid offers once the table is opened for maintenance: VT_Edit_Table
+    ''' locks the table and calls PrepareForMaintenance, whose metadata fetch runs in the background (V2) or under the
+    ''' table's lock (V4). A message box the list shows on an error is closed.
+    ''' </summary>
+    Private Shared Function EntitySets(Table As _BLT_Table_BaseClass) As List(Of String)
+        Dim Lock As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
+        Assert.True(LockManagement.LockObject(Table, Lock, TaskContext.GetCurrentTaskId))
+        Table.PrepareForMaintenance()
+        Dim Until = Date.UtcNow.AddSeconds(30)
+        Do While (DX.Count() > 0 OrElse LockManagement.GetLockDetails(Table).Recursion > 1) AndAlso Date.UtcNow < Until
+            Thread.Sleep(50)
+        Loop
+        Lock.Dispose()
+        Using Closer As New Timer(Sub() System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList.ForEach(Sub(f) f.BeginInvoke(New Action(AddressOf f.Close))), Nothing, 3000, 1000),
+              Grid As New System.Windows.Forms.PropertyGrid With {.SelectedObject = Table}
+            Dim Root = Grid.SelectedGridItem
+            Do While Root.Parent IsNot Nothing
+                Root = Root.Parent
+            Loop
+            Dim Entity = Root.GridItems.Cast(Of System.Windows.Forms.GridItem).SelectMany(Function(c) c.GridItems.Cast(Of System.Windows.Forms.GridItem)).Single(Function(x) x.Label = "EntitySet")
+            Return Entity.PropertyDescriptor.Converter.GetStandardValues(CType(Entity, System.ComponentModel.ITypeDescriptorContext)).Cast(Of String).ToList
+        End Using
+    End Function
+
     Private Shared Function ODataTable(Script As BL_Project, Port As Integer, Entity As String) As BLT_SuccessFactors_ODATA
         Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATA, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATA)
         SetODataConnection(Conn, Port)
@@ -146,6 +171,23 @@ Public Class ReplacementServerTests
                 Assert.Equal({"userId", "lastName", "salary"}, DT.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
                 Assert.Equal({"u1001", "u1002", "u1004", "u1005"}, Column(DT, "userId"))
                 Assert.Equal("4100.50", DT.Rows(1)("salary"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ODataV2_NewTable_OffersTheEntitySetsOnceItsConnectionIsSet_AndImportsTheChosenOne()
+        Dim Port = FreePort()
+        Using Server = StartServer("odata", Port, "--user sfadmin --password Pw1 --company ACME")
+            Dim Table = ODataTable(NewScript(), Port, Nothing)
+            Table.ODATAConnection.SuccessFactorsURL = Nothing
+            Assert.Empty(EntitySets(Table))
+
+            SetODataConnection(Table.ODATAConnection, Port)
+            Assert.Equal({"EmpJob", "User"}, EntitySets(Table))
+            Table.Entity = "EmpJob"
+            Using DT = Run(Function() Table.Import(_BLT_Table_BaseClass.EnumImportMode.ImportAll, CancellationToken.None))
+                Assert.True(DT IsNot Nothing AndAlso DT.Rows.Count > 0, Messages(Table))
             End Using
         End Using
     End Sub
@@ -223,6 +265,34 @@ Public Class ReplacementServerTests
                 Assert.Equal("0.8", DT.Rows(0)("fte"))
             End Using
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ODataV4_NewTable_OffersTheEntitySets()
+        Dim Port = FreePort()
+        Using Server = StartServer("odata", Port, "--user sfadmin --password Pw1 --company ACME")
+            Dim Script = NewScript()
+            Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATAV4)
+            SetODataConnection(Conn, Port)
+            Dim Table = CType(Script.AddToRegistry(New BLT_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLT_SuccessFactors_ODATAV4)
+            Table.ODATAConnection = Conn
+
+            Assert.Equal({"<No metadata accessed yet>", "EmpJob", "User"}, EntitySets(Table))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ODataV2AndV4_Connections_StayApartByType()
+        Dim Script = NewScript()
+        Dim V2 = Script.AddToRegistry(New BLC_SuccessFactors_ODATA With {.ObjectName = "SF2"}, BL_Project.EnumScenario.NewObject)
+        Dim V4 = Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4 With {.ObjectName = "SF4"}, BL_Project.EnumScenario.NewObject)
+
+        ' A table's connection list (V_DXCollections) lists the script's objects of its connection property's type.
+        Assert.Same(V2, Script.GetObjects(GetType(BLC_SuccessFactors_ODATA)).Single)
+        Assert.Same(V4, Script.GetObjects(GetType(BLC_SuccessFactors_ODATAV4)).Single)
+        Assert.Equal({"BLC_SuccessFactors_ODATA", "BLC_SuccessFactors_ODATAV4"}, BL_Reflection.FindClassesByNameAndMethod("BLC", "Connect").Select(Function(t) t.Name).Where(Function(n) n.Contains("SuccessFactors")).OrderBy(Function(n) n))
+        Dim Back = CType(DXXML.DeSerializeDXObject_from_String(DXXML.SerializeDXObject_to_String(V4), GetType(BLC_SuccessFactors_ODATAV4)), BLC_SuccessFactors_ODATAV4)
+        Assert.Equal({"/learning/public-api/odatav4/", "DXCODATAV4"}, {Back.Preface, Back.objecttype})
     End Sub
 
 #End Region
