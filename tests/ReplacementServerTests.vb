@@ -148,6 +148,14 @@ Public Class ReplacementServerTests
         Return Table
     End Function
 
+    Private Shared Function ODataV4Table(Script As BL_Project, Port As Integer, Entity As String) As BLT_SuccessFactors_ODATAV4
+        Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATAV4)
+        SetODataConnection(Conn, Port)
+        Dim Table = CType(Script.AddToRegistry(New BLT_SuccessFactors_ODATAV4 With {.Entity = Entity}, BL_Project.EnumScenario.NewObject), BLT_SuccessFactors_ODATAV4)
+        Table.ODATAConnection = Conn
+        Return Table
+    End Function
+
     <Fact>
     Public Sub ODataV2_EntitiesFieldsAndImport_FollowThePagesWithSelectAndFilter()
         Dim Port = FreePort()
@@ -246,11 +254,7 @@ Public Class ReplacementServerTests
     Public Sub ODataV4_EntitiesFieldsAndImport_ReadTheV4Service()
         Dim Port = FreePort()
         Using Server = StartServer("odata", Port, "--user sfadmin --password Pw1 --company ACME")
-            Dim Script = NewScript()
-            Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATAV4)
-            SetODataConnection(Conn, Port)
-            Dim Table = CType(Script.AddToRegistry(New BLT_SuccessFactors_ODATAV4 With {.Entity = "EmpJob"}, BL_Project.EnumScenario.NewObject), BLT_SuccessFactors_ODATAV4)
-            Table.ODATAConnection = Conn
+            Dim Table = ODataV4Table(NewScript(), Port, "EmpJob")
 
             Assert.Equal({"EmpJob", "User"}, Run(Function() Table.GetListOfTables(CancellationToken.None)))
 
@@ -271,11 +275,7 @@ Public Class ReplacementServerTests
     Public Sub ODataV4_NewTable_OffersTheEntitySets()
         Dim Port = FreePort()
         Using Server = StartServer("odata", Port, "--user sfadmin --password Pw1 --company ACME")
-            Dim Script = NewScript()
-            Dim Conn = CType(Script.AddToRegistry(New BLC_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLC_SuccessFactors_ODATAV4)
-            SetODataConnection(Conn, Port)
-            Dim Table = CType(Script.AddToRegistry(New BLT_SuccessFactors_ODATAV4, BL_Project.EnumScenario.NewObject), BLT_SuccessFactors_ODATAV4)
-            Table.ODATAConnection = Conn
+            Dim Table = ODataV4Table(NewScript(), Port, Nothing)
 
             Assert.Equal({"<No metadata accessed yet>", "EmpJob", "User"}, EntitySets(Table))
         End Using
