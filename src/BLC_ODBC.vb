@@ -180,6 +180,14 @@ Public Class BLC_ODBC
         Return True
     End Function
 
+    ''' <summary>
+    ''' MySQL's driver (name starting with lowercase "myodbc") and MariaDB's ("maodbc.dll", "libmaodbc.so")
+    ''' take MySQL syntax; every other driver takes SQL Server syntax.
+    ''' </summary>
+    Public Shared Function IsMySQLDriver(Driver As String) As Boolean
+        Return Driver.StartsWith("myodbc", StringComparison.CurrentCulture) OrElse Driver.Contains("maodbc")
+    End Function
+
     Public Overrides Function Connect(ConnectToServerOnly As Boolean, Optional ConnStringOverride As String = "") As Boolean
         Try
             ODBCConn = Nothing

@@ -352,9 +352,7 @@ Public Class BLS_Send_ODBC_SQL
                 MyCMD.Connection = Me.ODBCConn.ODBCConn
                 ' The timeout comes from a shared setting and is given in seconds.
                 MyCMD.CommandTimeout = DX.ScriptWorker.SQLTImeOutInSeconds
-                ' This check is case-sensitive. Any driver other than MySQL's ("myodbc...") and
-                ' MariaDB's ("...maodbc...") is treated as SQL Server.
-                IsMySQL = MyCMD.Connection.Driver.StartsWith("myodbc") OrElse MyCMD.Connection.Driver.Contains("maodbc")
+                IsMySQL = BLC_ODBC.IsMySQLDriver(MyCMD.Connection.Driver)
                 If IsMySQL Then
                     SQLParts = New BLD_SQLParts(Me.MySendStep.MyScript, BLD_SQLParts.DBProvider.MySQL)
                 Else

@@ -175,10 +175,7 @@ Partial Public Class BLT_ODBC
                 Dim _SQLp As BLD_SQLParts
                 Dim _sp As String
                 Select Case True
-                    ' MySQL's driver (name starting with lowercase "myodbc") and MariaDB's
-                    ' ("maodbc.dll", "libmaodbc.so") get MySQL syntax; every other driver gets SQL
-                    ' Server syntax.
-                    Case _sqlcmd.Connection.Driver.StartsWith("myodbc", StringComparison.CurrentCulture), _sqlcmd.Connection.Driver.Contains("maodbc")
+                    Case BLC_ODBC.IsMySQLDriver(_sqlcmd.Connection.Driver)
                         _SQLp = New BLD_SQLParts(MyScript, BLD_SQLParts.DBProvider.MySQL)
                         _sp = "CALL " ' CALL STOREDPROCEDURE(parameterlist)
                     Case Else
@@ -238,7 +235,7 @@ Partial Public Class BLT_ODBC
                 Else
                     Dim _SQLPG As BLD_SQLParts
                     Select Case True
-                        Case _sqlcmd.Connection.Driver.StartsWith("myodbc", StringComparison.CurrentCulture), _sqlcmd.Connection.Driver.Contains("maodbc")
+                        Case BLC_ODBC.IsMySQLDriver(_sqlcmd.Connection.Driver)
                             _SQLPG = New BLD_SQLParts(MyScript, BLD_SQLParts.DBProvider.MySQL)
                         Case Else
                             _SQLPG = New BLD_SQLParts(MyScript, BLD_SQLParts.DBProvider.MSSQLServer)
