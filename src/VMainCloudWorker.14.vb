@@ -162,6 +162,7 @@ Partial Public Class VMainCloudWorker
             ' An empty entry or a cancelled InputBox switches the filter back to Mine.
             If u = "" Then
                 MineCombobox.SelectedItem = Const_ComboMine
+                MineCombobox_SelectedIndexChanged(sender, e)
                 Return
             End If
             ' Whitespace is trimmed around each name, so " a , b " becomes "a,b".

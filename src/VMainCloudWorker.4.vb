@@ -66,6 +66,10 @@ Partial Public Class VMainCloudWorker
                     End If
                 Next
                 If Await BL_UserParameterInput.GetInput(CustKey.Partition, SDParameterList, Not IsOK, Nothing) Then
+                    ' The typed values go back into the parent's own pairs (the node tags), which the save sends.
+                    For i = 0 To SDParameterList.Count - 1
+                        CType(CurrentNode.Nodes(i).Tag, ParameterKeyPair).Value = SDParameterList(i).Value
+                    Next
                     Await ExecutableParams.ParentSSObjectKey.Save(False)
                     ' The node is reloaded so the tree shows the saved list rather than the
                     ' in-memory copies.

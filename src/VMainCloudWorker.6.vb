@@ -48,6 +48,7 @@ Partial Public Class VMainCloudWorker
                     Dim ViewCol As ViewCollection = CType(MyNodeTag, ViewCollection)
                     Edit = (ViewCol.CollectionType = EnumCollectType.SDObjectInputParameters)
                     CanView = (ViewCol.CollectionType = EnumCollectType.SDObjectInputParameters)
+                    EditParam = Edit
                     Delete = False
                     IsExecutable = False
                     CloneThisObjectAndScript = False

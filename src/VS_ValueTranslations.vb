@@ -23,6 +23,8 @@ Public Class VS_ValueTranslations
                 DX.DataGridViewValueTranslations.DataSource = DX.BindingSource
                 DX.ShowDialog()
             End Using
+            ' Mono's grid adds an empty translation whenever its new row becomes current.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then FT.ValueTranslationList.RemoveAll(Function(x) String.Concat(x.TK1, x.TK2, x.TK3, x.TK4, x.Value) = "")
             Dim MD5AfterChange As String = DXJSON.MSerialize(FT)
 
             If MD5AfterChange <> MD5BeforeforChange Then
@@ -118,6 +120,12 @@ Public Class VS_ValueTranslations
         End If
     End Sub
 
+
+    Private Sub DataGridViewValueTranslations_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridViewValueTranslations.CellEndEdit
+        ' Mono's grid leaves the translation it added for its new row pending, and cancels it (and
+        ' fails) when the user moves on to the next new row.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then BindingSource.EndEdit()
+    End Sub
 
     Private Sub DataGridViewValueTranslations_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles DataGridViewValueTranslations.DataError
         e.Cancel = True

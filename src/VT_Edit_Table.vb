@@ -115,6 +115,9 @@ Public Class VT_Edit_Table
         Me.BS.DataSource = Me.MyDXTable.Fields
 
 
+        ' Mono binds the columns to the fields only when the grid's DataSource is set, and the
+        ' designer set it while BS was still empty.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then DataGridViewFields.DataSource = Nothing
         DataGridViewFields.DataSource = BS
 
         B_Filter = New Binding("Text", MyDXTable, "Filter")
@@ -176,6 +179,12 @@ Public Class VT_Edit_Table
 
     Private Sub BS_AddingNew(sender As Object, e As AddingNewEventArgs) Handles BS.AddingNew
 
+    End Sub
+
+    Private Sub DataGridViewFields_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridViewFields.CellEndEdit
+        ' Mono's grid leaves the field it added for its new row pending, and cancels it (and
+        ' fails) when Return moves on to the next new row.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then BS.EndEdit()
     End Sub
 
     Private Sub DataGridViewConstants_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles DataGridViewFields.DataError

@@ -116,6 +116,22 @@ Public Class CloudWindowTests
     End Sub
 
     <Fact>
+    Public Sub C3_ByUser_LeftEmpty_AppliesIOwnOrChangedAgain()
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim ChooseByUser = Sub(Typed As String)
+                               W.MineCombobox.SelectedItem = W.MineCombobox.Items.Cast(Of Object).First(Function(x) x.ToString = "By User ...")
+                               RunHandlerAtTheScreen(W, Sub() W.GetType.GetMethod("MineCombobox_SelectedIndexChanged", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(W, {W.MineCombobox, EventArgs.Empty}), Typed)
+                           End Sub
+        ChooseByUser("nobody@example.com")
+        Assert.Equal("nobody@example.com", W.CurrentView.FilterUser)
+        Assert.Empty(W.TreeViewCustomer.Nodes(0).Nodes.Cast(Of TreeNode).Where(Function(x) x.Tag IsNot Nothing))
+        ChooseByUser("")
+        Assert.Equal("I own Or changed", W.MineCombobox.SelectedItem.ToString)
+        Assert.Equal(CloudUser, W.CurrentView.FilterUser)
+        Assert.Equal({"Demo Customer"}, Texts(W.TreeViewCustomer.Nodes(0).Nodes))
+    End Sub
+
+    <Fact>
     Public Sub C3_TheAdminView_DoesNotFilterByDate_AndTheOtherViewsKeepTheirDateFilter()
         Dim W = OpenWindow(DemoCustomerKey)
         RunHandler(Sub() W.ToolStripMenuItem_AdminView.PerformClick())
@@ -348,6 +364,32 @@ Public Class CloudWindowTests
     End Sub
 
     <Fact>
+    Public Sub C9_EditParameterValue_OnAScheduleInputParameters_SavesBothTypedValues()
+        Dim Key = NewScheduledProcess("Two Parameters")
+        Dim Process = Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly))
+        For Each Name In {"Country", "Year"}
+            Process.InputParamaters.Add(New ParameterKeyPair With {.Name = Name, .Value = "old", .ParameterMetadata = New SDParameterMetadata With {.ParameterType = "Text", .Visibility = True}})
+        Next
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Key.Save(False)))
+        Dim W = OpenWindow(DemoCustomerKey)
+        RunHandler(Sub() W.ToolStripMenuItem_AdminView.PerformClick())
+        Dim ProcessNode As New TreeNode With {.Tag = Key}
+        W.TreeViewCustomer.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Scheduled Process Types").Nodes.Add(ProcessNode)
+        Assert.True(Run(Function() W.FinishAddedNodeRecursive(ProcessNode)))
+        Dim Inputs = ProcessNode.Nodes.Cast(Of TreeNode).First(Function(x) x.Text = "Input Parameters")
+        Assert.True(Run(Function() W.FinishAddedNodeRecursive(Inputs)))
+
+        ' Edit Parameter Value on the Input Parameters node: the customer's default parameter makes the lists differ,
+        ' the user goes on (Yes) and types both values.
+        W.TreeViewCustomer.SelectedNode = Inputs
+        Assert.True(RunMenuFor(W, Inputs))
+        Assert.True(W.EditParameterValueToolStripMenuItem1.Available)
+        RunHandlerAtTheScreen(W, Sub() W.EditParameterValueToolStripMenuItem1.PerformClick(), "Yes", "APAC", "2026")
+        Assert.Equal({"APAC", "2026"}, Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).InputParamaters.Select(Function(x) x.Value))
+        Assert.Equal({"APAC", "2026"}, Inputs.Nodes.Cast(Of TreeNode).Select(Function(x) CType(x.Tag, ParameterKeyPair).Value))
+    End Sub
+
+    <Fact>
     Public Sub C10_ExecuteInTheCloud_SubmitsAProcess_ThatTheProcessViewListsAndThatCanBeCanceled()
         Dim Key = NewScheduledProcess("Run Hello")
         ' Execute In the Cloud, without the parameter dialog.
@@ -556,8 +598,13 @@ Public Class CloudWindowTests
                                   If Dialog Is Nothing OrElse Not Seen.Add(Dialog) Then Return
                                   Dim Parameters = TryCast(Dialog, VUserParameterInput)
                                   If Parameters IsNot Nothing Then
-                                      Parameters.TLP_Main.GetControlFromPosition(1, 0).Controls(0).Text = Answers.Dequeue
+                                      For Row = 0 To Parameters.UCs.Count - 1
+                                          Parameters.TLP_Main.GetControlFromPosition(1, Row).Controls(0).Text = Answers.Dequeue
+                                      Next
                                       Parameters.ToolStripButtonOK.PerformClick()
+                                  ElseIf Answers.Count > 0 AndAlso Answers.Peek = "Yes" Then
+                                      Answers.Dequeue()
+                                      Dialog.DialogResult = DialogResult.Yes
                                   Else
                                       Dim Input = Dialog.Controls.OfType(Of TextBox).FirstOrDefault
                                       If Input IsNot Nothing Then Input.Text = Answers.Dequeue

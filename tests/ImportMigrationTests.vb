@@ -418,6 +418,17 @@ Public Class ImportMigrationTests
         Assert.Equal(" Value Translations for CountryCode (2 rows)", Opened)
     End Sub
 
+    <Fact>
+    Public Sub ValueTranslations_TwoPairsTypedIntoTheNewRow_AreKeptAndTranslate()
+        Dim Translation = PayrollMigration(NewScript()).Translation
+        Dim CountryCode = Translation.FieldTranslations(2)
+        CountryCode.ValueTranslationList.Clear()
+        ' In the new row: the key, Tab, the value, Tab, twice.
+        InDialog(Of VS_ValueTranslations)(Sub() VS_ValueTranslations.ShowMe(Translation, CountryCode),
+            Sub(Dialog) TypeIntoNewRow(Dialog.DataGridViewValueTranslations, Dialog.TK1.Index, System.Windows.Forms.Keys.Tab, "Germany", "DE", "France", "FR"))
+        Assert.Contains("(CASE WHEN [Employees].[Country] = N'Germany' THEN 'DE' WHEN [Employees].[Country] = N'France' THEN 'FR' END)", Translation.GetSQL())
+    End Sub
+
 #End Region
 
 #Region "User SQL syntax check"

@@ -738,16 +738,7 @@ Public Class ScriptWindowTests
 
         ' Parameters > Design: in the grid's new row, type a name and press Return, twice.
         InDialog(Of V_EditConstants)(Window.DesignParametersToolStripMenuItem,
-            Sub(Dialog)
-                Dim Grid = Dialog.DataGridViewDXConstants
-                Dim ProcessDialogKey = GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                Grid.CurrentCell = Grid.Rows(Grid.NewRowIndex).Cells(Dialog.ConstantName.Index)
-                For Each Name In {"Region", "Year"}
-                    Grid.BeginEdit(True)
-                    Grid.EditingControl.Text = Name
-                    ProcessDialogKey.Invoke(Grid, {Keys.Enter})
-                Next
-            End Sub)
+            Sub(Dialog) TypeIntoNewRow(Dialog.DataGridViewDXConstants, Dialog.ConstantName.Index, Keys.Enter, "Region", "Year"))
         Assert.Equal({"Region", "Year"}, VScriptWorker.MyScript.UserConstants.Select(Function(x) x.Key))
 
         InDialog(Of VUserParameterInput)(Window.DisplayParametersToolStripMenuItem,
@@ -850,6 +841,22 @@ Public Class ScriptWindowTests
                 PumpUntil(Function() Staff.Fields.Count > 0)
             End Sub)
         Assert.Equal({"Id", "Name"}, Staff.Fields.Select(Function(x) x.FieldName))
+    End Sub
+
+    <Fact>
+    Public Sub TableEditing_TwoNewFieldsTypedWithReturn_AreKept()
+        OpenNewScript()
+        BuildScriptInWindow(NewTempFolder())
+        Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
+        SelectNode(Node("Read staff"))
+        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
+        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
+        Application.DoEvents()
+
+        ' Table Fields: in the grid's new row, type a field name and press Return, twice.
+        InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
+            Sub(Dialog) TypeIntoNewRow(Dialog.DataGridViewFields, Dialog.FieldName.Index, Keys.Enter, "Dept", "Email"))
+        Assert.Equal({"Id", "Name", "Dept", "Email"}, Staff.Fields.Select(Function(x) x.FieldName))
     End Sub
 
 #End Region

@@ -68,6 +68,19 @@ Public Module TestSupport
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' Types each text into a grid as a user does: the first into the given column of the grid's new row, each ended
+    ''' with the key given (Return or Tab), which moves on to the next cell.
+    ''' </summary>
+    Public Sub TypeIntoNewRow(Grid As System.Windows.Forms.DataGridView, Column As Integer, EndKey As System.Windows.Forms.Keys, ParamArray Texts As String())
+        Dim ProcessDialogKey = GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Grid.CurrentCell = Grid.Rows(Grid.NewRowIndex).Cells(Column)
+        For Each Typed In Texts
+            Grid.BeginEdit(True)
+            Grid.EditingControl.Text = Typed
+            ProcessDialogKey.Invoke(Grid, {EndKey})
+        Next
+    End Sub
 End Module
 
 ''' <summary>
