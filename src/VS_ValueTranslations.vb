@@ -121,9 +121,9 @@ Public Class VS_ValueTranslations
     End Sub
 
 
-    Private Sub DataGridViewValueTranslations_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridViewValueTranslations.CellEndEdit
-        ' Mono's grid leaves the translation it added for its new row pending, and cancels it (and
-        ' fails) when the user moves on to the next new row.
+    Private Sub DataGridViewValueTranslations_UserAddedRow(sender As Object, e As DataGridViewRowEventArgs) Handles DataGridViewValueTranslations.UserAddedRow
+        ' Mono's grid leaves the translation it adds for its new row pending, and cancels it (and
+        ' fails) when the user moves on; kept at once, it stays, and an empty one is dropped on closing.
         If Type.GetType("Mono.Runtime") IsNot Nothing Then BindingSource.EndEdit()
     End Sub
 

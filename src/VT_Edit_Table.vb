@@ -181,9 +181,9 @@ Public Class VT_Edit_Table
 
     End Sub
 
-    Private Sub DataGridViewFields_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridViewFields.CellEndEdit
-        ' Mono's grid leaves the field it added for its new row pending, and cancels it (and
-        ' fails) when Return moves on to the next new row.
+    Private Sub DataGridViewFields_UserAddedRow(sender As Object, e As DataGridViewRowEventArgs) Handles DataGridViewFields.UserAddedRow
+        ' Mono's grid leaves the field it adds for its new row pending, and cancels it (and fails)
+        ' when the user moves on; kept at once, it stays, and an empty one is dropped on closing.
         If Type.GetType("Mono.Runtime") IsNot Nothing Then BS.EndEdit()
     End Sub
 

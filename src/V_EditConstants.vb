@@ -64,9 +64,9 @@ Public Class V_EditConstants
 
     End Sub
 
-    Private Sub DataGridViewDXConstants_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridViewDXConstants.CellEndEdit
-        ' Mono's grid leaves the parameter it added for its new row pending, and cancels it (and
-        ' fails) when Return moves on to the next new row.
+    Private Sub DataGridViewDXConstants_UserAddedRow(sender As Object, e As DataGridViewRowEventArgs) Handles DataGridViewDXConstants.UserAddedRow
+        ' Mono's grid leaves the parameter it adds for its new row pending, and cancels it (and
+        ' fails) when the user moves on; kept at once, it stays, and an empty one is dropped on closing.
         If Type.GetType("Mono.Runtime") IsNot Nothing Then BS_Constants.EndEdit()
     End Sub
 

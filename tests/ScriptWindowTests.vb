@@ -844,10 +844,11 @@ Public Class ScriptWindowTests
     End Sub
 
     <Fact>
-    Public Sub TableEditing_TwoNewFieldsTypedWithReturn_AreKept()
+    Public Sub TableEditing_TwoFieldsTypedIntoAnEmptyTable_AreKept()
         OpenNewScript()
         BuildScriptInWindow(NewTempFolder())
         Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
+        Staff.Fields.Clear()
         SelectNode(Node("Read staff"))
         Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
         ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
@@ -856,7 +857,7 @@ Public Class ScriptWindowTests
         ' Table Fields: in the grid's new row, type a field name and press Return, twice.
         InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
             Sub(Dialog) TypeIntoNewRow(Dialog.DataGridViewFields, Dialog.FieldName.Index, Keys.Enter, "Dept", "Email"))
-        Assert.Equal({"Id", "Name", "Dept", "Email"}, Staff.Fields.Select(Function(x) x.FieldName))
+        Assert.Equal({"Dept", "Email"}, Staff.Fields.Select(Function(x) x.FieldName))
     End Sub
 
 #End Region

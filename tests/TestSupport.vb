@@ -69,16 +69,22 @@ Public Module TestSupport
     End Function
 
     ''' <summary>
-    ''' Types each text into a grid as a user does: the first into the given column of the grid's new row, each ended
-    ''' with the key given (Return or Tab), which moves on to the next cell.
+    ''' Types each text into a grid as a user does: a click on the given column of the grid's new row (Tab moves on to
+    ''' that column if the click leaves an earlier one current), then each text ended with the key given (Return or Tab).
     ''' </summary>
     Public Sub TypeIntoNewRow(Grid As System.Windows.Forms.DataGridView, Column As Integer, EndKey As System.Windows.Forms.Keys, ParamArray Texts As String())
-        Dim ProcessDialogKey = GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Grid.CurrentCell = Grid.Rows(Grid.NewRowIndex).Cells(Column)
+        Dim GridMethod = Function(Name As String) GetType(System.Windows.Forms.DataGridView).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim Cell = Grid.GetCellDisplayRectangle(Column, Grid.NewRowIndex, False)
+        Dim Click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, Cell.X + 5, Cell.Y + 5, 0)
+        GridMethod("OnMouseDown").Invoke(Grid, {Click})
+        GridMethod("OnMouseUp").Invoke(Grid, {Click})
+        Do While Grid.CurrentCell.ColumnIndex < Column
+            GridMethod("ProcessDialogKey").Invoke(Grid, {System.Windows.Forms.Keys.Tab})
+        Loop
         For Each Typed In Texts
             Grid.BeginEdit(True)
             Grid.EditingControl.Text = Typed
-            ProcessDialogKey.Invoke(Grid, {EndKey})
+            GridMethod("ProcessDialogKey").Invoke(Grid, {EndKey})
         Next
     End Sub
 End Module
