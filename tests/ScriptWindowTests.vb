@@ -793,16 +793,25 @@ Public Class ScriptWindowTests
 
 #Region "W11 Table editing"
 
+    ''' <summary>
+    ''' Selects the import step "Read staff" that BuildScriptInWindow adds and, in its form, the source table Staff, as
+    ''' its Table > Edit item needs; the step's form is returned.
+    ''' </summary>
+    Private Function SelectStaffTable() As VS_Import
+        SelectNode(Node("Read staff"))
+        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
+        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
+        Application.DoEvents()
+        Return ImportForm
+    End Function
+
     <Fact>
     Public Sub TableEditing_FromTheImportStep_UpdatesMovesAndIncludesFields()
         Dim Folder = NewTempFolder()
         OpenNewScript()
         BuildScriptInWindow(Folder)
         Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
-        SelectNode(Node("Read staff"))
-        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
-        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
-        Application.DoEvents()
+        Dim ImportForm = SelectStaffTable()
         Dim Changed = Staff.ConfigLastChanged
         File.WriteAllText(Staff.FileName, "Id,Name,Dept" & vbLf & "1,Ann,HR" & vbLf)
 
@@ -829,10 +838,7 @@ Public Class ScriptWindowTests
         BuildScriptInWindow(NewTempFolder())
         Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
         Staff.Fields.Clear()
-        SelectNode(Node("Read staff"))
-        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
-        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
-        Application.DoEvents()
+        Dim ImportForm = SelectStaffTable()
 
         ' Table > Get Fields > Update Fields reads the fields and shows them on the Table Fields tab.
         InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
@@ -849,10 +855,7 @@ Public Class ScriptWindowTests
         BuildScriptInWindow(NewTempFolder())
         Dim Staff = DirectCast(VScriptWorker.MyScript.GetObjects(GetType(BLT_Text)).Single, BLT_Text)
         Staff.Fields.Clear()
-        SelectNode(Node("Read staff"))
-        Dim ImportForm = DirectCast(Window.ConfigForm, VS_Import)
-        ImportForm.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Staff").Selected = True
-        Application.DoEvents()
+        Dim ImportForm = SelectStaffTable()
 
         ' Table Fields: in the grid's new row, type a field name and press Return, twice.
         InDialog(Of VT_Edit_Table)(ImportForm.MENU_SourceTable_Edit,
