@@ -185,7 +185,7 @@ echo "web     http://127.0.0.1:$WEB_PORT/index.html chromium=/usr/bin/chromium c
 
 # --- Email: exim on 127.0.0.1:587, STARTTLS, AUTH PLAIN/LOGIN, every message into one maildir ------------------------
 M="$S/mail"
-mkdir -p "$M/spool" "$M/log" "$M/Maildir"
+mkdir -p "$M/spool" "$M/log" "$M/Maildir/new" "$M/Maildir/cur" "$M/Maildir/tmp"
 cp "$S/ca/server.crt" "$S/ca/server.key" "$M/"
 chown -R Debian-exim: "$M"
 chmod -R a+rX "$M/Maildir"
