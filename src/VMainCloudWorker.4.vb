@@ -49,15 +49,16 @@ Partial Public Class VMainCloudWorker
                 If CustKey Is Nothing Then Exit Sub
                 Dim PL As List(Of ParameterKeyPair) = Await ParameterKeyPair.GetMergedParameters(CurrentRecord.ParentSSObjectKey, If(ExecutableParams.CollectionType = EnumCollectType.SDObjectInputParameters, False, True), Nothing)
                 ' Name and type are joined per parameter and compared in order, so "AText,BNumber"
-                ' against "BNumber,AText" counts as a mismatch.
-                If String.Join(",", PL.Select(Function(x) $"{x.Name}{x.ParameterMetadata?.ParameterType}")) <> String.Join(",", SDParameterList.Select(Function(x) $"{x.Name}{x.ParameterMetadata?.ParameterType}")) Then
+                ' against "BNumber,AText" counts as a mismatch. A list whose owner has no script (a
+                ' customer's defaults) has nothing to compare with, as in the branch above.
+                If PL IsNot Nothing AndAlso String.Join(",", PL.Select(Function(x) $"{x.Name}{x.ParameterMetadata?.ParameterType}")) <> String.Join(",", SDParameterList.Select(Function(x) $"{x.Name}{x.ParameterMetadata?.ParameterType}")) Then
                     ' Only Yes continues; any other answer abandons the edit.
                     If MessageBox.Show("Parameters do not match with existing parameters. You can only edit those parameters that match the current list. Please adjust the list manually by adding missing parameters, or removing extra ones", "Mismatch", MessageBoxButtons.YesNo) <> DialogResult.Yes Then
                         Exit Sub
                     End If
                 End If
                 For Each pair In SDParameterList
-                    Dim PSource As ParameterKeyPair = PL.Find(Function(x) x.Name = pair.Name)
+                    Dim PSource As ParameterKeyPair = PL?.Find(Function(x) x.Name = pair.Name)
                     ' A parameter the script no longer defines keeps its own metadata.
                     If PSource Is Nothing Then
                         Continue For

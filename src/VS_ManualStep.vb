@@ -54,6 +54,12 @@ Public Class VS_ManualStep
 
     End Sub
 
+    Private Sub RichTextBox_description_MouseDown(sender As Object, e As MouseEventArgs) Handles RichTextBox_description.MouseDown
+        ' Under Mono a click into the box of this docked (not top-level) form does not give it the
+        ' keyboard focus.
+        If Not RichTextBox_description.Focused Then RichTextBox_description.Focus()
+    End Sub
+
     Private Sub RichTextBox_description_Enter(sender As Object, e As EventArgs) Handles RichTextBox_description.Enter
         ControlReadyForUserChanges = True
 

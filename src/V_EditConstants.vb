@@ -88,32 +88,38 @@ Public Class V_EditConstants
         If DataGridViewDXConstants.ContainsFocus = False Then Exit Sub
         ' The new-row placeholder has no bound item yet, so it is not checked.
         If DataGridViewDXConstants.NewRowIndex = e.RowIndex Then Exit Sub
-        Dim MyRow As DataGridViewRow = DataGridViewDXConstants.Rows(e.RowIndex)
-        Dim ItemName As String = NZ(MyRow.Cells(0).Value, "").ToString
+        e.Cancel = Not IsValidConstantName(e.RowIndex, NZ(DataGridViewDXConstants.Rows(e.RowIndex).Cells(0).Value, "").ToString)
+    End Sub
+
+    Private Sub DataGridViewDXConstants_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs) Handles DataGridViewDXConstants.CellValidating
+        ' Mono's grid never raises RowValidating, so there a name is checked when its edited cell is
+        ' left; the typed name is not yet the cell's value.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso e.ColumnIndex = 0 Then e.Cancel = Not IsValidConstantName(e.RowIndex, NZ(e.FormattedValue, "").ToString)
+    End Sub
+
+    Private Function IsValidConstantName(RowIndex As Integer, ItemName As String) As Boolean
+        Dim MyRow As DataGridViewRow = DataGridViewDXConstants.Rows(RowIndex)
         If MyRow.IsNewRow = False And ItemName.Trim = "" Then
             MessageBox.Show("Name cannot be empty")
-            e.Cancel = True
-            Exit Sub
+            Return False
         End If
         ' A name matches another entry only if that entry sits at a different list position, which
         ' assumes grid row order equals list order.
-        Dim DoesItExist As Boolean = DX_BindingList.Any(Function(x) x.Key = ItemName And DX_BindingList.IndexOf(x) <> e.RowIndex)
+        Dim DoesItExist As Boolean = DX_BindingList.Any(Function(x) x.Key = ItemName And DX_BindingList.IndexOf(x) <> RowIndex)
         If DoesItExist Then
             MessageBox.Show("Cannot insert duplicate constant names", "Duplicate Constant Name")
-            e.Cancel = True
-            Exit Sub
+            Return False
         End If
         ' And binds tighter than Or, so a leading # is rejected on every row, while a leading @ is
         ' rejected only on editable rows. ItemName(0) is in range because empty names were
         ' rejected above.
         If MyRow.ReadOnly = False And ItemName(0) = "@" Or ItemName(0) = "#" Then
             MessageBox.Show("Incorrect Constant Name (it may not start with @ or #)")
-            e.Cancel = True
-            Exit Sub
+            Return False
         End If
-        Exit Sub
+        Return True
 
-    End Sub
+    End Function
     Private Sub DataGridViewDXScriplets_RowValidating(sender As Object, e As DataGridViewCellCancelEventArgs)
 
     End Sub
@@ -277,8 +283,10 @@ Public Class V_EditConstants
         Dim name As Object = DataGridViewDXConstants.Rows(DataGridViewDXConstants.CurrentCell.RowIndex).Cells(0).Value
         Dim MyResult As DialogResult = MessageBox.Show($"Are you sure you want to delete Parameter '{name}' ", "Confirm Deletion", MessageBoxButtons.YesNoCancel)
         Select Case MyResult
-            ' Removing the grid row also removes the item from the bound project list.
-            Case DialogResult.Yes : Me.DataGridViewDXConstants.Rows.RemoveAt(DataGridViewDXConstants.CurrentCell.RowIndex)
+            ' The row's open edit is dropped and the item is removed through the binding source, which
+            ' removes it from the project list and the grid: under Mono a bound grid's Rows.RemoveAt
+            ' removes only its own row, and an edit left open is written into the row that moves up.
+            Case DialogResult.Yes : DataGridViewDXConstants.CancelEdit() : Me.BS_Constants.RemoveAt(DataGridViewDXConstants.CurrentCell.RowIndex)
             Case Else : Exit Sub
         End Select
 

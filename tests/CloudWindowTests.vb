@@ -364,6 +364,27 @@ Public Class CloudWindowTests
     End Sub
 
     <Fact>
+    Public Sub C9_EditParameterValue_OnCustomerDefaultParameters_SavesBothTypedValues()
+        ' A customer has no script to compare its default parameters with: both are asked for as text. Region ends
+        ' as the seed has it, which other tests use.
+        Dim Org = Run(Function() SSObjectKey.GetObjectKey(DemoCustomerKey).ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.LocalOrCloud))
+        Org.InputParamaters = New List(Of ParameterKeyPair) From {New ParameterKeyPair With {.Name = "Region", .Value = "US"}, New ParameterKeyPair With {.Name = "Language", .Value = "en"}}
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Org.MyObjectKey.Save(False)))
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() Customer.Expand())
+        Dim Defaults = Customer.Nodes(1)
+        W.TreeViewCustomer.SelectedNode = Defaults
+        Assert.True(RunMenuFor(W, Defaults))
+        Assert.True(W.EditParameterValueToolStripMenuItem1.Available)
+        Dim NewValues As New Dictionary(Of String, String) From {{"Region", "EU"}, {"Language", "de"}}
+        ' The dialog shows the parameters in the tree's order.
+        RunHandlerAtTheScreen(W, Sub() W.EditParameterValueToolStripMenuItem1.PerformClick(), Defaults.Nodes.Cast(Of TreeNode).Select(Function(x) NewValues(CType(x.Tag, ParameterKeyPair).Name)).ToArray)
+        Assert.Equal(NewValues, Run(Function() Org.MyObjectKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.CloudOnly)).InputParamaters.ToDictionary(Function(x) x.Name, Function(x) x.Value))
+        Assert.Equal(NewValues, Defaults.Nodes.Cast(Of TreeNode).Select(Function(x) CType(x.Tag, ParameterKeyPair)).ToDictionary(Function(x) x.Name, Function(x) x.Value))
+    End Sub
+
+    <Fact>
     Public Sub C9_EditParameterValue_OnAScheduleInputParameters_SavesBothTypedValues()
         Dim Key = NewScheduledProcess("Two Parameters")
         Dim Process = Run(Function() Key.ToSSObjectAsync(Of ScheduledProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly))

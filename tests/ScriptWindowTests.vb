@@ -512,13 +512,16 @@ Public Class ScriptWindowTests
         Manual.EmailServer = "localhost" : Manual.SEC___UserName = "mailer@example.test" : Manual.PWDDXSTatement = "MailPass-1"
         Manual.EmailAddress = "ops@example.test" : Manual.EmailSubject = Subject
 
-        ' Typed into the step's message text, then the focus moves on to the step tree.
+        VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = "Month", .InputType = BL_USERConstants.EnumInputType.Text, ._RunTimeValue = "June"})
+
+        ' A click into the step's message text gives it the focus; typed there, then the focus moves on to the step tree.
         Dim Form = DirectCast(Window.ConfigForm, VS_ManualStep)
         Window.Activate()
-        Assert.True(Form.RichTextBox_description.Focus())
-        Form.RichTextBox_description.Text = "Please send the payroll"
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form.RichTextBox_description, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Assert.True(Form.RichTextBox_description.Focused)
+        Form.RichTextBox_description.Text = "Please send the payroll for #DX(Month)"
         Window.DXProjectTreeView.Focus()
-        Assert.Equal("Please send the payroll", Manual.Instructions)
+        Assert.Equal("Please send the payroll for #DX(Month)", Manual.Instructions)
 
         ' Run on the step: the local SMTP server receives the text as the mail's body.
         Click(Window.MENU_Run, Function() Manual.DXstatus.ExecutedDurationSeconds IsNot Nothing)
@@ -529,7 +532,7 @@ Public Class ScriptWindowTests
                       Mail = Directory.GetFiles(MailFolder).Select(Function(x) File.ReadAllText(x)).FirstOrDefault(Function(x) x.Contains("Subject: " & Subject))
                       Return Mail IsNot Nothing
                   End Function, 15)
-        Assert.EndsWith(vbLf & vbLf & "Please send the payroll", Mail.TrimEnd())
+        Assert.EndsWith(vbLf & vbLf & "Please send the payroll for June", Mail.TrimEnd())
     End Sub
 
 #End Region
@@ -743,6 +746,35 @@ Public Class ScriptWindowTests
 
         InDialog(Of VUserParameterInput)(Window.DisplayParametersToolStripMenuItem,
             Sub(Dialog) Assert.Equal({"Region", "Year"}, {Dialog.TLP_Main.GetControlFromPosition(0, 0).Text, Dialog.TLP_Main.GetControlFromPosition(0, 1).Text}))
+    End Sub
+
+    <Fact>
+    Public Sub Parameters_DesignRefusesADuplicateNameAndAHashName_AndKeepsAValidOne()
+        OpenNewScript()
+        VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = "Region", .InputType = BL_USERConstants.EnumInputType.Text})
+        InDialog(Of V_EditConstants)(Window.DesignParametersToolStripMenuItem,
+            Sub(Dialog) TypeIntoNewRow(Dialog.DataGridViewDXConstants, Dialog.ConstantName.Index, Keys.Tab, "Region", "#Year", "Year"))
+        Assert.Contains(Dialogs, Function(x) x.EndsWith("Cannot insert duplicate constant names"))
+        Assert.Contains(Dialogs, Function(x) x.EndsWith("Incorrect Constant Name (it may not start with @ or #)"))
+        Assert.Equal({"Region", "Year"}, VScriptWorker.MyScript.UserConstants.Select(Function(x) x.Key))
+    End Sub
+
+    <Fact>
+    Public Sub Parameters_DesignDeletesTwoParametersOneAfterTheOther()
+        OpenNewScript()
+        For Each Name In {"Region", "Year", "Country"}
+            VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = Name, .InputType = BL_USERConstants.EnumInputType.Text})
+        Next
+        ' Right-click a parameter, Delete Parameter, Yes: first Region, then Country.
+        InDialog(Of V_EditConstants)(Window.DesignParametersToolStripMenuItem,
+            Sub(Dialog)
+                For Each Row In {0, 1}
+                    ClickCell(Dialog.DataGridViewDXConstants, 0, Row, MouseButtons.Right)
+                    Answers.Enqueue("Yes")
+                    Dialog.DeleteToolStripMenuItem.PerformClick()
+                Next
+            End Sub)
+        Assert.Equal({"Year"}, VScriptWorker.MyScript.UserConstants.Select(Function(x) x.Key))
     End Sub
 
     <Fact>

@@ -74,10 +74,7 @@ Public Module TestSupport
     ''' </summary>
     Public Sub TypeIntoNewRow(Grid As System.Windows.Forms.DataGridView, Column As Integer, EndKey As System.Windows.Forms.Keys, ParamArray Texts As String())
         Dim GridMethod = Function(Name As String) GetType(System.Windows.Forms.DataGridView).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Dim Cell = Grid.GetCellDisplayRectangle(Column, Grid.NewRowIndex, False)
-        Dim Click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, Cell.X + 5, Cell.Y + 5, 0)
-        GridMethod("OnMouseDown").Invoke(Grid, {Click})
-        GridMethod("OnMouseUp").Invoke(Grid, {Click})
+        ClickCell(Grid, Column, Grid.NewRowIndex, System.Windows.Forms.MouseButtons.Left)
         Do While Grid.CurrentCell.ColumnIndex < Column
             GridMethod("ProcessDialogKey").Invoke(Grid, {System.Windows.Forms.Keys.Tab})
         Loop
@@ -85,6 +82,17 @@ Public Module TestSupport
             Grid.BeginEdit(True)
             Grid.EditingControl.Text = Typed
             GridMethod("ProcessDialogKey").Invoke(Grid, {EndKey})
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Clicks a grid's cell with the given mouse button, as a user does.
+    ''' </summary>
+    Public Sub ClickCell(Grid As System.Windows.Forms.DataGridView, Column As Integer, Row As Integer, Button As System.Windows.Forms.MouseButtons)
+        Dim Cell = Grid.GetCellDisplayRectangle(Column, Row, False)
+        Dim Click As New System.Windows.Forms.MouseEventArgs(Button, 1, Cell.X + 5, Cell.Y + 5, 0)
+        For Each Name In {"OnMouseDown", "OnMouseUp"}
+            GetType(System.Windows.Forms.DataGridView).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid, {Click})
         Next
     End Sub
 End Module
