@@ -406,14 +406,11 @@ Public Class ImportMigrationTests
         InDialog(Of VS_FieldTranslation)(Sub() VS_FieldTranslation.ShowMe(Translation),
             Sub(Dialog)
                 Dim Grid = Dialog.DataGridViewTranslations
-                Dim Raise = Sub(Target As System.Windows.Forms.Control, Name As String, X As Integer, Y As Integer)
-                                GetType(System.Windows.Forms.Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, X, Y, 0)})
-                            End Sub
                 ' The first click enters the cell, which lays its edit box over it: the second click lands on the box.
                 Dim Cell = Grid.GetCellDisplayRectangle(1, 2, False)
                 Grid.CurrentCell = Grid.Rows(2).Cells(1)
-                Raise(Grid, "OnMouseClick", Cell.X + 5, Cell.Y + 5)
-                InDialog(Of VS_ValueTranslations)(Sub() Raise(Grid.EditingControl, "OnMouseDown", 5, 5), Sub(Values) Opened = Values.Text)
+                RaiseMouse(Grid, "OnMouseClick", Cell.X + 5, Cell.Y + 5)
+                InDialog(Of VS_ValueTranslations)(Sub() RaiseMouse(Grid.EditingControl, "OnMouseDown", 5, 5), Sub(Values) Opened = Values.Text)
             End Sub)
         Assert.Equal(" Value Translations for CountryCode (2 rows)", Opened)
     End Sub

@@ -517,7 +517,7 @@ Public Class ScriptWindowTests
         ' A click into the step's message text gives it the focus; typed there, then the focus moves on to the step tree.
         Dim Form = DirectCast(Window.ConfigForm, VS_ManualStep)
         Window.Activate()
-        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form.RichTextBox_description, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        RaiseMouse(Form.RichTextBox_description, "OnMouseDown", 5, 5)
         Assert.True(Form.RichTextBox_description.Focused)
         Form.RichTextBox_description.Text = "Please send the payroll for #DX(Month)"
         Window.DXProjectTreeView.Focus()

@@ -90,10 +90,16 @@ Public Module TestSupport
     ''' </summary>
     Public Sub ClickCell(Grid As System.Windows.Forms.DataGridView, Column As Integer, Row As Integer, Button As System.Windows.Forms.MouseButtons)
         Dim Cell = Grid.GetCellDisplayRectangle(Column, Row, False)
-        Dim Click As New System.Windows.Forms.MouseEventArgs(Button, 1, Cell.X + 5, Cell.Y + 5, 0)
         For Each Name In {"OnMouseDown", "OnMouseUp"}
-            GetType(System.Windows.Forms.DataGridView).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid, {Click})
+            RaiseMouse(Grid, Name, Cell.X + 5, Cell.Y + 5, Button)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Raises a control's mouse event (OnMouseDown, OnMouseClick, ...) at a point of the control, as a click does.
+    ''' </summary>
+    Public Sub RaiseMouse(Target As System.Windows.Forms.Control, Name As String, X As Integer, Y As Integer, Optional Button As System.Windows.Forms.MouseButtons = System.Windows.Forms.MouseButtons.Left)
+        GetType(System.Windows.Forms.Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {New System.Windows.Forms.MouseEventArgs(Button, 1, X, Y, 0)})
     End Sub
 End Module
 
