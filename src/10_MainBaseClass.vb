@@ -120,9 +120,10 @@ Public Class StatusHelper
         If ST1 = SLevels.Missing Then Return St2
         If St2 = SLevels.Missing Then Return ST1
 
-        ' Exactly one Initial gives InitialWithData. For example, Initial with ExecutedOk gives
-        ' 18, not the minimum 15. Two Initials fall through and give Initial.
-        If (ST1 = SLevels.Initial) Xor (St2 = SLevels.Initial) Then Return SLevels.InitialWithData
+        ' Exactly one Initial, with the other level not below Initial, gives InitialWithData. For
+        ' example, Initial with ExecutedOk gives 18, not the minimum 15. Two Initials fall through
+        ' and give Initial.
+        If ((ST1 = SLevels.Initial) Xor (St2 = SLevels.Initial)) AndAlso ST1 >= SLevels.Initial AndAlso St2 >= SLevels.Initial Then Return SLevels.InitialWithData
         ' A lower level counts as worse. For example, Errors (5) with Warnings (8) gives Errors.
         If ST1 < St2 Then Return ST1 Else Return St2
 
