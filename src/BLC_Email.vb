@@ -170,6 +170,14 @@ Partial Public Class BLC_Email
                     .DefaultValue = ""}
         },
             New ParameterKeyPair With {
+            .Name = "EncryptedPassword",
+            .ParameterMetadata = New SDParameterMetadata() With {
+                    .Caption = "Password",
+                    .ParameterType = "Text",
+                    .Required = False,
+                    .DefaultValue = ""}
+        },
+            New ParameterKeyPair With {
             .Name = "EncryptedPrivateKey",
             .ParameterMetadata = New SDParameterMetadata() With {
                     .Caption = "Private Key",
