@@ -95,15 +95,15 @@ Public Class BLC_S3
     End Property
 
     Overrides Function GetDXObjectProperty(DXS As DXStatement, Resolution As DXStatement.ResolutionDepth) As String
-        ' Tokens match case-insensitively. The Resolution argument is not consulted, and every
-        ' branch resolves at AllIncludingSecureProperties.
+        ' Tokens match case-insensitively. Every branch that calls DXCP resolves at the
+        ' requested Resolution depth.
         Select Case DXS.Token.ToUpper
             Case "REGION"
-                Return DXCP(S3RegionName, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing)
+                Return DXCP(S3RegionName, Resolution, Nothing)
             Case "BUCKET"
-                Return DXCP(S3Bucket, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing)
+                Return DXCP(S3Bucket, Resolution, Nothing)
             Case "ACCESSKEYID"
-                Return DXCP(SEC___S3AccessKeyID, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing)
+                Return DXCP(SEC___S3AccessKeyID, Resolution, Nothing)
             Case "ACCESSKEY"
                 ' Returns the stored #DX statement text as it is. Unlike the other tokens, it is
                 ' not passed through DXCP.
