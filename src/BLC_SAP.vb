@@ -272,7 +272,7 @@ New ParameterKeyPair With {.Name = "Client", .ParameterMetadata = New SDParamete
             EndPoint = New EndpointAddress(MyBase.DXCP(SOAPConnection, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))
             Return True
         Else
-            Return True
+            Return False
         End If
 
     End Function
@@ -286,6 +286,7 @@ New ParameterKeyPair With {.Name = "Client", .ParameterMetadata = New SDParamete
             Connect(False, "")
 
         Catch ex As Exception
+            DXstatus.Add(C_Message.Level.xError, ex.Message, C_Message.InteractionLevel.TechnicalSilent)
         End Try
 
         Return Nothing

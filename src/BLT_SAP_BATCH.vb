@@ -266,8 +266,8 @@ Partial Public Class BLT_SAP_BATCH
             Return False
         End If
 
-        ' The upload is sent only when the resolved SOAP connection is non-empty; otherwise the
-        ' method still returns True without sending anything.
+        ' The upload is sent only when the resolved SOAP connection is non-empty; Connect above
+        ' has already refused an empty one.
         If Me.DXCP(Me.SAPConn.SOAPConnection, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing) > "" Then
 
             Using myDt As DataTable = Await BL_SAP_Common.SAPSOAPAsync(Me, _
