@@ -116,7 +116,7 @@ Partial Public Class BLC_SQLLocalDB
             ' unchanged. The "<DX_LOCAL>" token in the configured data source is replaced by
             ' the instance name.
             If DatabaseName Is Nothing Then Return $"Data Source={DX.ScriptWorker.InternalDBConn.Replace("<DX_LOCAL>", InstanceName)};Initial Catalog='master'"
-            Return $"Data Source={DX.ScriptWorker.InternalDBConn.Replace("<DX_LOCAL>", InstanceName)};Initial Catalog='{DatabaseName}'"
+            Return $"Data Source={DX.ScriptWorker.InternalDBConn.Replace("<DX_LOCAL>", InstanceName)};Initial Catalog='{DatabaseName.Replace("'", "''")}'"
         End Get
     End Property
 
@@ -218,6 +218,7 @@ Partial Public Class BLC_SQLLocalDB
         Catch ex As Exception
             Dim ex2 As Exception = ex
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, $"Unable to connect To SQL Server  {ex2.ToString}", If(ex2.InnerException IsNot Nothing, ex2.InnerException.ToString, ""), C_Message.InteractionLevel.TechnicalSilent)
+            If cn IsNot Nothing Then cn.Dispose()
             Throw New Exception("Aborting process")
         End Try
 
@@ -281,10 +282,10 @@ Partial Public Class BLC_SQLLocalDB
                 Return True
             Else
                 Dim DBReAttach = Me
-                Dim phyList As List(Of String)
-                ' Nothing here means the file query failed. AttachDB then logs "No Database
-                ' files are specified" and returns False.
-                phyList = Await Me.DBGetPhyisicalFilePaths
+                ' The database cannot be asked for its files, so it is re-attached from the primary
+                ' file CreateDB made for it. With no such file, AttachDB logs "No Database files
+                ' are specified" and returns False.
+                Dim phyList As List(Of String) = {FileIO.FileSystem.CombinePath(System.Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), Me.DatabaseName) & ".mdf"}.Where(AddressOf IO.File.Exists).ToList
                 Return Await DBReAttach.AttachDB(phyList)
             End If
 
@@ -319,9 +320,9 @@ Partial Public Class BLC_SQLLocalDB
                     If Not String.IsNullOrWhiteSpace(serverRole) Then
                         ' e.g. "sysadmin" for full local DB rights; or "dbcreator" for create DB
                         sb.AppendLine("DECLARE @stmt2 nvarchar(max) = N'ALTER SERVER ROLE ' + QUOTENAME(@p1) + N' ADD MEMBER ' + QUOTENAME(@login) + N';';")
-                        ' Errors from the role change, such as an unknown role, are swallowed
-                        ' in SQL. The method still returns True.
-                        sb.AppendLine("BEGIN TRY EXEC (@stmt2) END TRY BEGIN CATCH END CATCH")
+                        ' Errors from the role change, such as an unknown role, are raised
+                        ' to the caller, so the method returns False.
+                        sb.AppendLine("EXEC (@stmt2);")
                     End If
 
                     Using cmd As New SqlCommand(sb.ToString, cn)
@@ -408,7 +409,7 @@ Partial Public Class BLC_SQLLocalDB
                 DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"Unable to Delete History of database", exDB.ToString, C_Message.InteractionLevel.TechnicalSilent)
             End Try
             Dim B_dropDB = Await RunSQLCommandNonQueryOnMaster(String.Format(ConstDeleteDatabase_DROPDB, Me.DatabaseName))
-            Dim B_deletefiles = True
+            Dim B_deletefiles = B_dropDB
             If B_deletefiles Then
                 DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"Database successfully deleted {Me.DatabaseName}", C_Message.InteractionLevel.TechnicalSilent)
                 Return True
@@ -644,15 +645,15 @@ Partial Public Class BLC_SQLLocalDB
             Case "B"
                 ' CLng rounds the number before scaling, so "4.25" becomes 4 and the fraction
                 ' is lost.
-                Return CLng(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", ""))
+                Return CLng(Decimal.Parse(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", ""), Globalization.CultureInfo.InvariantCulture))
             Case "KB"
-                Return CLng(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", "")) * 1024
+                Return CLng(Decimal.Parse(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", ""), Globalization.CultureInfo.InvariantCulture)) * 1024
             Case "MB"
-                Return CLng(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", "")) * (1024 * 1024)
+                Return CLng(Decimal.Parse(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", ""), Globalization.CultureInfo.InvariantCulture)) * (1024 * 1024)
             Case "GB"
                 ' 1024 * 1024 * 1024 = 1073741824 still fits in Integer. Multiplying it by the
                 ' Long keeps the product in Long.
-                Return CLng(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", "")) * (1024 * 1024 * 1024)
+                Return CLng(Decimal.Parse(Text.RegularExpressions.Regex.Replace(p_datasize, "[^0-9.]", ""), Globalization.CultureInfo.InvariantCulture)) * (1024 * 1024 * 1024)
 
             Case Else
                 Throw New Exception("DataSize Unit Conversion Error")
@@ -660,9 +661,9 @@ Partial Public Class BLC_SQLLocalDB
     End Function
 
     Public Shared Function IsConnectionStringLocalDB() As Boolean
-        ' The comparison is case-sensitive. A data source starting with "(LocalDB)" counts as
-        ' not LocalDB.
-        Return DX.ScriptWorker.InternalDBConn.StartsWith("(localdb)")
+        ' The comparison ignores case. A data source starting with "(LocalDB)" counts as
+        ' LocalDB.
+        Return DX.ScriptWorker.InternalDBConn.StartsWith("(localdb)", StringComparison.OrdinalIgnoreCase)
     End Function
 
 
