@@ -136,9 +136,8 @@ Public Class BLC_Text
 	<JsonIgnore>
 	Overrides ReadOnly Property UserDisplayGeneratedFinalPath As String
 		Get
-			' Uses DirectoryPath directly, without the empty-path fallback of
-			' SmartDirectoryPath.
-			Return DXCP(DirectoryPath, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)
+			' Uses SmartDirectoryPath, including its empty-path fallback.
+			Return DXCP(SmartDirectoryPath, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)
 		End Get
 	End Property
 
