@@ -60,12 +60,14 @@ Public Class BLD_ODataPartsV4
 
         ' Preview is capped at the configured preview count and GetFields at 100 rows; other modes
         ' add no $top.
-        Select Case p_mode
-            Case _BLT_Table_BaseClass.EnumImportMode.Preview
-                QueryParts.Add("$top=" & Trim(DX.ScriptWorker.PreviewRecords.ToString()))
-            Case _BLT_Table_BaseClass.EnumImportMode.GetFields
-                QueryParts.Add("$top=100")
-        End Select
+        If Not OverrideText.ToLower().Contains(TopKeyWord) Then
+            Select Case p_mode
+                Case _BLT_Table_BaseClass.EnumImportMode.Preview
+                    QueryParts.Add("$top=" & Trim(DX.ScriptWorker.PreviewRecords.ToString()))
+                Case _BLT_Table_BaseClass.EnumImportMode.GetFields
+                    QueryParts.Add("$top=100")
+            End Select
+        End If
 
         If Not OverrideText.ToLower().Contains(ExpandKeyWord) Then
             Dim ExpandText As String = String.Join(",", DXO.Fields.Where(Function(x) x.Include And (x.FieldType = "Array" Or x.FieldType = "ExpandedArray")).Select(Function(y) y.FieldName))
