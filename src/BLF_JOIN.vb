@@ -96,7 +96,7 @@ Public Class BLF_JOIN
                 Case "Number", "Currency"
                     For Each rr As DataRow In TMPDT.Rows
                         ' Number and Currency values are written unquoted.
-                        LL.Add(String.Format("{0} {1} {2}", ChildFieldName, EqOperator, rr(ParentFieldName)))
+                        LL.Add(String.Format("{0} {1} {2}", ChildFieldName, EqOperator, If(rr.IsNull(ParentFieldName), "NULL", rr(ParentFieldName))))
                     Next
 
                 Case Else
