@@ -50,10 +50,11 @@ Public Class BLS_ManualStep
         ' resolves with AllIncludingSecureProperties.
         DXstatus.Add(MessageLevel, DXCP(Instructions, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), DXCP(Counter, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), MessageType)
         ' When a subject is set and the address resolves to a non-empty string, the step returns
-        ' the email result. It then never reaches the process status update below. An empty
+        ' the email result after the process status update below. An empty
         ' subject still counts as set; only Nothing skips the email.
+        Dim EmailResult As Boolean = True
         If Me.EmailSubject IsNot Nothing = True AndAlso String.IsNullOrEmpty(DXCP(EmailAddress, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)) = False Then
-            Return Await EmailCommunication.SendEmail(Me, DXCP(EmailServer, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DXCP(SEC___UserName, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DXCP(PWDDXSTatement, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing),
+            EmailResult = Await EmailCommunication.SendEmail(Me, DXCP(EmailServer, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DXCP(SEC___UserName, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DXCP(PWDDXSTatement, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing),
                                                     DXCP(EmailAddress, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DXCP(EmailSubject, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), DXCP(Instructions, DXStatement.ResolutionDepth.AllIncludingSecureProperties, Nothing), BLC_Folder.FinalFilePath(EmailAttachmentPath), CT)
         End If
 
@@ -71,7 +72,7 @@ Public Class BLS_ManualStep
         If Await Me.DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, " " & Me.ObjectName, IsSuccessDXMessage) = True Then
         End If
         ' The step reports success even when UpdateProcessAsync returns False.
-        Return True
+        Return EmailResult
     End Function
 
     Overrides Async Function Check(Optional p_DeepCheck As Boolean = False) As Task(Of Boolean)
