@@ -310,6 +310,7 @@ Public Class BLS_Migration
                         Return Await TargetTable.AsyncImportExportWithLock(_BLT_Table_BaseClass.EnumImportMode.ExportAll, CT)
 
                     End If
+                    Return False
 
                 ' This mode reruns translation on data already imported, with no import and no
                 ' export.
@@ -431,7 +432,7 @@ Public Class BLS_Migration
             Return False
         ElseIf (TargetTable IsNot Nothing AndAlso TargetTable.DXParents.Count = 1) AndAlso (TargetTable.DXParents(0).Equals(Me)) Then
             Dim releaser2 As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
-            Dim LockAquired2 As Boolean = LockManagement.LockObject(Me, releaser2, TaskContext.GetCurrentTaskId().GetValueOrDefault(Guid.Empty))
+            Dim LockAquired2 As Boolean = LockManagement.LockObject(TargetTable, releaser2, TaskContext.GetCurrentTaskId().GetValueOrDefault(Guid.Empty))
             If LockAquired2 = False Then
                 DXstatus.Add(C_Message.Level.xWarning, "Unable to delete Target Table as it is locked", C_Message.InteractionLevel.TechnicalForceInteraction)
                 Return False
