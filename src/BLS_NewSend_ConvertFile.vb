@@ -131,6 +131,7 @@ Public Class BLS_NewSend_ConvertFile
             DXstatus.MyDXScriptStatus.AddToCleanUpList(C_DXSTATUS_Project.FileCleanUpObjectType.ImportedFromExternalSystem, "SFTP Received File", DestinationFilePath) 'non keep intermediate files
             If DestinationFilePath Is Nothing Then
                 DXstatus.Add(C_Message.Level.xError, "File copy/decompression failed", C_Message.InteractionLevel.TechnicalSilent)
+                Return False
             Else
                 DXstatus.Add(C_Message.Level.xInformation, "File copy/decompression succeeded", C_Message.InteractionLevel.TechnicalSilent)
             End If
