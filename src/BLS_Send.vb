@@ -333,8 +333,7 @@ Public Class BLS_Send_ODBC_SQL
             ' database.
             If Me.ODBCConn Is Nothing Then
                 'Execute directly
-                Await Me.MyScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(Me.MySendStep, Me.MySendStep.DXCP(Me.SQLScript, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))
-                Return False
+                Return Await Me.MyScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(Me.MySendStep, Me.MySendStep.DXCP(Me.SQLScript, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing))
             End If
 
             ' A failed connection is logged and returned as False rather than thrown, so the
@@ -359,7 +358,7 @@ Public Class BLS_Send_ODBC_SQL
                     SQLParts = New BLD_SQLParts(Me.MySendStep.MyScript, BLD_SQLParts.DBProvider.MSSQLServer)
                 End If
 
-                MyCMD.CommandType = CommandType.StoredProcedure
+                MyCMD.CommandType = CommandType.Text
                 ' DX statements in the script are resolved before it reaches the driver.
                 MyCMD.CommandText = Me.MySendStep.DXCP(Me.SQLScript, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)
 
@@ -385,7 +384,7 @@ Public Class BLS_Send_ODBC_SQL
 
             End If
         End Try
-        ' True is reached only after the ODBC statement has run.
+        ' This line is reached only after the ODBC statement has run.
         Return True
     End Function
 
