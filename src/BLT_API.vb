@@ -162,9 +162,6 @@ Partial Public Class BLT_API
 
         If Me.IsTarget Then
 
-            '' CHECK TOKEN SHOULD WE REFRESH prior to import. for import, either way we do it
-            Me.APIConnection.GetToken()
-
             '' COMMON to both TABLE and API
             Dim TempLockObject As ReentrantKeyLockManager(Of _BL_GENERICITem_BaseClass).Releaser = Nothing
             ' The table is locked for the current task, or Guid.Empty outside a task. If it is
@@ -175,6 +172,9 @@ Partial Public Class BLT_API
             End If
 
             Try
+                '' CHECK TOKEN SHOULD WE REFRESH prior to import. for import, either way we do it
+                Me.APIConnection.GetToken()
+
                 ' The change time is stored in UTC.
                 Me.ConfigLastChanged = Now.ToUniversalTime
 
@@ -390,6 +390,7 @@ Partial Public Class BLT_API
 
             Me.DXstatus.Add(C_Message.Level.xError, "Error Reading API Model", Ex1.ToString, C_Message.InteractionLevel.TechnicalSilent)
             Me.CachedMModel = Nothing
+            Me.CachedRootURL = Nothing
             Return Nothing
 
 
@@ -599,7 +600,7 @@ Partial Public Class BLT_API
 
                     Catch ex As Exception
                         DXstatus.Add(C_Message.Level.xError, $"Could not Import Data {ex.Message}", ex.Message, C_Message.InteractionLevel.TechnicalSilent)
-                        Stop
+                        Return Nothing
                     End Try
 
                 Case Else
