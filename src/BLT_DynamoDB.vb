@@ -213,8 +213,16 @@ Partial Public Class BLT_DynamoDB
                             Return Nothing
                     End Select
 
+                    ' Follows the continuation token so every page of the result is read.
+                    Dim AllItems As New List(Of Dictionary(Of String, AttributeValue))(ExecuteStatementAnswer.Items)
+                    Do While Not String.IsNullOrEmpty(ExecuteStatementAnswer.NextToken)
+                        ExecuteStatementRequest.NextToken = ExecuteStatementAnswer.NextToken
+                        ExecuteStatementAnswer = Await client.ExecuteStatementAsync(ExecuteStatementRequest, ConnectionCT.Token)
+                        AllItems.AddRange(ExecuteStatementAnswer.Items)
+                    Loop
+
                     Dim JsonList As New List(Of String)
-                    For Each IndItem In ExecuteStatementAnswer.Items
+                    For Each IndItem In AllItems
 
                         Dim Newlist As New List(Of String)
                         ' Each attribute is turned into JSON on its own as {"key":value}, and the
@@ -365,7 +373,7 @@ Partial Public Class BLT_DynamoDB
                             ' moves to the next row. Any other exception ends the loop through the
                             ' outer catch, and the rows processed so far are still saved below.
                             Try
-                                ExecuteStatementAnswer = Await client.ExecuteStatementAsync(ExecuteStatementRequest)
+                                ExecuteStatementAnswer = Await client.ExecuteStatementAsync(ExecuteStatementRequest, CT)
                             Catch ex As AmazonDynamoDBException
                                 Dim aex As AmazonDynamoDBException = ex
 
