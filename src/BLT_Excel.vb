@@ -32,6 +32,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
     'https://www.codeproject.com/Articles/31983/Export-DataTable-to-Excel
 
     Private Shared TransArray(100, 100) As Integer
+    Private Shared ReadOnly TransArrayLock As New Object
 
     ''' <summary>
     ''' Checked against the number format id of a cell's style. Custom format ids go through
@@ -276,6 +277,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
 
         ' The "AA" entry holds 27 once the table is filled, so a nonzero value means the shared
         ' table is already built and the work is done only once.
+        SyncLock TransArrayLock
         If TransArray(Asc("A"), Asc("A")) <> 0 Then Exit Sub
 
         Dim Col As Integer
@@ -296,6 +298,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                 End Select
             Next
         Next
+        End SyncLock
     End Sub
 
     Private Shared Function CellReferenceToIndex(cell As Cell) As Integer
@@ -331,7 +334,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
         Try
             ConfigLastChanged = Now.ToUniversalTime
 
-            Using FieldTask = ExcelToDataTableFast(EnumImportMode.GetFields, MyRealPath, DXCP(ExcelTab, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), CT)
+            Using FieldTask = Await ExcelToDataTableFast(EnumImportMode.GetFields, MyRealPath, DXCP(ExcelTab, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), CT)
             End Using
 
             ' Success is judged by Fields, which the field extraction fills as a side effect.
@@ -493,6 +496,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
             'Finding the line containing the Header...
 
             Dim HeaderRow1 As Spreadsheet.Row = Nothing
+            Dim RowNumber As Integer = 0
 
             Do While reader.Read
                 If reader.ElementType <> GetType(Spreadsheet.Row) Then Continue Do
@@ -503,7 +507,8 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                 ' RowIndex is the 1-based Excel row number, not the position in the XML. Fully
                 ' empty rows are usually absent from the file, so matching by number keeps the
                 ' header on the right row.
-                If CInt(theRow.RowIndex.Value) = HeaderLineRowIndex Then
+                RowNumber = If(theRow.RowIndex IsNot Nothing, CInt(theRow.RowIndex.Value), RowNumber + 1)
+                If RowNumber = HeaderLineRowIndex Then
                     HeaderRow1 = theRow
                     Exit Do
                 End If
@@ -535,7 +540,8 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
 
                 Dim theRow As Row = CType(reader.LoadCurrentElement(), Row)
 
-                If theRow.RowIndex.Value > HeaderLineRowIndex Then
+                RowNumber = If(theRow.RowIndex IsNot Nothing, CInt(theRow.RowIndex.Value), RowNumber + 1)
+                If RowNumber > HeaderLineRowIndex Then
                     currentRowCount1 += 1
                     For i = 0 To theRow.Descendants(Of Cell).Count - 1
 
@@ -566,7 +572,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                                 If ft = "Text" Then hl_FieldsAllImported(index).FieldType = "Text"
                             Case "Date"
                                 If ft = "Text" Then hl_FieldsAllImported(index).FieldType = "Text"
-                                If ft = "Number" Then hl_FieldsAllImported(index).FieldType = "Number"
+                                If ft IsNot Nothing AndAlso ft.StartsWith("Number") Then hl_FieldsAllImported(index).FieldType = "Number"
                             Case "TrueFalse"
                                 If ft = "Text" Then hl_FieldsAllImported(index).FieldType = "Text"
                             ' FieldType is still Nothing here, so the first cell with a detectable
@@ -696,6 +702,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
         Using reader = OpenXmlReader.Create(worksheetpart)
 
             Dim currentRowCount1 As Integer = 0
+            Dim RowNumber As Integer = 0
             ' With a double header, the caption row sits directly under the names and must not be
             ' read as data.
             If HeaderType = EnumXLHeaderType.DoubleHeader Then HeaderLineRowIndex += 1
@@ -715,7 +722,8 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
 
                 Dim theRow As Row = CType(reader.LoadCurrentElement(), Row)
 
-                If theRow.RowIndex.Value > HeaderLineRowIndex Then
+                RowNumber = If(theRow.RowIndex IsNot Nothing, CInt(theRow.RowIndex.Value), RowNumber + 1)
+                If RowNumber > HeaderLineRowIndex Then
 
                     currentRowCount1 += 1
                     ' Progress is reported every 500 rows (500, 1000, ...) rather than on each
@@ -748,14 +756,14 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                                 If Fields(fi).Decimals = 0 Then
                                     ' Decimals 0 stores a Long; otherwise a Decimal is stored. A
                                     ' blank cell leaves the column at its default.
-                                    If NZ(value, "") <> "" Then newRow(mml) = CLng(value)
+                                    If NZ(value, "") <> "" Then newRow(mml) = CLng(Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture))
                                 Else
-                                    If NZ(value, "") <> "" Then newRow(mml) = CDec(value)
+                                    If NZ(value, "") <> "" Then newRow(mml) = Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture)
                                 End If
                             Case "Date"
                                 ' Date cells hold OLE Automation serial numbers: whole days plus a
                                 ' fraction of a day, so .25 adds six hours.
-                                If NZ(value, "") <> "" Then newRow(mml) = Date.FromOADate(CDbl(value))
+                                If NZ(value, "") <> "" Then newRow(mml) = Date.FromOADate(Double.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture))
                             Case "TrueFalse"
                                 ' Boolean cells store 1 or 0, which CBool turns into True or
                                 ' False.
@@ -804,6 +812,8 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
     ''' </summary>
     Public Function LoadDictionary(SSTP As DocumentFormat.OpenXml.Packaging.SharedStringTablePart) As Dictionary(Of Integer, String)
         Dim result As New Dictionary(Of Integer, String)
+        ' A workbook this class writes has no shared string part.
+        If SSTP Is Nothing Then Return result
         Dim i As Integer = 0
 
         Using r As OpenXmlReader = OpenXmlReader.Create(SSTP)
@@ -1516,7 +1526,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
         }
 
         Dim pane As New Pane With {
-            .VerticalSplit = 1.0,
+            .VerticalSplit = CDbl(Integer.Parse(headerReference.Substring(1), CultureInfo.InvariantCulture) - 1),
             .TopLeftCell = headerReference,
             .ActivePane = PaneValues.BottomLeft,
             .State = PaneStateValues.Frozen
