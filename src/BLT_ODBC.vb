@@ -231,7 +231,7 @@ Partial Public Class BLT_ODBC
                 ' Stored procedures are detected the same way as in Import: by a leading "{".
                 If ODBCTableName.Trim.StartsWith("{"c) Then
                     _sqlcmd.CommandType = CommandType.StoredProcedure
-                    _sqlcmd.CommandText = $"EXEC {DXCP(ODBCTableName.Trim.Trim("}".ToCharArray), DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)}" & vbCrLf & "GO"
+                    _sqlcmd.CommandText = $"EXEC {DXCP(ODBCTableName.Trim.Trim("{}".ToCharArray), DXStatement.ResolutionDepth.DXStatementsOnly, Nothing)}"
                 Else
                     Dim _SQLPG As BLD_SQLParts
                     Select Case True
@@ -263,6 +263,9 @@ Partial Public Class BLT_ODBC
             DXstatus.Add(C_Message.Level.xError, "Could not import ODBC table", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
             Return False
         Finally
+            If ODBCConn.ODBCConn IsNot Nothing Then
+                If ODBCConn.ODBCConn.State = ConnectionState.Open Then ODBCConn.ODBCConn.Close()
+            End If
         End Try
         Return Await Task.FromResult(True)
     End Function
