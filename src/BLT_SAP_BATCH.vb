@@ -181,7 +181,7 @@ Partial Public Class BLT_SAP_BATCH
                                                      "GET_FIELDS", "")
 
             End Using
-            Me.DXstatus.Add(C_Message.Level.xAbort, "Script has been updated", _
+            Me.DXstatus.Add(C_Message.Level.xInformation, "Script has been updated", _
                                     C_Message.InteractionLevel.TechnicalForceInteraction)
         Else
             Me.GetScriptFromSAP()
