@@ -150,7 +150,7 @@ Public Class BLT_SQLLocalDB
 
             ' This is set after GetPartsFromSourceTable, so the configured table name replaces
             ' any FROM value that call stored.
-            MyPartsBuilder.FromFinal = Me.SQLTableName
+            MyPartsBuilder.FromFinal = "[" & Replace(Me.SQLTableName, "]", "]]") & "]"
 
             ' The token from this timeout source goes only to opening the connection. Running
             ' the command is bounded by CommandTimeout instead.
@@ -186,10 +186,10 @@ Public Class BLT_SQLLocalDB
                     mycmd.Connection = SQLConn
                     mycmd.CommandTimeout = DX.ScriptWorker.SQLTImeOutInSeconds
                     ' SELECT INTO creates the target table, and SQL Server raises an error if
-                    ' a table of that name already exists in that database. The database name
-                    ' is bracketed with every "]" doubled so that a name containing "]" still
-                    ' reads as one identifier.
-                    mycmd.CommandText = " SELECT * INTO [" & Replace(LocalDBConn.DatabaseName, "]", "]]") & "]." & SQLTableName & " FROM " & Await MyScript.MyIntDataConn.GetIntTable(Me)
+                    ' a table of that name already exists in that database. The database and
+                    ' table names are bracketed with every "]" doubled so that a name containing
+                    ' "]" still reads as one identifier.
+                    mycmd.CommandText = " SELECT * INTO [" & Replace(LocalDBConn.DatabaseName, "]", "]]") & "]..[" & Replace(SQLTableName, "]", "]]") & "] FROM " & Await MyScript.MyIntDataConn.GetIntTable(Me)
                     mycmd.ExecuteNonQuery()
                 End Using
             End Using
