@@ -213,7 +213,7 @@ Public Class BLT_SuccessFactors_ODATA
         Dim TargetEntityMetadata As List(Of BLF_Field) = Nothing
         Try
             Using CT = DX.GetCT(DX.CancellationTimeOut.Connection)
-                TargetEntityMetadata = Await Me.GetTargetTableFields(TargetEntity, _BLT_Table_BaseClass.EnumImportMode.GetFields, Nothing)
+                TargetEntityMetadata = Await Me.GetTargetTableFields(TargetEntity, _BLT_Table_BaseClass.EnumImportMode.GetFields, CT.Token)
             End Using
         Catch ex As Exception
             Throw
@@ -728,6 +728,7 @@ Public Class BLT_SuccessFactors_ODATA
             ' On any failure the cached model is cleared and Nothing is returned after logging.
             DXstatus.Add(Level.xError, "Error Reading OData Model", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
             CachedMModel = Nothing
+            CachedRootURL = Nothing
             Return Nothing
         End Try
 
@@ -851,7 +852,7 @@ Public Class BLT_SuccessFactors_ODATA
                     Catch ex As Exception
                         ' A failing chunk is logged, and the rows merged up to then are returned.
                         DXstatus.Add(Level.xError, "Could not Import Data " & ex.Message, ex.Message, C_Message.InteractionLevel.TechnicalSilent)
-                        Debugger.Break()
+                        If Debugger.IsAttached Then Debugger.Break()
                     End Try
                 Case Else
                     MyFinalDatatable = Nothing
@@ -938,14 +939,14 @@ Public Class BLT_SuccessFactors_ODATA
 
                                 Dim MyEnumerable6 As IEnumerable(Of Object) = CType(MyObject5, IEnumerable(Of Object)).AsEnumerable
                                 Dim MyTags As String = String.Join(",", MyEnumerable6.Select(Function(x) x.ToString))
-                                BalFieldLine.Add("Entity Tags", MyTags)
+                                BalFieldLine("Entity Tags") = MyTags
 
                                 Dim MyDocumentation As Object = MyObject2.GetType.GetProperty("LongDescription").GetValue(MyObject2)
 
-                                BalFieldLine.Add("Entity Documentation", MyDocumentation)
+                                BalFieldLine("Entity Documentation") = MyDocumentation
                             Catch ex As Exception
-                                BalFieldLine.Add("Entity Tags", "error: Unable to retrieve Entity tags")
-                                BalFieldLine.Add("Entity Documentation", "Unable to retrieve documentation")
+                                If Not BalFieldLine.ContainsKey("Entity Tags") Then BalFieldLine.Add("Entity Tags", "error: Unable to retrieve Entity tags")
+                                If Not BalFieldLine.ContainsKey("Entity Documentation") Then BalFieldLine.Add("Entity Documentation", "Unable to retrieve documentation")
                             End Try
 
                     End Select

@@ -165,7 +165,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         Dim Mytable As List(Of BLF_Field) = Nothing
         Try
             Using CT = DX.GetCT(DX.CancellationTimeOut.Connection)
-                Mytable = Await GetTargetTableFields(ScriptEntity, EnumImportMode.GetFields, Nothing)
+                Mytable = Await GetTargetTableFields(ScriptEntity, EnumImportMode.GetFields, CT.Token)
             End Using
         Catch ex As Exception
             Throw
@@ -669,6 +669,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         Catch ex As Exception
             DXstatus.Add(C_Message.Level.xError, "Error Reading OData Model", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
             CachedMModel = Nothing
+            CachedRootURL = Nothing
             Return Nothing
         End Try
     End Function
@@ -781,7 +782,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                         End While
                     Catch ex As Exception
                         DXstatus.Add(C_Message.Level.xError, "Could not Import Data " + ex.Message, ex.Message, C_Message.InteractionLevel.TechnicalSilent)
-                        Stop
+                        If Debugger.IsAttached Then Stop
                     End Try
                 Case Else
                     Return Nothing
@@ -851,12 +852,12 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                                 Dim ItemNames = xDoc.XPathEvaluate("//tag/text()")
                                 Dim EntityAnnotationImmediate = CType(ItemNames, IEnumerable(Of Object)).AsEnumerable
                                 Dim MyTags = String.Join(",", EntityAnnotationImmediate.Select(Function(x) x.ToString))
-                                MyRecord.Add("Entity Tags", MyTags)
+                                MyRecord("Entity Tags") = MyTags
                                 Dim DescAnnotationImmediate = EvalAttribute.GetType().GetProperty("LongDescription").GetValue(EvalAttribute)
-                                MyRecord.Add("Entity Documentation", DescAnnotationImmediate)
+                                MyRecord("Entity Documentation") = DescAnnotationImmediate
                             Catch ex As Exception
-                                MyRecord.Add("Entity Tags", "error: Unable to retrieve Entity tags")
-                                MyRecord.Add("Entity Documentation", "Unable to retrieve documentation")
+                                If Not MyRecord.ContainsKey("Entity Tags") Then MyRecord.Add("Entity Tags", "error: Unable to retrieve Entity tags")
+                                If Not MyRecord.ContainsKey("Entity Documentation") Then MyRecord.Add("Entity Documentation", "Unable to retrieve documentation")
                             End Try
                     End Select
                 Next
