@@ -182,7 +182,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
             If FolderPath = "" Then Return False
 
             ' InputBox returns "" when cancelled, which ends the wizard.
-            Dim WorkbookName As String = InputBox("Specify the name of the Excel Workbook", "Excel.xlsx")
+            Dim WorkbookName As String = InputBox("Specify the name of the Excel Workbook", DefaultResponse:="Excel.xlsx")
             If WorkbookName = "" Then Return False
 
             ExcelFileName = Path.Combine(FolderPath, WorkbookName)

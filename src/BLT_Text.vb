@@ -185,7 +185,7 @@ Partial Public Class BLT_Text
             a = V_File_Utility.LocateDirectory("Locate the directory the Text File should be exported to", Nothing)
 
             If a = "" Then Return False
-            Dim b As String = InputBox("Name of the Text File", "SmartData Text Export.txt")
+            Dim b As String = InputBox("Name of the Text File", DefaultResponse:="SmartData Text Export.txt")
             If b = "" Then Return False
             FileName = BLC_Folder.GetRelativeFilePath(Path.Combine(a, b))
             Return True
@@ -194,7 +194,7 @@ Partial Public Class BLT_Text
         If DXC.NZ(sourceFile, "") = "" Then Return False
         FileName = BLC_Folder.GetRelativeFilePath(sourceFile)
         Await Rename(MiscUIUtilities.FixDXObjectName(Path.GetFileNameWithoutExtension(FileName)))
-        If Not DeriveFileType(FileName) Then Return False
+        If Not DeriveFileType(sourceFile) Then Return False
         ' If reading the fields fails, the wizard still returns True without importing.
         If Await GetFields(CT) Then
             Return Await AsyncImportExportWithLock(EnumImportMode.ImportAll, CT)
@@ -432,8 +432,8 @@ Partial Public Class BLT_Text
 
 
     ''' <summary>
-    ''' Dates and decimals are matched before the delimiter rules, so they are never quoted or
-    ''' cleaned. "d" gives the current culture's short date. For comma files, quotes are doubled,
+    ''' Dates, and decimals outside comma files, are matched before the delimiter rules, so they
+    ''' are never quoted or cleaned. "d" gives the current culture's short date. For comma files, quotes are doubled,
     ''' and the value is wrapped in quotes when it holds a comma or a line break. For other
     ''' delimiters, the delimiter becomes a space and line breaks become "&lt;br&gt;".
     ''' </summary>
@@ -443,7 +443,7 @@ Partial Public Class BLT_Text
         Select Case True
             Case TypeOf o Is DateTime
                 Return CDate(o).ToString("d")
-            Case TypeOf o Is Decimal
+            Case TypeOf o Is Decimal AndAlso Delimiter <> EnumDelimiters.Comma
                 Return CDec(o).ToString("G")
             Case Delimiter = EnumDelimiters.Comma
                 Dim myStr = o.ToString.Replace("""", """""")
@@ -523,6 +523,8 @@ Partial Public Class BLT_Text
                         sr.ReadFields()
                     Next
                     arrMap = sr.ReadFields ' Name of the Fields
+                Case EnumHeaderType.None
+                    arrMap = sr.ReadFields
                 Case Else
                     Return False
             End Select
@@ -600,8 +602,8 @@ Partial Public Class BLT_Text
                 Select Case deliman
                     Case EnumDelimiters.FixedWidth
                         sr.TextFieldType = FileIO.FieldType.FixedWidth
-                        ' Widths come from the included fields only, in field order.
-                        sr.SetFieldWidths(Me.Fields.Where(Function(x) x.Include = True).Select(Function(x) x.FieldLength).ToArray)
+                        ' Widths come from all fields, in field order.
+                        sr.SetFieldWidths(Me.Fields.Select(Function(x) x.FieldLength).ToArray)
 
                     Case Else
                         sr.TextFieldType = FileIO.FieldType.Delimited
@@ -664,6 +666,7 @@ Partial Public Class BLT_Text
 
                             mArrFLD = sr.ReadFields
                         Catch ex As Exception
+                            DXstatus.Add(C_Message.Level.xError, "Unable to read line " & sr.ErrorLineNumber & " of Text File", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
                             Select Case True
                                 Case Else
                                     Continue Do

@@ -17,7 +17,7 @@ Public Class BLT_XML
             Dim myChoice = ""
             myChoice = V_File_Utility.LocateDirectory("Locate the directory the XML file should be exported to", Nothing)
             If myChoice = "" Then Return False
-            Dim newfilename As String = InputBox("Name of the XML File", "XML.xml")
+            Dim newfilename As String = InputBox("Name of the XML File", DefaultResponse:="XML.xml")
             If newfilename = "" Then Return False
             ' Store the path relative to the folder settings. MyRealPath resolves it back through
             ' FinalFilePath.
