@@ -116,7 +116,7 @@ Public Class BLT_WebAutomation
         ' Base checks run first, and a failure there stops further checks.
         If Await MyBase.Check(p_DeepCheck) = False Then Return False
 
-        If WebScript.Count = 0 Then
+        If String.IsNullOrEmpty(WebScript) Then
             DXstatus.Add(C_Message.Level.xError, "SAP Batch Script is missing", C_Message.InteractionLevel.TechnicalSilent)
             Return False
         End If
