@@ -122,7 +122,7 @@ Public Class BL_Group
             'Delete all of the steps in the group
             Dim MyChildrenList = Children.ToList
             For Each Child In MyChildrenList
-                Await Child.Delete(CT)
+                If Not Await Child.Delete(CT) Then Return False
             Next
 
         End If
