@@ -34,7 +34,7 @@ Public Class BL_IDI
 
         Select Case Me.MatchingLogic
             Case EnumMatchingLogic.ExactMatch
-                If TargetDXField.FieldName <> Me.ExpectedName Then Return False
+                If TargetDXField Is Nothing OrElse TargetDXField.FieldName <> Me.ExpectedName Then Return False
                 ' If ExpectedDataLength is Nothing, the lifted comparison yields Nothing, which If
                 ' treats as false, so no length check applies; the same holds for
                 ' ExpectedDecimals.
@@ -47,9 +47,8 @@ Public Class BL_IDI
             Case EnumMatchingLogic.MatchIfPossible
         End Select
 
-        ' With Required Nothing or False this expression is never True, so only an explicit True
-        ' makes a missing field fail.
-        If Me.Required = True And TargetDXField Is Nothing Then Return False
+        ' A missing field fails, Required or not, as there is no field to attach to.
+        If TargetDXField Is Nothing Then Return False
 
         TargetDXField.JoinName = Me.UniqueObjectName
         Return True
