@@ -536,11 +536,12 @@ Public Class BL_Project
 
         Dim UItems As New List(Of _BL_GenericItem_Interface)
         ' Only table types are accepted; any other type throws. Errors while filtering are
-        ' swallowed, so the result can be partial or empty, and it is unsorted.
+        ' passed on to the caller, and the result is unsorted.
         If Not GetType(_BLT_Table_BaseClass).IsAssignableFrom(p_Type) Then Throw New Exception("Internal Error")
         Try
-            UItems.AddRange(From UIT As _BL_GENERICITem_BaseClass In DXObjects.Values Where p_Type.IsAssignableFrom(UIT.GetType) And DirectCast(UIT, _BLT_Table_BaseClass).IsTarget = IsTarget)
+            UItems.AddRange(From UIT As _BL_GENERICITem_BaseClass In DXObjects.Values Where p_Type.IsAssignableFrom(UIT.GetType) AndAlso DirectCast(UIT, _BLT_Table_BaseClass).IsTarget = IsTarget)
         Catch ex As Exception
+            Throw
         End Try
         Return UItems
     End Function
