@@ -27,7 +27,7 @@ Public Class BL_SAP_Common
     ''' </summary>
     Public Shared Function AnalyzeSelectQuery(DXO As _BL_GENERICITem_BaseClass, SQLStatement As String) As List(Of BL_SAP_Common.SAPSelectObject)
         ' A space is added after each comma so that "a,b" still splits into separate tokens.
-        Dim TokenizerInput As String = SQLStatement.Replace(vbLf, " ").Replace(vbTab, " ").Replace(",", ", ")
+        Dim TokenizerInput As String = SQLStatement.Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ").Replace(",", ", ")
         Dim GroupByPosition As Integer = TokenizerInput.ToUpper.IndexOf(" GROUP BY ")
         If GroupByPosition = -1 Then
             'Do nothing
@@ -287,7 +287,7 @@ Public Class BL_SAP_Common
 
                 SAPSOAPService.ClientCredentials.UserName.UserName = DXTable.DXCP(CType(DXTable.GenericConnection, BLC_SAP).SEC___SAPUser, DXStatement.ResolutionDepth.DXStatementsOnly)
                 SAPSOAPService.ClientCredentials.UserName.Password = CType(DXTable.GenericConnection, BLC_SAP).Jelszo
-                SAPSOAPService.InnerChannel.OperationTimeout = New TimeSpan(0, DX.ScriptWorker.ConnectionTimeOutInSeconds, 0)
+                SAPSOAPService.InnerChannel.OperationTimeout = New TimeSpan(0, 0, DX.ScriptWorker.ConnectionTimeOutInSeconds)
                 ParametersResponse = Await SAPSOAPService._teldetor_hrdxMainAsync(Parameters)
 
                 Dim SAPMessageCount As Integer = 0
