@@ -211,9 +211,9 @@ Public Class BL_Translation
         For Each VT In FT.ValueTranslationList
             B.Add("WHEN")
             If FT.VTK1 > "" Then B.Add($"{FT.VTK1} = N'{NZ(VT.TK1, "").Replace("'", "''")}'")
-            If FT.VTK2 > "" Then B.Add($"AND {FT.VTK2} = N'{NZ(VT.TK2, "").Replace("'", "''")}'")
-            If FT.VTK3 > "" Then B.Add($"AND {FT.VTK3} = N'{NZ(VT.TK3, "").Replace("'", "''")}'")
-            If FT.VTK4 > "" Then B.Add($"AND {FT.VTK4} = N'{NZ(VT.TK4, "").Replace("'", "''")}'")
+            If FT.VTK2 > "" Then B.Add($"{If(B.Last() = "WHEN", "", "AND ")}{FT.VTK2} = N'{NZ(VT.TK2, "").Replace("'", "''")}'")
+            If FT.VTK3 > "" Then B.Add($"{If(B.Last() = "WHEN", "", "AND ")}{FT.VTK3} = N'{NZ(VT.TK3, "").Replace("'", "''")}'")
+            If FT.VTK4 > "" Then B.Add($"{If(B.Last() = "WHEN", "", "AND ")}{FT.VTK4} = N'{NZ(VT.TK4, "").Replace("'", "''")}'")
             B.Add($"THEN '{NZ(VT.Value, "").Replace("'", "''")}'")
         Next
         B.Add("END")
@@ -295,7 +295,7 @@ Public Class BL_Translation
                         ' stops at the first key without a counterpart.
                         FieldIndex = SourceTable1.Fields.IndexOf(F)
 
-                        If SourceTable2.Fields(FieldIndex).Key Then
+                        If FieldIndex < SourceTable2.Fields.Count AndAlso SourceTable2.Fields(FieldIndex).Key Then
                             AutoJoins.Add(New BLF_JOIN With {.MasterTable = SourceTable1.ObjectName, .MasterField = F.FieldName,
                                                              .ChildTable = SourceTable2.ObjectName, .ChildField = SourceTable2.Fields(FieldIndex).FieldName,
                                                              .JoinName = $"DX Generated Key {FieldIndex}"})
