@@ -254,7 +254,7 @@ Public Class BL_USERConstants
                 Dim MyValues = MyValueIN?.Split("#"c)
                 ' An attachment value has the form Org#a#b#c#name: the first two fields give the
                 ' customer, the first four the attachment key, and the fifth the file name.
-                Dim MyisAttachment = MyValues?.Length >= 4
+                Dim MyisAttachment = MyValues?.Length >= 5
                 Dim MyIsOrg = MyValueIN?.StartsWith("Org")
 
                 If MyisAttachment And MyIsOrg Then
@@ -339,7 +339,8 @@ Public Class BL_USERConstants
                 End If
                 MyProcess.MyDXScriptStatus.Add(C_Message.Level.xInformation, $"Uploaded Attachment for parameter {Me.Key} from file {Me._RunTimeValue} ", C_Message.InteractionLevel.TechnicalSilent)
             Case Else
-                Me._RunTimeValue = MyValueOUT
+                MyValueOUT = Me._RunTimeValue
+                MyInputParam.Value = MyValueOUT
         End Select
         Return True
 
