@@ -109,6 +109,7 @@ Public Class BL_UploadStatus
         Else
             Dim MyNewRow = IntTable.NewRow
             MyNewRow(ConstStatusField) = Message
+            If IntTable.Columns.Contains(ConstIdentifierFieldName) Then MyNewRow(ConstIdentifierFieldName) = Guid.NewGuid().ToString()
             IntTable.Rows.Add(MyNewRow)
         End If
 
@@ -154,7 +155,7 @@ Public Class BL_UploadStatus
             Dim UploadFieldName = MyTargetTable.Fields.Find(Function(x) x.FieldType = "Upload Status").FieldName
             ' For keys A and B this gives "[T].[A] = [T~updatestatus].[A] AND [T].[B] =
             ' [T~updatestatus].[B]".
-            Dim MyCriteria = String.Join(" AND ", MyTargetTable.Fields.Where(Function(x) x.Key).Select(Function(x) $"[{MyTargetTable.ObjectName}].[{x.FieldName}] = [{LogTable.ObjectName}].[{x.FieldName}]"))
+            Dim MyCriteria = String.Join(" AND ", KeyFields.Select(Function(x) $"[{MyTargetTable.ObjectName}].[{x.FieldName}] = [{LogTable.ObjectName}].[{x.FieldName}]"))
 
             Await MyTargetTable.MyScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(MyTargetTable, $"Update [{MyTargetTable.ObjectName}] SET [{UploadFieldName}] = [{LogTable.ObjectName}].[{ConstStatusField}] FROM [{LogTable.ObjectName}] WHERE  {MyCriteria}")
             ' The log table is dropped once its statuses have been copied into the target.
