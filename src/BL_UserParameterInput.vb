@@ -323,6 +323,7 @@ Public Class BL_UserParameterInput
                                 ccbi.ComboObject = i.Value.ToString
                                 blist.Add(ccbi)
                             Next
+                            jd.Dispose()
                             cbx.Items.AddRange(blist.ToArray)
                             If RunTimeValue IsNot Nothing AndAlso RunTimeValue.Trim <> "" Then
                                 cbx.SelectedItem = blist.Find(Function(x) x.ComboObject.ToString = RunTimeValue)
@@ -353,7 +354,7 @@ Public Class BL_UserParameterInput
                         Else
                             If extraProps(0) = _BLC_Connection_BaseClass.EnumConnectionKind.LocalDirectory.ToString OrElse
                                                 extraProps(0) = _BLC_Connection_BaseClass.EnumConnectionKind.LocalDatabase.ToString Then
-                                inputfield = AddFilePanel(VUserInput, Mgrid, UC.InputType, RunTimeValue, UScount)
+                                inputfield = AddFilePanel(VUserInput, Mgrid, If(extraProps(0) = _BLC_Connection_BaseClass.EnumConnectionKind.LocalDirectory.ToString, BL_USERConstants.EnumInputType.Directory, BL_USERConstants.EnumInputType.File), RunTimeValue, UScount)
                                 UScount += 1
                                 inputfield.Tag = UC
                                 Continue For
@@ -364,6 +365,7 @@ Public Class BL_UserParameterInput
                                 ' rest of the dialog continues.
                                 If Not Partition.StartsWith("Org", StringComparison.InvariantCultureIgnoreCase) Then
                                     DXStatus.Add(C_Message.Level.xError, $"You may not access Customer Connections in a Script. Please assign Script to a Process Type first ({UC.Key})", C_Message.InteractionLevel.TechnicalForceInteraction)
+                                    UScount += 1
                                     Continue For
                                 End If
                                 ' The customer key is the partition repeated on both sides of "#".
@@ -457,7 +459,7 @@ Public Class BL_UserParameterInput
                         Continue For
                 End Select
 
-                inputfield.Enabled = Not DisplayOnly
+                inputfield.Enabled = Not DisplayOnly AndAlso UC.InputType <> BL_USERConstants.EnumInputType.ScripletDefaulted
                 inputfield.Tag = UC
                 UScount += 1
             Next
@@ -520,6 +522,11 @@ Public Class BL_UserParameterInput
                             End If
 
                         Case BL_USERConstants.EnumInputType.SSConnectionUID
+                            If TypeOf xctrl.Controls(0) Is TextBox Then
+                                UC._RunTimeValue = DXC.NZ(xctrl.Controls(0).Text, "")
+                                If UC.ConnectionObject IsNot Nothing Then UC.ConnectionObject.RunTimeParameterValue = UC._RunTimeValue
+                                UScount += 1 : Continue For
+                            End If
                             Dim Ccbi As CBI
                             Ccbi = CType(DirectCast(xctrl.Controls(0), ComboBox).SelectedItem, CBI)
                             If Ccbi Is Nothing Then UScount += 1 : Continue For
@@ -582,6 +589,8 @@ Public Class BL_UserParameterInput
             Return True
         Catch ex As Exception
             Throw
+        Finally
+            If VUserInput IsNot Nothing Then VUserInput.Dispose()
         End Try
 
 
