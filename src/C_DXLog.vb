@@ -35,9 +35,9 @@ Public Class C_DXLog
         SyncLock LockLogFile
 
             ' The UTC timestamp names the file, is recorded in LogFileNames and is passed as the
-            ' upload name. Its format is yyyyMMdd_hhmmssffff, so two files started within the same
+            ' upload name. Its format is yyyyMMdd_HHmmssffff, so two files started within the same
             ' ten-thousandth of a second would get the same name.
-            _LogEntry = $"{Format(Now.ToUniversalTime, "yyyyMMdd_hhmmssffff")}"
+            _LogEntry = $"{Format(Now.ToUniversalTime, "yyyyMMdd_HHmmssffff")}"
             ' The name is recorded before the file is opened, so a failed open still leaves it in
             ' the list. GetData returns an empty table for a path that does not exist.
             LogFileNames.Add(_LogEntry)
@@ -111,7 +111,7 @@ Public Class C_DXLog
     End Sub
 
     Public Shared Function DisplayModalMessage(MsgText As String, Title As String) As Boolean
-        Dim MessageForm As New Form() With {
+        Using MessageForm As New Form() With {
             .Text = Title,
             .StartPosition = FormStartPosition.CenterScreen,
             .FormBorderStyle = FormBorderStyle.FixedDialog,
@@ -143,6 +143,7 @@ Public Class C_DXLog
 
         ' Show the dialog and return the result
         Return MessageForm.ShowDialog() = DialogResult.OK
+        End Using
     End Function
 
 
@@ -180,7 +181,11 @@ Public Class C_DXLog
         ' Initialize an empty DataTable
         Dim MySolutionDataTable As New DataTable
         ' Get the log file paths within the specified date range
-        For Each T In LogFileNames
+        Dim MyNames As List(Of String)
+        SyncLock LockLogFile
+            MyNames = New List(Of String)(LogFileNames)
+        End SyncLock
+        For Each T In MyNames
 
             ' Merge appends rows from each file in list order. All tables take their columns from
             ' C_Message.Headers, so they line up.
