@@ -460,6 +460,7 @@ Public Class C_DXSTATUS_BaseClass
 
         ' Removes every registration equal to the object, duplicates included; without an argument
         ' all are dropped.
+        SyncLock SyncLockObject
         If newUIStatusObject IsNot Nothing Then
             ' Remove specific object
             For Each item As WeakReference(Of Object) In WeakUIStatusObjects
@@ -478,6 +479,7 @@ Public Class C_DXSTATUS_BaseClass
             ' Remove all
             WeakUIStatusObjects.Clear()
         End If
+        End SyncLock
 
     End Sub
 
