@@ -36,7 +36,7 @@ Public Class C_DXSTATUS_Import
 	<JsonIgnore>
 	Public Overrides ReadOnly Property DataSize As Long?
 		Get
-			Dim MySize As Long? = MyImport.SourceTables.Aggregate(LongNothing, Function(Total As Long?, Child As _BL_GenericItem_Interface) Total + NZ(Child.DXstatus.DataSize, 0))
+			Dim MySize As Long? = MyImport.SourceTables.Aggregate(LongNothing, Function(Total As Long?, Child As _BL_GenericItem_Interface) CType(NZ(Total, 0) + NZ(Child.DXstatus.DataSize, 0), Long?))
 			Return MySize
 		End Get
 	End Property
