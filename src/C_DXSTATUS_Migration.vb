@@ -35,8 +35,8 @@ Public Class C_DXSTATUS_Migration
 	<JsonIgnore>
 	Public Overrides ReadOnly Property DataSize As Long?
 		Get
-			Dim MySourceSize As Long? = MyMigration.SourceTables.Aggregate(LongNothing, Function(Total As Long?, Child As _BL_GenericItem_Interface) Total + NZ(Child.DXstatus.DataSize, 0))
-			Dim mTargetSize As Long? = NZ(MyMigration.TargetTable.DXstatus.DataSize, 0)
+			Dim MySourceSize As Long? = MyMigration.SourceTables.Aggregate(CType(0L, Long?), Function(Total As Long?, Child As _BL_GenericItem_Interface) Total + NZ(Child.DXstatus.DataSize, 0))
+			Dim mTargetSize As Long? = NZ(MyMigration.TargetTable?.DXstatus.DataSize, 0)
 			Return MySourceSize + mTargetSize
 		End Get
 	End Property
