@@ -314,8 +314,9 @@ Partial Public Class C_DXSTATUS_Project
             IO.Directory.Delete(CScriptWorker.ScriptWorkerCurrentDirectory, True)
             Add(C_Message.Level.xInformation, $"Cleanup processed for Process Direcotry {CScriptWorker.ScriptWorkerCurrentDirectory}")
             ' The list is cleared only after every item and the process directory are gone, so a
-            ' later call starts again with the same entries.
-            CleanUpList.Clear()
+            ' later call starts again with the same entries. Disposables not yet disposed stay
+            ' listed so that a call made when exiting can still dispose them.
+            CleanUpList.RemoveAll(Function(x) ExitingSmartData OrElse x.ObjectType <> FileCleanUpObjectType.DisposableObject)
             Return True
         Catch ex As Exception
             C_DXLog.AddtoEventLog($"Unable to perform closing tasks on the Script: {ex.Message}")
@@ -324,6 +325,7 @@ Partial Public Class C_DXSTATUS_Project
     End Function
 
     Public Async Function CloseAsync() As Task(Of Boolean)
+        Dim CloseFailed As Boolean = False
         Try
             Dim MyProcess As SDCustomerProcess = Await MyProcessKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.LocalOnly)
             ' Non-input constants are written back to the process before the final upload, so the
@@ -358,14 +360,19 @@ Partial Public Class C_DXSTATUS_Project
             End If
         Catch ex As Exception
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, "Failure while closing Process", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
+            ' Any failure while closing marks the process Failed, sends that status to the
+            ' cloud and returns False.
+            ProcessStatus = SDCustomerProcess.EnumProcessStatus.Failed
+            CloseFailed = True
+        End Try
+        If CloseFailed Then
             Try
-                ' Any failure while closing marks the process Failed and returns False.
-                ProcessStatus = SDCustomerProcess.EnumProcessStatus.Failed
-                Return False
+                Await UpdateCloudProcessStatusAsync(True)
             Catch UpdateEx As Exception
                 C_DXLog.AddtoEventLog("Failure while updating online status")
             End Try
-        End Try
+            Return False
+        End If
         Return True
     End Function
 
