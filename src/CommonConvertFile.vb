@@ -63,7 +63,7 @@ Public Class CommonConvertFile
                         ' Without a target, the output goes next to the source. For example
                         ' "C:\in\data.zip" unzips to "C:\in\data.zip_Unzipped".
                         Dim unzipPath As String = If(TargetFilePath, SourceFilePath & "_Unzipped")
-                        DXCompression.UnZip(DXO, SourceFilePath, unzipPath, CompressionMethod, CompressionPassword)
+                        If Not DXCompression.UnZip(DXO, SourceFilePath, unzipPath, CompressionMethod, CompressionPassword) Then Return Nothing
                         DXO.DXstatus.MyDXScriptStatus.AddToCleanUpList(C_DXSTATUS_Project.FileCleanUpObjectType.LocalGeneratedFile, "Decompressed File", unzipPath)
                         Return unzipPath
                 End Select
@@ -147,7 +147,7 @@ Public Class CommonConvertFile
                      DXCompression.EnumCompressionType.PGP_Twofish_Zip, DXCompression.EnumCompressionType.PGP_Twofish_Zlib, DXCompression.EnumCompressionType.PGP_Twofish_BZip2,
                      DXCompression.EnumCompressionType.PGP_Blowfish_Zip, DXCompression.EnumCompressionType.PGP_Blowfish_Zlib, DXCompression.EnumCompressionType.PGP_Blowfish_BZip2,
                      DXCompression.EnumCompressionType.PGP_Camellia_Zip, DXCompression.EnumCompressionType.PGP_Camellia_Zlib, DXCompression.EnumCompressionType.PGP_Camellia_BZip2
-                    PGPEncryption.EncryptPgpFile(SourceFilePath, targetFilepath, TargetCompressionPassword, False, True, TargetCompressionMethod)
+                    targetBytes = File.ReadAllBytes(PGPEncryption.EncryptPgpFile(SourceFilePath, targetFilepath, TargetCompressionPassword, False, True, TargetCompressionMethod))
             End Select
 
             Select Case targetencoding
@@ -158,8 +158,8 @@ Public Class CommonConvertFile
                     targetBytes = Text.Encoding.UTF8.GetBytes(Convert.ToBase64String(targetBytes))
             End Select
 
-            Dim finalPath As String = BLC_Folder.FinalFilePath(SourceFilePath)
-            ' The result is written to the resolved source path and then registered for
+            Dim finalPath As String = BLC_Folder.FinalFilePath(targetFilepath)
+            ' The result is written to the resolved target path and then registered for
             ' cleanup.
             File.WriteAllBytes(finalPath, targetBytes)
             DXO.DXstatus.MyDXScriptStatus.AddToCleanUpList(C_DXSTATUS_Project.FileCleanUpObjectType.LocalGeneratedFile, "Transformed File", finalPath)
