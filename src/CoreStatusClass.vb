@@ -95,7 +95,7 @@ Public Class C_DXSTATUS_Group : Inherits C_DXSTATUS_BaseClass
         Get
 
             ' A child with no DataSize counts as 0 in the sum.
-            Return CType(Me.MyOwner, _BL_Group_BaseClass).Children.Aggregate(LongNothing, Function(Total As Long?, Child As _BL_GenericItem_Interface) Total + DXC.NZ(Child.DXstatus.DataSize, 0L))
+            Return CType(Me.MyOwner, _BL_Group_BaseClass).Children.Aggregate(New Long?(0L), Function(Total As Long?, Child As _BL_GenericItem_Interface) Total + DXC.NZ(Child.DXstatus.DataSize, 0L))
 
         End Get
 
