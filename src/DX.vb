@@ -64,7 +64,7 @@ Public Class DX
 
     Public Shared Function GetCT(CTType As CancellationTimeOut) As CancellationTokenSource
 
-        Dim res As New CancellationTokenSource
+        Dim res = CancellationTokenSource.CreateLinkedTokenSource(MainApplicationCST.Token)
 
         Select Case CTType
             Case CancellationTimeOut.UI
@@ -89,7 +89,7 @@ Public Class DX
 
         ' The linked source cancels when either the per-call timeout fires or CancelCT is called.
         ' The caller owns the returned source.
-        Dim res1 = CancellationTokenSource.CreateLinkedTokenSource(MainApplicationCST.Token, res.Token)
+        Dim res1 = res
         Return res1
 
     End Function
@@ -194,7 +194,7 @@ Public Class DX
                              End Try
                          End Function, cts.Token)
 
-        Dim tt = New TrackedTask() With {.Id = id, .Name = name, .Task = t, .Cts = cts}
+        Dim tt = New TrackedTask() With {.Id = id, .Name = name, .Task = t, .Cts = cts, .Started = Now.ToUniversalTime}
 
         ' The entry is added before the continuation is attached. Even if the task has already
         ' finished, TryRemove then finds the entry, so nothing is left in the registry. Progress
@@ -399,9 +399,9 @@ Public Class DX
                             C_DXLog.AddtoEventLog("Could not log in")
                             Return False
                         End If
-                        Dim result = Await ScriptWorker.GetScriptFromExecutionParametersAsync(EP)
-                        VScriptWorker.MyScript = result
                     End If
+                    Dim result = Await ScriptWorker.GetScriptFromExecutionParametersAsync(EP)
+                    VScriptWorker.MyScript = result
 
                     Return True
 
