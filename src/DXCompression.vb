@@ -135,7 +135,7 @@ Public Class DXCompression
 
             ' With no target given, the archive is written next to the source as "<name>.zip".
             If targetpath Is Nothing Then
-                targetpath = fileorfolderName + ".zip"
+                targetpath = fileorfolderName.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) + ".zip"
             End If
 
             ' File.Create overwrites an existing archive at the target path.
@@ -160,7 +160,7 @@ Public Class DXCompression
                         ' For a folder, the offset also skips the separator after the folder name.
                         ' For example, "C:\data" (7 chars) gives offset 8, so "C:\data\a.txt"
                         ' becomes entry "a.txt".
-                        length = fileorfolderName.Length + If(fileorfolderName.EndsWith("\"c), 0, 1)
+                        length = fileorfolderName.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar).Length + 1
                         ' GetFiles is not recursive: only files directly inside the folder are
                         ' added.
                         FilestoZip.AddRange(System.IO.Directory.GetFiles(fileorfolderName))
@@ -223,7 +223,8 @@ Public Class DXCompression
                 Return zipFile.ToArray
             End Using
         Catch ex As Exception
-            ' Unlike CreateZipFromBytes, this failure path logs nothing and only returns Nothing.
+            ' The failure is logged and Nothing is returned.
+            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, "Compression Failed", ex, C_Message.InteractionLevel.TechnicalSilent)
             Return Nothing
         End Try
     End Function
@@ -325,8 +326,8 @@ Public Class DXCompression
 
             Return True
         Catch ex As Exception
-            ' Any failure, including a wrong password, is reported only as False, with no status
-            ' entry.
+            ' Any failure, including a wrong password, is logged and reported as False.
+            DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, "Decompression Failed", ex, C_Message.InteractionLevel.TechnicalSilent)
             Return False
         End Try
 
