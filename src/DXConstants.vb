@@ -86,7 +86,7 @@ Public Class C_Message
     Public Shared Function getdatarow(TextLine As String) As Object()
         Try
             Dim parts = SplitCsvLine(TextLine)
-            parts(0) = CDate(parts(0)).ToLocalTime.ToString("yyyy-MM-dd HH:mm:ss.fffZ")
+            parts(0) = CDate(parts(0)).ToLocalTime.ToString("yyyy-MM-dd HH:mm:ss.fff")
             Return parts.ToArray()
         Catch ex As Exception
             Return Nothing
