@@ -42,7 +42,7 @@ Public Class DXLangDXFieldVariables
                 ResultObjectName = DXO.MyScript.DXObjects.Keys.ToList.Find(Function(x) x.ToUpper = DxObjectname.ToUpper)
             Else
                 Dim q = DXO.MyScript.DXObjects.Keys.ToList.FindAll(Function(x) x.Split(":")(1).ToUpper = DxObjectname.ToUpper)
-                ' No match leaves ResultObjectName as Nothing, which leads to the not-found error
+                ' No match leaves ResultObjectName as Nothing, which is handled as not found
                 ' below. More than one match fails rather than picking one.
                 Select Case q.Count
                     Case 0
@@ -57,6 +57,11 @@ Public Class DXLangDXFieldVariables
 
             Dim ResultObject As _BL_GENERICITem_BaseClass = Nothing
             If ResultObjectName Is Nothing OrElse Not DXO.MyScript.DXObjects.TryGetValue(ResultObjectName, ResultObject) Then
+                If IfNotFoundNothing Then
+                    ResultScript = Nothing
+                    ResolutionStatus = EnumResolutionStatus.Final
+                    Exit Sub
+                End If
                 DXO.DXstatus.Add(C_Message.Level.xError, "DXObject " & ResultObjectName & " was not found (does not exist or has not been created) for the DX Variable.", Token, C_Message.InteractionLevel.TechnicalSilent)
                 ResolutionStatus = EnumResolutionStatus.Failed
                 Exit Sub
