@@ -33,7 +33,7 @@ Public Class DXLangDXJSON
                     Dim jsonFieldName = BLCI_SQLLocalDB.BracketF(Arguments(1))
                     ' The table name is matched with surrounding brackets trimmed, among table
                     ' objects only.
-                    Dim item = DXO.MyScript.DXObjects.Where(Function(x) x.Value.ObjectName = Arguments(0).Trim("[]".ToCharArray()) AndAlso TypeOf x.Value Is _BLT_Table_BaseClass).First()
+                    Dim item = DXO.MyScript.DXObjects.Where(Function(x) x.Value.ObjectName = Arguments(0).Trim("[]".ToCharArray()) AndAlso TypeOf x.Value Is _BLT_Table_BaseClass).FirstOrDefault()
                     Dim tbl = TryCast(item.Value, _BLT_Table_BaseClass)
                     If tbl Is Nothing Then
                         DXO.DXstatus.Add(C_Message.Level.xError, "Table does not exist for JsonOperation", C_Message.InteractionLevel.TechnicalSilent)
@@ -45,13 +45,13 @@ Public Class DXLangDXJSON
                     Dim columnNames As List(Of String) = tbl.Fields.Where(Function(w) w.Key).Select(Function(f) "m." & BLCI_SQLLocalDB.BracketF(f.FieldName)).ToList()
                     Dim jsonParams = Arguments(2)
                     For Each f In jsonParams.Split(",")
-                        columnNames.Add($"s.[{f}]")
+                        columnNames.Add($"s.[{f.Trim()}]")
                     Next
                     Dim colNames As New List(Of String)
                     ' Each property is read as nvarchar(max) from the JSON path of the same name.
                     ' For example, "a,b" gives "a nvarchar(max) '$.a',b nvarchar(max) '$.b'".
                     For Each col In jsonParams.Split(",")
-                        colNames.Add($"{col} nvarchar(max) '$.{col}'")
+                        colNames.Add($"{col.Trim()} nvarchar(max) '$.{col.Trim()}'")
                     Next
                     ' Under CROSS APPLY, rows whose JSON column is NULL produce no output rows.
                     Dim txt As String = $"Select {String.Join(",", columnNames)} from {BLCI_SQLLocalDB.BracketT(tbl.ObjectName)} m cross apply openjson( m.{jsonFieldName} )  WITH ( {String.Join(",", colNames)} ) s"
