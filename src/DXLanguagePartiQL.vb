@@ -40,7 +40,7 @@ Public Class DXLanguagePartiQL
     ''' in its place. Nothing gives "".
     ''' </summary>
     Public Shared Function ConvertJsonToPartiQL(StringIn As String) As String
-        Dim output As String = NZ(StringIn, "").Replace("\""", "##DQ##").Replace("""", "'").Replace("##DQ##", """")
+        Dim output As String = NZ(StringIn, "").Replace("'", "''").Replace("\""", "##DQ##").Replace("""", "'").Replace("##DQ##", """")
         Return output
     End Function
 
