@@ -8,17 +8,18 @@ Public Class DXLanguageSQLStoredProcedures
     Public Shared Async Function AddStoredProceduresToDatabase(DXScript As BL_Project, DXScriplet As DXScriplet) As Task(Of Boolean)
         Try
 
-            ' The scriplet text is appended to "CREATE OR ALTER FUNCTION ", so it must begin with
-            ' the function name and carry the full definition. Running it again replaces the
-            ' function rather than failing.
-            Await DXScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(DXScript, "CREATE OR ALTER FUNCTION " & DXScriplet.Scriplet)
+            ' The scriplet text is appended to "CREATE OR ALTER PROCEDURE ", so it must begin with
+            ' the procedure name and carry the full definition. Running it again replaces the
+            ' procedure rather than failing.
+            If Not Await DXScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(DXScript, "CREATE OR ALTER PROCEDURE " & DXScriplet.Scriplet) Then Return False
         Catch ex As Exception
-            ' Failures are only logged as a silent technical warning and are not rethrown.
+            ' Failures are logged as a silent technical warning and reported by returning False.
             DXScript.DXstatus.Add(C_Message.Level.xWarning, "Unable to add Stored Procedure Scriplet", ex, C_Message.InteractionLevel.TechnicalSilent)
+            Return False
         End Try
 
 
-        ' The caller gets True on both paths, so success can only be judged from DXstatus.
+        ' The caller gets True only when the definition was accepted.
         Return True
     End Function
 End Class
