@@ -132,7 +132,7 @@ Public Class DXScriplet
     ''' is awaited before the next starts.
     ''' </summary>
     Shared Async Function FinalizeScripletsBeforeUse(dxscript As BL_Project) As Threading.Tasks.Task(Of Boolean)
-        For Each ScripletItem In dxscript.Scriplets.Concat(dxscript.Scriplets)
+        For Each ScripletItem In dxscript.Scriplets
             If ScripletItem.ScriptLanguage = DXLanguageInterface.EnumAllDXLanguages.StoredProcedure.ToString Then Await DXLanguageSQLStoredProcedures.AddStoredProceduresToDatabase(dxscript, ScripletItem)
         Next
         Return True
@@ -163,17 +163,19 @@ Public Class DXScriptParser
                         Index = NextStatement.StatementEnds + 1
                     Case DXStatement.EnumResolutionStatus.Final
                         ' Final results are inserted without being scanned for further statements.
-                        ScriptIn = ScriptIn.Remove(NextStatement.StatementStarts, NextStatement.StatementLength).Insert(NextStatement.StatementStarts, MyLanguage.Escape(NZ(NextStatement.ResultScript, ""), NextStatement.ResultLanguage))
+                        Dim EscapedFinal = MyLanguage.Escape(NZ(NextStatement.ResultScript, ""), NextStatement.ResultLanguage)
+                        ScriptIn = ScriptIn.Remove(NextStatement.StatementStarts, NextStatement.StatementLength).Insert(NextStatement.StatementStarts, EscapedFinal)
                         ' Scanning resumes after the inserted text. A statement at 10 replaced by
                         ' "abc" gives Index 13.
-                        Index = NextStatement.StatementStarts + NZ(NextStatement.ResultScript, "").Length
+                        Index = NextStatement.StatementStarts + EscapedFinal.Length
                     Case DXStatement.EnumResolutionStatus.OK
                         ' OK results may hold statements themselves. They are resolved in their
                         ' own result language before insertion.
                         Dim ResolvedScriptStatement = ResolveScript(DXObject, NextStatement.ResultScript, ResolutionDepth, NextStatement.ResultLanguage)
                         If ResolvedScriptStatement Is Nothing Then Return Nothing
-                        ScriptIn = ScriptIn.Remove(NextStatement.StatementStarts, NextStatement.StatementLength).Insert(NextStatement.StatementStarts, MyLanguage.Escape(NZ(ResolvedScriptStatement, ""), NextStatement.ResultLanguage))
-                        Index = NextStatement.StatementStarts + NZ(ResolvedScriptStatement, "").Length
+                        Dim EscapedResolved = MyLanguage.Escape(NZ(ResolvedScriptStatement, ""), NextStatement.ResultLanguage)
+                        ScriptIn = ScriptIn.Remove(NextStatement.StatementStarts, NextStatement.StatementLength).Insert(NextStatement.StatementStarts, EscapedResolved)
+                        Index = NextStatement.StatementStarts + EscapedResolved.Length
                 End Select
             Loop
         Catch ex As Exception
