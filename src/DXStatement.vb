@@ -68,7 +68,7 @@ Public MustInherit Class DXStatement
 				Case StartToken(0) = "*"
 					'' This will also resolve to normal VB comments
 					Dim EndOfLine As Integer = ScriptFragment.IndexOf(String.Concat(vbLf), FoundAt + 1)
-					If EndOfLine = -1 Then EndOfLine = ParseEnds
+					If EndOfLine = -1 Then EndOfLine = ScriptFragment.Length
 					Return New DXLangWebComment With {.DXO = DXO, .Token = "*", .StatementStarts = FoundAt, .StatementEnds = EndOfLine, .StatementLength = EndOfLine - FoundAt,
 							.StatementScript = ScriptFragment.Substring(FoundAt, .StatementLength)
 				}
