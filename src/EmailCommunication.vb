@@ -53,6 +53,8 @@ Public Class EmailCommunication
 
 
             Return False
+        Finally
+            mess.Dispose()
         End Try
         Return True
     End Function
