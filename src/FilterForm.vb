@@ -165,7 +165,7 @@ Public Class FilterObject
         Select Case Me.Column.ValueType.ToString
             Case "System.String"
                 If Value Is Nothing Then
-                    Return "''''"
+                    Return "''"
                 Else
                     ' Doubling single quotes keeps the value inside the literal, so O'Brien
                     ' becomes 'O''Brien'.
