@@ -61,7 +61,9 @@ Namespace My
         ''' </remarks>
         Private Sub MyApplication_Startup(sender As Object, e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
             Try
-                My.Settings.Upgrade()
+                If Not System.Configuration.ConfigurationManager.OpenExeConfiguration(System.Configuration.ConfigurationUserLevel.PerUserRoamingAndLocal).HasFile Then
+                    My.Settings.Upgrade()
+                End If
 
                 ' Set the Execution Mode to UserCloudObjectMaintenance (default)
                 DX.InitialGlobalExecutionParameters.ExecutionMode = ExecutionParameters.EnumSmartDataApplicationMode.UserCloudObjectMaintenance
