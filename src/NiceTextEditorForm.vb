@@ -171,7 +171,7 @@ Friend Class NiceTextEditorForm
         WordWrapSet()
     End Sub
     Public Sub EditScriplets(sender As Object, EventArgs As EventArgs)
-        If MyMAINDXO Is Nothing Then Exit Sub
+        If MyMAINDXO Is Nothing OrElse MyMAINDXO.MyScript Is Nothing Then Exit Sub
         V_EditConstants.ShowMe(MyMAINDXO.MyScript)
         'replace scriplets list in menu when we are done.
         MContextMenu.Items.RemoveByKey("S")
