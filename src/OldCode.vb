@@ -18,16 +18,17 @@ Public Class JsonToXmlConverter
     ''' </summary>
     Private Shared s_regex As New Regex("^/Date\((?<MainSign>[+-]*)(?<timestamp>\d+)(?<sign>[+-])?(?<offset>\d{0,4})?\)/$", RegexOptions.CultureInvariant)
     Public Shared Function ConvertJsonToXml(json As String, rootElementName As String) As String
-        Dim jsonDoc As JsonDocument = JsonDocument.Parse(json)
+        Using jsonDoc As JsonDocument = JsonDocument.Parse(json)
 
         Dim xmlDoc As New XDocument()
-        Dim rootElement As New XElement("root")
+        Dim rootElement As New XElement(rootElementName)
         xmlDoc.Add(rootElement)
         JsonToXml(xmlDoc, jsonDoc.RootElement, rootElement)
 
 
         ' Only the root element is serialized, so the result has no XML declaration.
-        Return xmlDoc.Root.ToString()
+        Return rootElement.ToString()
+        End Using
     End Function
 
     Public Shared Sub JsonToXml(xmldoc As XDocument, element As JsonElement, parent As XElement)
@@ -452,7 +453,7 @@ Public Class JsonToXmlConverter
             ' Any offset marks the result Local.
             kind = DateTimeKind.Local
 
-            If Not TryReadOffset(text, 0, offset) Then
+            If Not TryReadOffset(text, num, offset) Then
                 ticks = 0
                 Return False
             End If
@@ -463,7 +464,7 @@ Public Class JsonToXmlConverter
 
         Dim ticksFromDate As Long
 
-        Dim test = System.Int64.TryParse(text, ticksFromDate)
+        Dim test = System.Int64.TryParse(text.Substring(6, num - 6), NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture, ticks)
 
         Return test
     End Function
@@ -516,13 +517,13 @@ Public Class JsonToXmlConverter
         Dim hours As Integer
         Dim minutes As Integer
 
-        If Int32.TryParse(offsetText, hours) Then
+        If Not Int32.TryParse(offsetText.Substring(startIndex + 1, 2), NumberStyles.None, CultureInfo.InvariantCulture, hours) Then
             offset = New TimeSpan
             Return False
         End If
         Dim first As Integer = 0
         If offsetText.Length - startIndex > 5 Then
-            If Int32.TryParse(offsetText.Substring(3, 2), first) Then
+            If Not Int32.TryParse(offsetText.Substring(startIndex + 3, 2), NumberStyles.None, CultureInfo.InvariantCulture, minutes) Then
                 offset = New TimeSpan
                 Return False
             End If
