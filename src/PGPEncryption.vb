@@ -136,14 +136,15 @@ Public Class PGPEncryption
                 End Using
 
             Catch pgpEx As PgpException
-                ' A PgpException is only written to standard error and not rethrown, so
-                ' EncryptPgpFile still returns the output path.
+                ' A PgpException is written to standard error and rethrown, so
+                ' EncryptPgpFile reports it and returns Nothing.
                 Console.Error.WriteLine(pgpEx)
                 Dim underlyingException = pgpEx.InnerException
                 If underlyingException IsNot Nothing Then
                     Console.Error.WriteLine(underlyingException.Message)
                     Console.Error.WriteLine(underlyingException.StackTrace)
                 End If
+                Throw
             End Try
         End Using
 
