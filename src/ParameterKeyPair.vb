@@ -32,6 +32,8 @@ Public Class ParameterKeyPair
                     Return $"{Me.Name}{If(Me.ParameterMetadata?.Required, "*", "")} -> Warning! No default file is attached to required parameter"
                 ElseIf Me.ParameterMetadata?.Visibility = False AndAlso Me.Value IsNot Nothing Then
                     Return $"{Me.Name}{If(Me.ParameterMetadata?.Required, "*", "")} -> Default file attached: {Me.Value}"
+                Else
+                    Return $"{Me.Name}{If(Me.ParameterMetadata?.Required, "*", "")}"
                 End If
             Case "OutputFile"
                 ' Only a Process shows the attached file name; other owners show just the name.
@@ -126,7 +128,7 @@ Public Class ParameterKeyPair
                     ' for shared names.
                     AdditionalParameters = ExecutingSSObject.InputParamaters
                     'When getting input parameters for a process, we want the Customer parameters as well
-                    ReturnList = ParameterKeyPair.MergeParameters(AdditionalParameters, (Await ExecutingSSObjectKey.PartitionAsObjectKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged)).InputParamaters)
+                    ReturnList = ParameterKeyPair.MergeParameters(AdditionalParameters, (Await ExecutingSSObjectKey.PartitionAsObjectKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged))?.InputParamaters)
                     AdditionalParameters = Nothing
                     Dim PTV = Await PTVKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged)
                     If PTV IsNot Nothing Then ReturnList = ParameterKeyPair.MergeParameters(ReturnList, PTV.InputParamaters)
@@ -139,7 +141,7 @@ Public Class ParameterKeyPair
                     If OutPutParameterMode = False Then
                         AdditionalParameters = ExecutingSSObject.InputParamaters
                         'When getting input parameters for a process, we want the Customer parameters as well
-                        ReturnList = ParameterKeyPair.MergeParameters(AdditionalParameters, (Await ExecutingSSObjectKey.PartitionAsObjectKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged)).InputParamaters)
+                        ReturnList = ParameterKeyPair.MergeParameters(AdditionalParameters, (Await ExecutingSSObjectKey.PartitionAsObjectKey.ToSSObjectAsync(Of SmartDataCustomer)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged))?.InputParamaters)
                         AdditionalParameters = Nothing
                         Dim PTV = Await PTVKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged)
                         If PTV IsNot Nothing Then ReturnList = ParameterKeyPair.MergeParameters(ReturnList, PTV.InputParamaters)
@@ -165,7 +167,7 @@ Public Class ParameterKeyPair
                     If OutPutParameterMode Then
                         ' Process objects hold no output parameters, so the underlying executing
                         ' object is resolved recursively.
-                        ReturnList = Await ParameterKeyPair.GetMergedParameters(ExecutingSSObject.ExecutingObjectSSObjectKey, OutPutParameterMode, PTVOverride)
+                        If ExecutingSSObject.ExecutingObjectSSObjectKey?.ToKeyString <> ExecutingSSObjectKey.ToKeyString() Then ReturnList = Await ParameterKeyPair.GetMergedParameters(ExecutingSSObject.ExecutingObjectSSObjectKey, OutPutParameterMode, PTVOverride)
                     Else
                         'Display the parameters from the underlying object (if any ...generally there are no parameters at the Process level and can be used to override the default Process object
                         If ExecutingSSObject.InputParamaters.Count > 0 Then ' If the underlying doesn't contain any parameters, we still want to be sure we retrun the parent parameters merged (if required) - for example for running the process as a Job (and have a Rule object as the only object)
@@ -216,7 +218,9 @@ Public Class ParameterKeyPair
         If SSObjectKey Is Nothing Then Return Nothing 'Doesn't make sense to this in on a local object which is not saved
         Dim APIStatus = Await SSAPI.UploadFileToS3(SSObjectKey.GetObjectKey(SSObjectKey, Nothing, Nothing), Me.Name, SourceFilePath, True)
         'Note: SSObjectKey contains the full process key, so we will add a reference just to the parameter name after the #. The SSKey to retrieve the original process will look before the first #.
-        If SSObjectKey.ObjectType = "Process" Then
+        If APIStatus <> SSAPI.EnumAPIStatus.OK Then
+            'Value keeps its previous reference
+        ElseIf SSObjectKey.ObjectType = "Process" Then
             ' "#" is replaced because the key is split at "#". Example: "my#data.csv" becomes
             ' "my_data.csv".
             Me.Value = String.Format("{0}", System.IO.Path.GetFileName(SourceFilePath).Replace("#", "_"))
