@@ -192,7 +192,7 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns
 End Class
 
 ''' <summary>
-''' Opening this dropdown shows a file dialog instead of a list. The returned list is always empty.
+''' Opening this dropdown shows a file dialog instead of a list. The returned list holds only the chosen file.
 ''' </summary>
 Public Class V_PropertyGridCombo_TextFiles
     Inherits System.ComponentModel.StringConverter
@@ -231,6 +231,7 @@ Public Class V_PropertyGridCombo_TextFiles
 
             ' Passes the object name, an all-files filter and the current file name.
             Dim FileName As String = V_File_Utility.OpenFileName(TheItem.ObjectName, "All Files (*.*)|*.*", FileNameFromObject)
+            If Not String.IsNullOrEmpty(FileName) Then MyList.Add(FileName)
 
             Return New System.ComponentModel.TypeConverter.StandardValuesCollection(MyList)
         Catch ex As Exception
