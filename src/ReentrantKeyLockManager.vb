@@ -23,6 +23,7 @@ Public Class ReentrantKeyLockManager(Of TKey)
         Public ReadOnly Gate As New Threading.SemaphoreSlim(1, 1)
         Public Owner As Guid? = Nothing
         Public Recursion As Integer = 0
+        Public Token As Long = 0
     End Class
 
     ' A tiny releasable wrapper for “using” (Dispose) semantics
@@ -31,6 +32,7 @@ Public Class ReentrantKeyLockManager(Of TKey)
         Private ReadOnly _mgr As ReentrantKeyLockManager(Of TKey)
         Private ReadOnly _key As TKey
         Private _disposed As Boolean
+        Friend Token As Long
         Friend Sub New(mgr As ReentrantKeyLockManager(Of TKey), key As TKey)
             _mgr = mgr : _key = key
         End Sub
@@ -40,11 +42,12 @@ Public Class ReentrantKeyLockManager(Of TKey)
         Public Sub Dispose() Implements IDisposable.Dispose
             If _disposed Then Return
             _disposed = True
-            _mgr.Release(_key)
+            _mgr.Release(_key, Token)
         End Sub
     End Class
 
     Private ReadOnly _map As ConcurrentDictionary(Of TKey, Entry)
+    Private _nextToken As Long
 
     Public Sub New(Optional comparer As IEqualityComparer(Of TKey) = Nothing)
         _map = New ConcurrentDictionary(Of TKey, Entry)(If(comparer, EqualityComparer(Of TKey).Default))
@@ -55,14 +58,11 @@ Public Class ReentrantKeyLockManager(Of TKey)
         If Not _map.TryGetValue(key, e) Then Exit Sub
 
         SyncLock e
-            ' The gate is released once whatever the depth, so a depth of 3 drops straight to 0.
+            ' The hold is cleared whatever the depth, so a depth of 3 drops straight to 0. The gate
+            ' stays taken, so no late caller can hold the dropped entry.
             If e.Recursion > 0 Then
                 e.Recursion = 0
                 e.Owner = Nothing
-                Try
-                    e.Gate.Release()
-                Catch ex As Exception
-                End Try
             End If
         End SyncLock
 
@@ -112,18 +112,20 @@ Public Class ReentrantKeyLockManager(Of TKey)
             ' gate.
             If e.Owner.HasValue AndAlso e.Owner.Value = current Then
                 e.Recursion += 1
-                handle = New Releaser(Me, key)
+                handle = New Releaser(Me, key) With {.Token = e.Token}
                 Return True
             End If
         End SyncLock
 
         ' Wait(0) returns at once, so a busy key fails instead of blocking.
         If e.Gate.Wait(0) Then
+            Dim tok As Long = Threading.Interlocked.Increment(_nextToken)
             SyncLock e
                 e.Owner = current
                 e.Recursion = 1
+                e.Token = tok
             End SyncLock
-            handle = New Releaser(Me, key)
+            handle = New Releaser(Me, key) With {.Token = tok}
             Return True
         Else
             handle = Nothing
@@ -140,13 +142,14 @@ Public Class ReentrantKeyLockManager(Of TKey)
         End SyncLock
     End Function
 
-    ' Internal release used by Releaser
-    Private Sub Release(key As TKey)
+    ' Internal release used by Releaser; a handle from an earlier hold changes nothing
+    Private Sub Release(key As TKey, token As Long)
         Dim e As Entry = Nothing
         If Not _map.TryGetValue(key, e) Then Return
 
         Dim releaseGate As Boolean = False
         SyncLock e
+            If e.Token <> token Then Return
             ' A release at depth 0 changes nothing.
             If e.Recursion > 0 Then
                 e.Recursion -= 1
@@ -165,7 +168,8 @@ Public Class ReentrantKeyLockManager(Of TKey)
             SyncLock e
                 ' Another task may take the gate between Release and this check, so the entry is
                 ' removed only if it is still idle.
-                If e.Owner Is Nothing AndAlso e.Recursion = 0 Then
+                ' The gate is taken and kept, so no late caller can hold the removed entry.
+                If e.Owner Is Nothing AndAlso e.Recursion = 0 AndAlso e.Gate.Wait(0) Then
                     Dim tmp As Entry = Nothing
                     _map.TryRemove(key, tmp)
                 End If
