@@ -159,6 +159,7 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
         If PTVSSObjectKey Is Nothing Then Return False
         Dim PCT As SSObjectKey = PTVSSObjectKey.PartitionAsObjectKey
         Dim PTM As SDProcessTypeM = Await PCT.ToSSObjectAsync(Of SDProcessTypeM)(SSObjectKey.EnumRetrievalMode.OverwriteLocalWithCloud)
+        If PTM Is Nothing Then Return False
         PTM.DefaultProcessTypeVersionSSObjectKey = PTVSSObjectKey
         Dim API_Status As SSAPI.EnumAPIStatus = Await PTM.MyObjectKey.Save(False)
         Select Case API_Status
@@ -176,7 +177,8 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
                     Case DialogResult.No
                         Return False 'The Version will not be saved here
                     Case DialogResult.Yes
-                        Select Case Await PCT.Save(True)
+                        API_Status = Await PCT.Save(True)
+                        Select Case API_Status
                             Case SSAPI.EnumAPIStatus.OK
 
                             Case Else
@@ -236,6 +238,7 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
         ' key, and the object held locally under that key is replaced by this one. Regular saves
         ' always get a new key in the parent partition.
         If SaveType = SDProcessTypeVersion.SaveType.AutoSave Then
+            If CurrentScriptSSKey Is Nothing Then Return Nothing
             ScriptPTVSSObjectKey = CurrentScriptSSKey.AsAutoSaveObjectKey
             ScriptPTVSSObjectKey.OverrideLocalObject(PTV)
         Else
@@ -251,8 +254,8 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
         Dim ScriptString As String = DXCompression.CompressIntoBase64String(ScriptJSON)
         Select Case SaveType
             Case SDProcessTypeVersion.SaveType.SaveDefaultVersion, SDProcessTypeVersion.SaveType.SaveNonDefaultVersion
-                ' The script is pointed at the new version before the record is saved. Later saves
-                ' and autosaves of this script then derive from the new version.
+                ' The script is pointed at the new version before the record is saved, and pointed
+                ' back when the record save or the upload fails.
                 DXScript.MyPTVSSKey = ScriptPTVSSObjectKey
                 ' The version record is saved first and the S3 upload comes after it, because the
                 ' upload is stored under ScriptPTVSSObjectKey.
@@ -260,6 +263,7 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
                     Case SSAPI.EnumAPIStatus.OK
                     Case Else
                         DXScript.DXstatus.Add(C_Message.Level.xAbort, $"Unable to save Version {PTV} - {ScriptPTVSSObjectKey.LastAPIStatus}", C_Message.InteractionLevel.TechnicalForceInteraction)
+                        DXScript.MyPTVSSKey = CurrentScriptSSKey
                         Return Nothing 'Abort
                 End Select
 
@@ -270,6 +274,7 @@ As an alternative, the Internal Database and the DX Project can be saved into a 
 
                     Case Else
                         DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, $"Unable to save Version (S3): {API_Status}", C_Message.InteractionLevel.TechnicalForceInteraction)
+                        DXScript.MyPTVSSKey = CurrentScriptSSKey
                         Return Nothing
                 End Select
                 ' The default path saves the process type inside MakeThisVersionDefault. The other
@@ -394,6 +399,7 @@ ContinueFollowingAutoSave:
         If ExecutionObjectSSKey Is Nothing Then Return Nothing
         Dim PTV As SDProcessTypeVersion = Await ExecutionObjectSSKey.ToSSObjectAsync(Of SDProcessTypeVersion)(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
         Dim DXScript As BL_Project = Await PTV.LoadScript()
+        If DXScript Is Nothing Then Return Nothing
         'Connect it to the new Project Object
         Select Case TargetExecutionObjectKey.ObjectType
             Case "PTM"
