@@ -55,7 +55,7 @@ Public Class SDUser
                 ' empty list and no personal roles either.
                 If T Is Nothing Then Continue For
 
-                Dim AllRoles As List(Of SSObjectKey) = T.Roles
+                Dim AllRoles As New List(Of SSObjectKey)(T.Roles)
                 Dim seqID As Integer = 0
                 If Me.Roles IsNot Nothing Then AllRoles.AddRange(Me.Roles)
 
@@ -63,6 +63,7 @@ Public Class SDUser
                     seqID += 1
                     Dim R As CustomerRole = Role.ToSSObjectNonAsync(Of CustomerRole)(SSObjectKey.EnumRetrievalMode.CheckIfCloudChanged)
                     If Me.Roles Is Nothing Then Exit For
+                    If R Is Nothing Then Continue For
                     ' P, A, O, M, S and U carry the allowed partitions, actions, object type,
                     ' ownership, status and object UID under short names that keep the claim
                     ' small.
@@ -99,9 +100,9 @@ Public Class SDUser
         Dim auth5 As String = $" {Replace(Auth.AllowedStatus, ",", " ")} "
         ' Every filter must pass, and "*" in a field matches any value.
         If (NZ(Auth.AllowedObjectType, "").Trim() = "*" OrElse NZ(Auth.AllowedObjectType, "").Trim() = Otype) Then
-            If (NZ(Auth.AllowedObjectUID, "").Trim() = "*" OrElse NZ(auth1, "").Contains(UID)) Then
-                If (NZ(Auth.AllowedStatus, "").Trim() = "*" OrElse NZ(auth5, "").Contains(Status)) Then
-                    If (NZ(Auth.AllowedActions, "").Trim() = "*" OrElse NZ(auth4, "").Contains(Action)) Then
+            If (NZ(Auth.AllowedObjectUID, "").Trim() = "*" OrElse (Not String.IsNullOrEmpty(UID) AndAlso NZ(auth1, "").Contains($" {UID} "))) Then
+                If (NZ(Auth.AllowedStatus, "").Trim() = "*" OrElse (Not String.IsNullOrEmpty(Status) AndAlso NZ(auth5, "").Contains($" {Status} "))) Then
+                    If (NZ(Auth.AllowedActions, "").Trim() = "*" OrElse (Not String.IsNullOrEmpty(Action) AndAlso NZ(auth4, "").Contains($" {Action} "))) Then
                         Select Case NZ(Auth.AllowedOwnerShip, "").Trim()
                             Case "*" : Return True
                             ' Ownership is compared against the signed-in Cognito username.
