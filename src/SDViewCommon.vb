@@ -42,7 +42,7 @@ Public Class SDViewCommon
                 ' Equal counts mean the local authorization check removed no organisation, so the
                 ' "*" entry for all customers is offered. A saved key not in the list then yields
                 ' CustomerNotSelected.
-                If lvcount = responseKeys.ListofKeys.Count Then
+                If lvcount > 0 AndAlso lvcount = responseKeys.ListofKeys.Count Then
                     SDViewCommon.ActiveCustomers.Add(SDViewCommon.CustomerAll)
 
                     Dim lastCustomerKey As String = My.Settings.LastCustomerKey
@@ -109,8 +109,8 @@ Public Class SDViewCommon
         If lvSelected IsNot Nothing Then selectedString = lvSelected.ToString & " - " & CType(lvSelected, SSObjectKey).UID Else selectedString = Nothing
 
         Dim lvConst As New BL_USERConstants With {.Caption = If(Title Is Nothing, "Choose SmartData Object", Title), .Value = selectedString, .InputType = BL_USERConstants.EnumInputType.Selection, .Key = "Nothing"}
-        ' The options form one comma-separated string, each entry as "name - UID".
-        lvConst.ExtraProperties = String.Join(",", stringList.Select(Function(x) x.ToString & " - " & CType(x, SSObjectKey).UID))
+        ' The options form one comma-separated string, each entry quoted as "name - UID".
+        lvConst.ExtraProperties = String.Join(",", stringList.Select(Function(x) """" & (x.ToString & " - " & CType(x, SSObjectKey).UID).Replace("""", """""") & """"))
 
         Dim lvuserinput As Boolean = Await BL_UserParameterInput.GetInput(Nothing, lvConst, False, Nothing)
         ' When the prompt returns False, Nothing is returned.
