@@ -24,7 +24,7 @@ Public Class SFTPCommunication
             For Each Dir As DirectoryInfo In DIlistdir
                 ' Local rows hold full paths, while remote rows from ReadDirectory hold only
                 ' the entry name.
-                DT.Rows.Add(Dir.FullName, Nothing, Dir.LastWriteTimeUtc, True)
+                DT.Rows.Add(Dir.FullName, Nothing, Dir.LastWriteTime, True)
             Next
             For Each Fil As FileInfo In DIlistfile
                 DT.Rows.Add(Fil.FullName, Fil.Length, Fil.LastWriteTime, False)
@@ -92,7 +92,7 @@ Public Class SFTPCommunication
                                     ReceivedZip = $"{TargetFilePath}Compressed"
                             End Select
 
-                            Using FStr As FileStream = File.OpenWrite(ReceivedZip)
+                            Using FStr As FileStream = File.Create(ReceivedZip)
                                 Await Client.DownloadFileAsync(SourceFilePath, FStr, CT)
                                 'donwload file
                             End Using
@@ -101,7 +101,12 @@ Public Class SFTPCommunication
                             ' compression this path is TargetFilePath itself.
                             DXO.DXstatus.MyDXScriptStatus.AddToCleanUpList(C_DXSTATUS_Project.FileCleanUpObjectType.ImportedFromExternalSystem, "SFTP Received File", ReceivedZip)
                             Dim DECFilename As String = CommonConvertFile.ConvertFile(DXO, CommonConvertFile.Compressiondirection.Decompress, CompressionMethod, ReceivedZip, CompressionJelszo, TargetFilePath)
-                            If DECFilename Is Nothing Then DXO.DXstatus.Add(C_Message.Level.xError, "File copy/decompression failed", C_Message.InteractionLevel.TechnicalSilent) Else DXO.DXstatus.Add(C_Message.Level.xInformation, "File copy/decompression succeeded", C_Message.InteractionLevel.TechnicalSilent)
+                            If DECFilename Is Nothing Then
+                                DXO.DXstatus.Add(C_Message.Level.xError, "File copy/decompression failed", C_Message.InteractionLevel.TechnicalSilent)
+                                Return False
+                            Else
+                                DXO.DXstatus.Add(C_Message.Level.xInformation, "File copy/decompression succeeded", C_Message.InteractionLevel.TechnicalSilent)
+                            End If
                             Dim RemoteRenameSuffix As String = $"_{Format(Now, "yyyyMMdd_HHmmss")}"
                             Select Case DXO.PostFileProcessing
                                 Case BLS_NewSend_SFTPFile.PostFileProcessingMode.RenameAndArchive
