@@ -78,6 +78,8 @@ Partial Public Class SSAPI
 
     End Function
 
+    Private Shared LogInInProgress As Boolean
+
     ''' <summary>
     ''' Returns True once signed in. It returns False on a blank password, on failure, or when a
     ''' sign-in is already marked in progress.
@@ -86,7 +88,7 @@ Partial Public Class SSAPI
 
         ' Nothing converts to False for a Boolean, so an overlapping call just reports not signed
         ' in.
-        If AuthenticationMode = EnumAuthenticationMode.LoggingIn Then Return Nothing
+        If AuthenticationMode = EnumAuthenticationMode.LoggingIn OrElse LogInInProgress Then Return Nothing
 
         AuthenticationMode = EnumAuthenticationMode.LoggingIn
 
@@ -101,6 +103,7 @@ Partial Public Class SSAPI
 
 
         Try
+            LogInInProgress = True
             ' Clients are rebuilt on every sign-in, so earlier provider and pool objects are
             ' replaced.
             MyAWSCredentials = New CognitoAWSCredentials(My.Settings.CognitoIdentityPool, RegionEndpoint.USEast1)
@@ -235,6 +238,7 @@ Partial Public Class SSAPI
             Return False
 
         Finally
+            LogInInProgress = False
 
         End Try
 
