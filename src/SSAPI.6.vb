@@ -93,13 +93,14 @@ Partial Public Class SSAPI
     Dim response As APIResponse = Await GetDocumentURLForSSObject(HttpMethod.Post, SSobjectKey, DocumentName)
 
     If (response Is Nothing) Then
-      Return EnumAPIStatus.OK
+      Return EnumAPIStatus.Error_Other
     ElseIf (response.APIStatus <> EnumAPIStatus.OK) Then
       Return response.APIStatus
     End If
 
     If Compress AndAlso (DXCompression.CreateZip("DX", FilePath, DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword, FileToUpload) Is Nothing) Then
       DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, "Unable to compress document", C_Message.InteractionLevel.TechnicalForceInteraction)
+      Return EnumAPIStatus.Error_Other
     End If
 
     Dim UploadStatus As EnumAPIStatus
@@ -122,7 +123,9 @@ Partial Public Class SSAPI
 
     Dim response As APIResponse = Await GetDocumentURLForSSObject(HttpMethod.Post, SSobjectKey, DocumentName)
 
-    If response.APIStatus <> EnumAPIStatus.OK Then
+    If (response Is Nothing) Then
+      Return EnumAPIStatus.Error_Other
+    ElseIf response.APIStatus <> EnumAPIStatus.OK Then
       Return response.APIStatus
     End If
 
