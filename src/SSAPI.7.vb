@@ -11,6 +11,7 @@ Partial Public Class SSAPI
     ''' </summary>
     Public Shared Async Function DownloadFileFromS3(SSObjectKey As SSObjectKey, DocumentName As String, FilePath As String, Decompress As Boolean) As Task(Of EnumAPIStatus)
         Dim APIResp As APIResponse = Await GetDocumentURLForSSObject(Net.Http.HttpMethod.Get, SSObjectKey, DocumentName)
+        If APIResp Is Nothing Then Return EnumAPIStatus.Error_Other
         If APIResp.APIStatus <> EnumAPIStatus.OK Then
             Return APIResp.APIStatus
         End If
@@ -37,8 +38,7 @@ Partial Public Class SSAPI
                 DXCompression.ExtractSingleFileZipToFile(DestFilePath, FilePath, "DX")
                 ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"File downloaded for S3 document {SSObjectKey.ToKeyString} / {DocumentName}", C_Message.InteractionLevel.TechnicalSilent)
             Else
-                ScriptWorker.DXStatus.Add(C_Message.Level.xError, $"Unable to uncompress S3 file for document {SSObjectKey.ToKeyString} / {DocumentName}", C_Message.InteractionLevel.TechnicalSilent)
-                Return EnumAPIStatus.Error_Other
+                ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"File downloaded for S3 document {SSObjectKey.ToKeyString} / {DocumentName}", C_Message.InteractionLevel.TechnicalSilent)
             End If
             ' Cleanup zip file
             If Decompress Then DeleteWithRetry(DestFilePath)
@@ -54,7 +54,7 @@ Partial Public Class SSAPI
     ''' </summary>
     Public Shared Async Function DownloadStringFromS3(SSObjectKey As SSObjectKey, DocumentName As String) As Task(Of APIResponse)
         Dim APIResp As APIResponse = Await GetDocumentURLForSSObject(Net.Http.HttpMethod.Get, SSObjectKey, DocumentName)
-        If APIResp.APIStatus <> EnumAPIStatus.OK Then
+        If APIResp Is Nothing OrElse APIResp.APIStatus <> EnumAPIStatus.OK Then
             Return APIResp
         End If
 
