@@ -106,7 +106,7 @@ Partial Public Class SSAPI
             ' Expiry is local UTC time plus ExpiresIn seconds, so it is measured from when the
             ' reply is handled.
             MyAccessTokenExpiry = DateAndTime.Now.ToUniversalTime.AddSeconds(AuthResponse.AuthenticationResult.ExpiresIn.Value)
-            MyRefreshToken = AuthResponse.AuthenticationResult.RefreshToken
+            MyRefreshToken = If(String.IsNullOrEmpty(AuthResponse.AuthenticationResult.RefreshToken), MyRefreshToken, AuthResponse.AuthenticationResult.RefreshToken)
 
         End If
 
@@ -313,16 +313,17 @@ Partial Public Class SSAPI
     Private Shared Function GetSSObjectFromResponseItem(objectKey As SSObjectKey, ResponseItem As System.Text.Json.Nodes.JsonNode) As _SSObject
 
         Try
-            Dim doc As JsonDocument = JsonDocument.Parse(ResponseItem.ToString)
-            Dim PKString = doc.RootElement.GetProperty("PK").ToString
+            Using doc As JsonDocument = JsonDocument.Parse(ResponseItem.ToString)
+                Dim PKString = doc.RootElement.GetProperty("PK").ToString
 
-            ' The reply must belong to the requested key, whose key string is PK#SK. A mismatch
-            ' returns Nothing and nothing is deserialised.
-            If Not objectKey.ToKeyString = PKString & "#" & doc.RootElement.GetProperty("SK").ToString Then
-                DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, String.Format("Internal Error - ObjectKey mismatch {0}", objectKey.ToString), C_Message.InteractionLevel.TechnicalForceInteraction)
-                Return Nothing
+                ' The reply must belong to the requested key, whose key string is PK#SK. A mismatch
+                ' returns Nothing and nothing is deserialised.
+                If Not objectKey.ToKeyString = PKString & "#" & doc.RootElement.GetProperty("SK").ToString Then
+                    DX.ScriptWorker.DXStatus.Add(C_Message.Level.xAbort, String.Format("Internal Error - ObjectKey mismatch {0}", objectKey.ToString), C_Message.InteractionLevel.TechnicalForceInteraction)
+                    Return Nothing
 
-            End If
+                End If
+            End Using
             Dim SSOBJECT = DXJSON.MDeserialize(ResponseItem.ToString, objectKey.TechnicalType)
             SSOBJECT.FollowUpDeserialization()
 
