@@ -198,7 +198,9 @@ Public Class ScheduledProcess
                     ' Clone detaches the image from the stream, which is disposed at End Using.
                     ' GDI+ needs the source stream alive for as long as an image read from it is
                     ' used.
-                    Return CType(Drawing.Image.FromStream(memoryStream).Clone(), Image)
+                    Using decodedImage As Drawing.Image = Drawing.Image.FromStream(memoryStream)
+                        Return CType(decodedImage.Clone(), Image)
+                    End Using
                 End Using
             Catch
                 Return My.Resources.SDResources.Script
@@ -302,8 +304,8 @@ System.ComponentModel.Browsable(True), JsonIgnore(), XmlIgnore>
         Dim comparableObject As New Comparable
         comparableObject.Name = $"SP {Name} with Script {ptvKey.KeyName}"
         comparableObject.Cron = ScheduleCron
-        comparableObject.ScheduleStart = CDate(Start).ToLocalTime()
-        comparableObject.ScheduleEnd = CDate(Finish).ToLocalTime()
+        comparableObject.ScheduleStart = If(String.IsNullOrWhiteSpace(Start), CType(Nothing, Date?), CDate(Start).ToLocalTime())
+        comparableObject.ScheduleEnd = If(String.IsNullOrWhiteSpace(Finish), CType(Nothing, Date?), CDate(Finish).ToLocalTime())
         comparableObject.ProcessTypeVersion = ptvKey.ToString()
         comparableObject.ProcessTypeVersionScript = script
         comparableObject.DefaultParameters = InputParamaters
@@ -396,7 +398,7 @@ System.ComponentModel.Browsable(True), JsonIgnore(), XmlIgnore>
         Dim hourPart As Integer = If(parts(1) = "*", baseTime.Hour, Integer.Parse(parts(1)))
 
         ' Start one minute past the base, so the base time itself is never returned.
-        Dim checkTime As DateTime = baseTime.AddMinutes(1)
+        Dim checkTime As DateTime = New DateTime(baseTime.Year, baseTime.Month, baseTime.Day, baseTime.Hour, baseTime.Minute, 0, baseTime.Kind).AddMinutes(1)
 
         ' Each pass moves at least one minute. Stepping one minute at a time, the bound covers
         ' about 138.9 days (200,001 minutes). Hour jumps stretch that further. With no match
