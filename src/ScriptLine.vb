@@ -22,7 +22,7 @@ Public Class ScriptLine
             Case "CHECKTITLE", "CHECKTAG", "CHECKFIELD"
                 ToString = "   " & Command
             Case "FIELD", "GETFIELD", "CLICK", "SELECTVALUE"
-                ToString = "    "
+                ToString = "    " & Command
             Case Else
                 ' Returns at once, so unknown commands show none of their arguments.
                 Return "*Incorrect Script Command"
