@@ -21,7 +21,7 @@ Friend Class TimePickerEditor
     End Sub
 
     Public Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle
-        Return UITypeEditorEditStyle.Modal
+        Return UITypeEditorEditStyle.DropDown
     End Function
 
     Public Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
