@@ -98,6 +98,7 @@ Public Class UnstructuredDataResolver
         ' Include rows from the left table and those matching the right
         If Not dtblLeft.Columns.Contains(colNameToJoinOn) OrElse (Not dtblRightCloneToProjectOnLeft.Columns.Contains(colNameToJoinOn) AndAlso Not dtblRightCloneToProjectOnLeft.Columns.Contains(colNameToJoinOnFor2)) Then
             If Not dtblMerged.Columns.Contains(colNameToJoinOn) Then dtblMerged.Columns.Add(colNameToJoinOn)
+            If dtblRightCloneToProjectOnLeft.Columns.Contains(colNameToJoinOnFor2) Then dtblRightCloneToProjectOnLeft.Columns(colNameToJoinOnFor2).ColumnName = colNameToJoinOn
             Return dtblMerged
         End If
         ' Group Join with DefaultIfEmpty gives a left outer join. A left row with no match is
@@ -109,7 +110,7 @@ Public Class UnstructuredDataResolver
                        Into gj = Group
                    From subRight In gj.DefaultIfEmpty()
                    Select rowLeft.ItemArray.Concat(
-                       If(subRight Is Nothing, dtblRightCloneToProjectOnLeft.NewRow().ItemArray, subRight.ItemArray)
+                       If(subRight Is Nothing, dtblRightCloneToProjectOnLeft.NewRow().ItemArray, subRight.ItemArray).Where(Function(v, i) Not dtblLeft.Columns.Contains(dtblRightCloneToProjectOnLeft.Columns(i).ColumnName))
                    ).ToArray()
             ' Add column values from the left and right To de result
             dtblMerged.Rows.Add(resultRow)
@@ -161,7 +162,7 @@ Public Class UnstructuredDataResolver
         For Each rel As DataRelation In RelationShipToResolve.ChildTable.ChildRelations
             'Skip meta data
             If rel.ChildTable.TableName.Contains("__metadata") Or rel.ParentTable.TableName.Contains("__metadata") Then Continue For
-            If rel.ChildTable.Equals(rel.ParentTable) Then Exit For
+            If rel.ChildTable.Equals(rel.ParentTable) Then Continue For
             'Flatten lower tables first
             'Do Not call analysis flow as the functions below Do that recursively withing the collection of the table's struture
             'Likewise Do Not Look thrugh this table's columms for nested child nodes becuse the proceeding calls in this recursive process will have done that too
@@ -267,7 +268,7 @@ Public Class UnstructuredDataResolver
                                             ' JSON string. Deserializing each item as a dictionary
                                             ' throws for arrays of scalars.
                                             If fld Is Nothing OrElse fld.FieldType = "ExpandedArray" Then
-                                                Dim ResolvedArray As List(Of Dictionary(Of String, Object)) = ResolveArray(TopKey, CType(item.Value, JsonElement).EnumerateArray().Select(Function(x) JsonSerializer.Deserialize(Of Dictionary(Of String, Object))(x)).ToList(), CardinalityCheck)
+                                                Dim ResolvedArray As List(Of Dictionary(Of String, Object)) = ResolveArray(TopKey & If(item.Key = "results", "", item.Key & "/"), CType(item.Value, JsonElement).EnumerateArray().Select(Function(x) JsonSerializer.Deserialize(Of Dictionary(Of String, Object))(x)).ToList(), CardinalityCheck)
                                                 ' Sibling arrays multiply: arrays of 2 and 3 items
                                                 ' give 6 rows.
                                                 ChildArray = CrossJoinArrays(ResolvedArray, ChildArray)
