@@ -92,11 +92,12 @@ Public Class VCInvokeUpdates
                     Dim nIcon As Drawing.Image = DXStatus.MyOwner.GetIconImage
                     If nIcon IsNot Nothing Then Button.BackgroundImage = nIcon
 
-                ' ToolStripItem does not derive from Control, so InvokeNeeded cannot take it. This
-                ' branch sets the button on whichever thread calls.
+                ' ToolStripItem does not derive from Control, so InvokeNeeded is given the button's
+                ' owning ToolStrip instead.
                 Case TypeOf UIStatusObject Is System.Windows.Forms.ToolStripButton
 
                     Dim ToolstripButton As System.Windows.Forms.ToolStripButton = UIStatusObject
+                    If VCInvokeUpdates.InvokeNeeded(ToolstripButton.Owner, ToolstripButton, DXStatus) Then Exit Sub
 
                     ' Modes not listed here leave the image and text as they are. The tooltip
                     ' below is still set.
