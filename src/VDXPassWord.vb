@@ -29,6 +29,7 @@ Public Class VDXPassWord
                 v_DXPassWord.TextBox_UserName.Visible = False
             End If
 
+            v_DXPassWord.CheckPasswords()
             v_DXPassWord.StartPosition = FormStartPosition.CenterParent
             v_DXPassWord.ShowDialog()
 
