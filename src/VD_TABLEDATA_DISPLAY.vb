@@ -6,6 +6,8 @@ Public Class VD_TABLEDATA_DISPLAY
     Private BS As BindingSource
     Private Property Editable As Boolean = False
     Private PreviewFlag As Boolean
+    Private SaveRunning As Boolean
+    Private SaveDone As Boolean
 
     ''' <summary>
     ''' Binds the grid to BS, configures it for editable or read-only use, and then blocks in
@@ -159,7 +161,7 @@ Public Class VD_TABLEDATA_DISPLAY
             ' Rows are selected again from the DataTable using the current BS.Filter and the
             ' grid's sort, so the file matches what is on screen. The sort string is the bracketed
             ' sorted column name plus " Desc" or " Asc". CopyToDataTable throws when no rows
-            ' match, and the empty Catch then ends the export without writing or opening a file.
+            ' match, and the Catch then reports the error without writing or opening a file.
             Using DataTable As DataTable = CType(BS.DataSource, DataTable).Select(BS.Filter, If(DataGridViewDXTable.SortOrder <> SortOrder.None, BLCI_SQLLocalDB.BracketF(DataGridViewDXTable.SortedColumn?.Name) &
                                                                               IIf(DataGridViewDXTable.SortOrder = SortOrder.Descending, " Desc", " Asc").ToString, "").ToString).CopyToDataTable
                 MyBL.DataTableToExcel(DataTable, FileName, "Data")
@@ -173,7 +175,7 @@ Public Class VD_TABLEDATA_DISPLAY
             psi.StartInfo.UseShellExecute = True
             psi.Start()
         Catch ex As Exception
-
+            MessageBox.Show("Unable to export to Excel: " & ex.Message)
         End Try
     End Sub
     Private Sub ShowAllRecordsMenu(sender As Object, e As EventArgs) Handles AllRecordsToolStripMenuItem.Click
@@ -301,15 +303,25 @@ Public Class VD_TABLEDATA_DISPLAY
     ''' </summary>
     Private Async Sub VD_TABLEDATA_DISPLAY_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If MYBL Is Nothing Then Exit Sub
-        If Editable Then
+        If Editable AndAlso Not SaveDone Then
+            e.Cancel = True
+            If SaveRunning Then Exit Sub
+            SaveRunning = True
             ' The pending cell edit and the BindingSource edit are committed first, so the last
             ' typed value reaches the DataTable before it is saved.
             If DataGridViewDXTable.IsCurrentRowDirty Then
                 DataGridViewDXTable.CommitEdit(DataGridViewDataErrorContexts.Commit)
                 BS.EndEdit()
             End If
-            Await MYBL.MyScript.MyIntDataConn.SaveIntTable(MYBL, CType(BS.DataSource, DataTable), Nothing)
-            MYBL.DXstatus.ExecutedDurationSeconds = CLng((Now.ToUniversalTime - MYBL.DXstatus.LastExecuted).TotalSeconds)
+            Try
+                Await MYBL.MyScript.MyIntDataConn.SaveIntTable(MYBL, CType(BS.DataSource, DataTable), Nothing)
+                MYBL.DXstatus.ExecutedDurationSeconds = CLng((Now.ToUniversalTime - MYBL.DXstatus.LastExecuted).TotalSeconds)
+            Catch ex As Exception
+                MYBL.DXstatus.Add(C_Message.Level.xError, "Unable to save data", C_Message.InteractionLevel.TechnicalForceInteraction)
+            End Try
+            SaveDone = True
+            Me.Close()
+            Exit Sub
         End If
         DataGridViewDXTable.DataSource = Nothing
         BS.DataSource = Nothing
