@@ -93,6 +93,7 @@ Partial Public Class VMainCloudWorker
             Next
         Catch ex As Exception
             ScriptWorker.DXStatus.Add(C_Message.Level.xError, "Internal Error", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
+            Return False
         Finally
             BusyState(False)
         End Try
