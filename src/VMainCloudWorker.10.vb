@@ -9,7 +9,7 @@ Partial Public Class VMainCloudWorker
 
     Private Async Sub CancelProcessingToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CancelACloudProcessToolStripMenuItem.Click
         Dim oSelectedNode As TreeNode = Me.TreeViewCustomer.SelectedNode
-        If TypeOf oSelectedNode.Tag Is SSObjectKey Then
+        If TypeOf oSelectedNode?.Tag Is SSObjectKey Then
             Dim oSSObjectKey As SSObjectKey = oSelectedNode.Tag
             If oSSObjectKey.ObjectType = "Process" Then
                 ' Reads the process from the cloud, so the status and counts shown in the dialog
@@ -121,6 +121,7 @@ Partial Public Class VMainCloudWorker
     End Sub
 
     Private Async Sub AsObjectToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AsObjectToolStripMenuItem.Click
+        If Me.TreeViewCustomer.SelectedNode Is Nothing Then Exit Sub
         Dim oTreeNodeTag = Me.TreeViewCustomer.SelectedNode.Tag
         ' Tags that are not keys are serialized as they are; keys are first resolved to their
         ' object.

@@ -24,7 +24,7 @@ Partial Public Class VMainCloudWorker
     ''' on an API error and True once the result has been shown.
     ''' </summary>
     Public Async Function CommonScheduleSub(ByVal Action As ScheduledProcess.EnumScheduleAction) As Task(Of Boolean)
-        Dim x = Me.TreeViewCustomer.SelectedNode.Tag
+        Dim x = Me.TreeViewCustomer.SelectedNode?.Tag
 
         ' A node whose tag is not an SSObjectKey ends here with the default result False and no
         ' message.

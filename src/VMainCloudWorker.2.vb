@@ -245,7 +245,7 @@ Partial Public Class VMainCloudWorker
 
     Private Sub AsKeyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AsKeyToolStripMenuItem.Click
         ' sent the current object as a key to the clipboard
-        Dim MyObject = TreeViewCustomer.SelectedNode.Tag
+        Dim MyObject = TreeViewCustomer.SelectedNode?.Tag
         ' A Nothing tag also fails the TypeOf test, so only key nodes reach the clipboard.
         If Not TypeOf (MyObject) Is SSObjectKey Then
             Return
@@ -257,6 +257,7 @@ Partial Public Class VMainCloudWorker
 
     Private Sub ToolStripMenuItemPaste_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItemPaste.Click
         Dim MyNode As TreeNode = TreeViewCustomer.SelectedNode
+        If MyNode Is Nothing Then Return
         Dim MyObjectKey As ISDGenericObject = CType(MyNode.Tag, ISDGenericObject)
         ' Declares an IDataObject  
         Dim iData As IDataObject = Clipboard.GetDataObject()
