@@ -19,7 +19,7 @@ Partial Public Class VMainCloudWorker
             If TypeOf selectedNode.Tag Is MiniMessage Then
                 Dim MM As MiniMessage = selectedNode.Tag
                 If MM.Type = "text" Then
-                    Dim TempFile As String = Path.GetTempFileName()
+                    Dim TempFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".txt")
                     Dim res = Await DownloadFileFromS3(MM.ParentSSObjectKey, MM.ObjectName, TempFile, True)
 
                     If res = EnumAPIStatus.OK Then
