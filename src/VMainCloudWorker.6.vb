@@ -336,9 +336,6 @@ Partial Public Class VMainCloudWorker
             End If
             ' Depends on the current visibility of the Reload item, which this method never sets.
             Me.ToolStripSeparatorSave.Visible = Me.ReloadObjectFromTheCloudToolStripMenuItem.Visible Or Save
-            ' This final assignment overrides the Edit/Delete test above, so the delete separator
-            ' ends up following only CanView and Add.
-            Me.ToolStripSeparatorDelete.Visible = CanView Or Add
             Return True
         Catch ex As Exception
             ' Any exception leaves the menu partly updated. Items set before the failure keep
