@@ -46,6 +46,7 @@ Partial Public Class VMainCloudWorker
                     End If
                 Else
                     MessageBox.Show("Objects are not the same type")
+                    CompareToAnotherObjectToolStripMenuItem.Text = "Compare to another object"
                     SelectedFirstObj = Nothing
                     SelectedFirstNode = Nothing
                 End If
