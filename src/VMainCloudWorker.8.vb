@@ -34,6 +34,10 @@ Partial Public Class VMainCloudWorker
                         ' the attachment source.
                         For Each vh In y.Where(Function(p) p.ParameterMetadata?.ParameterType = BL_USERConstants.EnumInputType.File.ToString)
                             Dim vx As Boolean = Await vh.UploadAttachment(z.ProcessObject, vh.Value)
+                            If vx = False AndAlso vh.Value <> "" Then
+                                DX.ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, "Unable to upload attachment", C_Message.InteractionLevel.TechnicalForceInteraction)
+                                Exit Sub
+                            End If
                         Next
                         ' Save comes before execution, so a failed save means the script is never
                         ' started.
