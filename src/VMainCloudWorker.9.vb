@@ -153,6 +153,7 @@ Partial Public Class VMainCloudWorker
                 ' LocalScriptPath instead.
                 CustomerProcess.ProcessTypeVersionSSObjectKey = Nothing
                 Dim SSAPIStatus As SSAPI.EnumAPIStatus = Await ExecutingSSObjKey.Save(True)
+                If SSAPIStatus <> SSAPI.EnumAPIStatus.OK Then Return False
 
             End If
 
@@ -174,7 +175,7 @@ Partial Public Class VMainCloudWorker
     ''' <summary>
     ''' Launches the worker using the URL protocol.
     ''' </summary>
-    Private Async Sub LaunchWorker(ByVal ExecutingSSObjKey As SSObjectKey, ByVal CustomerObjKey As SSObjectKey, ByVal LocalScriptPath As String)
+    Private Sub LaunchWorker(ByVal ExecutingSSObjKey As SSObjectKey, ByVal CustomerObjKey As SSObjectKey, ByVal LocalScriptPath As String)
 
         Dim parameters = V_File_Utility.GetParameters(ExecutingSSObjKey, CustomerObjKey, LocalScriptPath, "Local", False)
         ' Keys and values are percent-encoded. For example, path with C:\a b.dxs becomes
