@@ -412,10 +412,10 @@ Public Class VS_FieldTranslation
                             .ToolTipText = String.Join(vbNewLine, Msgs)
                             .Style.BackColor = Color.Pink
                         Case Script.Contains("{AutoJoin}", StringComparison.InvariantCultureIgnoreCase)
-
+                            .ToolTipText = Nothing
                             .Style.BackColor = Color.LightGray
                         Case Script.Contains("{AutoField}", StringComparison.InvariantCultureIgnoreCase)
-
+                            .ToolTipText = Nothing
                             .Style.BackColor = Color.LightBlue
 
                         Case Msgs.Count = 0
@@ -592,11 +592,7 @@ Public Class VS_FieldTranslation
 
     End Sub
 
-    ''' <summary>
-    ''' In single-table mode the Joins column is hidden, so no join styling is needed.
-    ''' </summary>
     Private Sub DataGridViewSourceView_DataBindingComplete(sender As Object, e As DataGridViewBindingCompleteEventArgs) Handles DataGridViewSourceView.DataBindingComplete
-        If MyBL.JoinType = BLF_JOIN.EnumJoinLogic.SingleTable Then Return
         For Each CC As DataGridViewRow In DataGridViewSourceView.Rows
             UpdateSourceViewDataRow(CC)
 
@@ -633,6 +629,8 @@ Public Class VS_FieldTranslation
                     CelJoin.Style.BackColor = DataGridViewSourceView.RowsDefaultCellStyle.BackColor
                     CelJoin.ReadOnly = False
             End Select
+        End If
+        If Fld IsNot Nothing Then
             If NZ(Fld.Filter, "").Contains("{AutoField}", StringComparison.InvariantCultureIgnoreCase) Then
                 CelFilter.Style.BackColor = Color.LightBlue
                 CelFilter.ToolTipText = Nothing
@@ -701,6 +699,7 @@ Public Class VS_FieldTranslation
 
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Documentation")
         End Try
 
         UpdateScreen()
@@ -826,6 +825,7 @@ Public Class VS_FieldTranslation
         Await MyBL.UpdateTranslations(Nothing)
         BLSW.ResetBindings()
         BLSW = New BindingList(Of BLF_Field)(MyBL.SourceViewFields)
+        BLSW.AllowNew = False
 
         DataGridViewSourceView.DataSource = BLSW
         Return True
