@@ -242,14 +242,14 @@ Partial Public Class BLT_GRAPH
 
 #Disable Warning BC42105 ' Function does not return a value on all code paths
 #Disable Warning BC42106 ' Function does not return a value on all code paths
-    Public Shared Async Function GetDrives(GraphConn As BLC_GRAPH) As Task(Of List(Of String))
+    Public Shared Async Function GetDrives(GraphConn As BLC_GRAPH, CT As Threading.CancellationToken) As Task(Of List(Of String))
         Try
             Using graphClient = GraphConn.CreateGraphClient
 
                 '--- Get a site
-                Dim site = Await graphClient.Sites(GraphConn.SharepointServerURL).GetAsync()
+                Dim site = Await graphClient.Sites(GraphConn.SharepointServerURL).GetAsync(cancellationToken:=CT)
                 '--- Getting more info for the site
-                Dim listCollection = Await graphClient.Sites(site.Id).Drives.GetAsync
+                Dim listCollection = Await graphClient.Sites(site.Id).Drives.GetAsync(cancellationToken:=CT)
                 ' The "Name::Id" format must match the parsing in SendFileAsync.
                 Return listCollection.Value.Select(Function(d) d.Name & "::" & d.Id).ToList
             End Using

@@ -180,7 +180,7 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns
 
         If connectionChanged Then
             Try
-                _cachedValues = Await CType(DXObject, BLT_SuccessFactors_ODATA).GetListOfTables(Nothing)
+                _cachedValues = Await CType(DXObject, BLT_SuccessFactors_ODATA).GetListOfTables(CT)
             Catch ex As Exception
                 ' Cleared rather than kept, so no stale list from another connection is offered.
                 _cachedValues = Nothing

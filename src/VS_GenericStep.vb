@@ -37,7 +37,7 @@ Public Class VS_GenericStep
             Case "SendGraph"
                 If CType(p_MyBL, BLS_NewSend_GraphFile).GraphConn IsNot Nothing Then
                     Using CT = DX.GetCT(DX.CancellationTimeOut.Connection)
-                        Await V_PropertyGridCombo_Graph_DropDowns.InitializeValuesAsync(CType(p_MyBL, BLS_NewSend_GraphFile).GraphConn)
+                        Await V_PropertyGridCombo_Graph_DropDowns.InitializeValuesAsync(CType(p_MyBL, BLS_NewSend_GraphFile).GraphConn, CT.Token)
                     End Using
                 End If
         End Select

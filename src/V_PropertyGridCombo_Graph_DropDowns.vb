@@ -33,7 +33,7 @@ Public Class V_PropertyGridCombo_Graph_DropDowns
     ''' Fetches again only when nothing is cached or the connection's ConfigLastChanged differs from
     ''' the one last seen.
     ''' </summary>
-    Public Shared Async Function InitializeValuesAsync(GraphConn As BLC_GRAPH) As Task
+    Public Shared Async Function InitializeValuesAsync(GraphConn As BLC_GRAPH, Optional CT As Threading.CancellationToken = Nothing) As Task
         If GraphConn Is Nothing Then Exit Function
         If _cachedValues IsNot Nothing And LastConnectionChange = GraphConn.ConfigLastChanged Then
             Exit Function
@@ -43,7 +43,7 @@ Public Class V_PropertyGridCombo_Graph_DropDowns
             LastConnectionChange = GraphConn.ConfigLastChanged
         End If
         Try
-            _cachedValues = Await BLT_GRAPH.GetDrives(GraphConn)
+            _cachedValues = Await BLT_GRAPH.GetDrives(GraphConn, CT)
         Catch ex As Exception
             _cachedValues = Nothing
         End Try
