@@ -106,8 +106,8 @@ Partial Public Class VS_Group
         ' A cancelled InputBox returns an empty string, which the check below catches.
         Dim NewIndex = InputBox("Current Index (Enter 0 to initialize): ", "Setting New LoopTable Index", MyBL.DXstatus.CurrentRowIndex.ToString)
 
-        ' Check if the dialog was canceled or empty input
-        If NewIndex Is Nothing OrElse NewIndex.Trim() = "" Then
+        ' Check if the dialog was canceled, or the input empty or not a number
+        If NewIndex Is Nothing OrElse NewIndex.Trim() = "" OrElse Not IsNumeric(NewIndex) Then
             ' User clicked Cancel or entered nothing, do nothing and return.
             Exit Sub
         End If
@@ -160,7 +160,9 @@ Partial Public Class VS_Group
                 End If
             End If
         Catch ex As Exception
-
+            ToolTip1.SetToolTip(TextBox_Condition, ex.Message)
+            TextBox_Condition.BackColor = Color.Pink
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
