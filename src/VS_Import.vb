@@ -209,9 +209,15 @@ Public Class VS_Import
             Dim nearestItem As ListViewItem
             ListViewSourceTables.AutoArrange = True
             ' AutoArrange is switched on first so the dropped item snaps into the grid. The item
-            ' now to its left decides its place in SourceTables, and with none to the left it goes
-            ' to the front.
+            ' now to its left decides its place in SourceTables; at the start of a later row the
+            ' last item of the row above does, and in the first row it goes to the front.
             nearestItem = ListViewSourceTables.Items.Item(HeldDownItem.Index).FindNearestItem(SearchDirectionHint.Left)
+            If nearestItem Is Nothing Then
+                nearestItem = HeldDownItem.FindNearestItem(SearchDirectionHint.Up)
+                Do While nearestItem IsNot Nothing AndAlso nearestItem.FindNearestItem(SearchDirectionHint.Right) IsNot Nothing AndAlso nearestItem.FindNearestItem(SearchDirectionHint.Right) IsNot HeldDownItem
+                    nearestItem = nearestItem.FindNearestItem(SearchDirectionHint.Right)
+                Loop
+            End If
             ' Remove the dragged table before looking up its neighbour, so the index counts only
             ' the other tables. With [A, B, C] and C dropped just right of A, removing C gives [A,
             ' B], IndexOf(A) is 0, and C is inserted at 1, giving [A, C, B].

@@ -131,8 +131,15 @@ Partial Public Class VS_Migration
 
             ListViewSourceTables.AutoArrange = True
             ' The drop target is the item nearest to the left of the dragged item's new position;
-            ' the dragged table goes right after it, or first when nothing lies to its left.
+            ' the dragged table goes right after it, or, at the start of a later row, after the
+            ' last item of the row above; first only in the first row.
             Dim NearestItem As ListViewItem = ListViewSourceTables.Items(HeldDownItem.Index).FindNearestItem(SearchDirectionHint.Left)
+            If NearestItem Is Nothing Then
+                NearestItem = HeldDownItem.FindNearestItem(SearchDirectionHint.Up)
+                Do While NearestItem IsNot Nothing AndAlso NearestItem.FindNearestItem(SearchDirectionHint.Right) IsNot Nothing AndAlso NearestItem.FindNearestItem(SearchDirectionHint.Right) IsNot HeldDownItem
+                    NearestItem = NearestItem.FindNearestItem(SearchDirectionHint.Right)
+                Loop
+            End If
             ' The dragged table is removed before IndexOf is read, so the index is taken from the
             ' shortened list and the +1 lands directly after the neighbour.
             MyBL.SourceTables.Remove(HeldDownItem.Tag)
