@@ -37,9 +37,8 @@ Partial Public Class VS_Migration
             Exit Sub
         End If
         Me.ListViewSourceTables.LabelEdit = True
-        ' The item is looked up by its Name, so each item's Name must equal the table's
-        ' ObjectName. If no item matches, the lookup returns Nothing.
-        Me.ListViewSourceTables.Items(Me.SelectedSourceTable.ObjectName).BeginEdit()
+        ' The item is found through its Tag, which holds the table; added and cloned items have no Name.
+        Me.ListViewSourceTables.Items.Cast(Of ListViewItem)().First(Function(x) x.Tag Is Me.SelectedSourceTable).BeginEdit()
     End Sub
     Private Sub ListViewSourceTables_MouseDown(sender As Object, e As MouseEventArgs) Handles ListViewSourceTables.MouseDown
 
