@@ -17,7 +17,7 @@ Partial Public Class VS_Migration
             ' the dialog waits.
             Me.UseWaitCursor = True
 
-            Dim newguid = Await CentralObjectDispatch.SyncExecuteDXStep(Me.MyBL, _BLS_StepType_Interface.EnumSubStep.MigrationTranslationOnly).ConfigureAwait(False)
+            Dim newguid = Await CentralObjectDispatch.SyncExecuteDXStep(Me.MyBL, _BLS_StepType_Interface.EnumSubStep.MigrationTranslationOnly)
             Me.CheckLock()
         Catch ex As Exception
             Me.MyBL.DXstatus.Add(C_Message.Level.xError, "Translation Error", ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
