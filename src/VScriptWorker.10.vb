@@ -188,7 +188,7 @@ Partial Public Class VScriptWorker
 
             Dim CBDXobject As ClipBoardDXObject = DXJSON.MDeserialize(Of ClipBoardDXObject)(AktCBoard)
 
-            If AktCBoard Is Nothing Then
+            If CBDXobject Is Nothing Then
                 Exit Sub
 
             End If
