@@ -13,12 +13,16 @@ Partial Public Class VScriptWorker
 #Region "Dynamic Context Menu Calls"
   Public Async Sub DYNAMICCONTEXTCALL_Add_New_Migration(sender As Object, e As EventArgs)
     Dim BL_newMigration = New BLS_Migration
-    ' The menu item's Tag must hold the source Type; any other Tag makes DirectCast throw, and
-    ' this handler has no Try to catch it.
-    Await BL_newMigration.FinishNewMigrationFromTree(MyScript, DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, Type), Nothing)
-    ' The new node goes under the selected node and becomes the selection.
-    Me.DXProjectTreeView.SelectedNode = Me.Add_new_item_to_TREE(Me.SelectedNode, BL_newMigration, True)
-    Await Me.After_UserAdded_Control(True)
+    Try
+      ' The menu item's Tag must hold the source Type; any other Tag makes DirectCast throw, and
+      ' the error goes to DXStatus.
+      Await BL_newMigration.FinishNewMigrationFromTree(MyScript, DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, Type), Nothing)
+      ' The new node goes under the selected node and becomes the selection.
+      Me.DXProjectTreeView.SelectedNode = Me.Add_new_item_to_TREE(Me.SelectedNode, BL_newMigration, True)
+      Await Me.After_UserAdded_Control(True)
+    Catch ex As Exception
+      DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, ex.Message, ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
+    End Try
     ' The change time is kept in UTC.
     MyScript.ConfigLastChanged = Now.ToUniversalTime()
   End Sub
