@@ -56,6 +56,7 @@ Partial Public Class VScriptWorker
         Await ExecuteScript(False)
     End Sub
     Private Async Sub MENU_ProcessEnterParameters_Click_1(sender As Object, e As EventArgs) Handles EnterParametersToolStripMenuItem.Click, ToolStripMenuItem_EnterParameters.Click
+        If MyScript Is Nothing Then Exit Sub
         Try
             ' The Finally block clears the wait cursor even when entry is cancelled or fails.
             UseWaitCursor = True
@@ -100,7 +101,7 @@ Partial Public Class VScriptWorker
                 ScriptWorker.DXStatus.Add(C_Message.Level.xError, "Unable to create New Process", C_Message.InteractionLevel.TechnicalForceInteraction)
                 Return False
             Else
-                Dim Success As System.Threading.Tasks.Task(Of SSAPI.EnumAPIStatus) = MyProcessKey.Save(False)
+                Dim Success As SSAPI.EnumAPIStatus = Await MyProcessKey.Save(False)
                 If Not Await MyScript.DXstatus.MyDXScriptStatus.CloseAsync Then
                     'JAN2025 OnNewProcess prompts for Closing DxStatus form
                 End If
