@@ -111,8 +111,9 @@ Partial Public Class VScriptWorker
                 If ver_Cloud Is Nothing Then Throw New Exception("Unable to read cloud object")
 
                 Dim VerCloudScript As String = Await ver_Cloud.GetDeCompressedJSONScript
-                If VerCloudScript Is Nothing Then
+                If String.IsNullOrEmpty(VerCloudScript) Then
                     MessageBox.Show("Cannot access Script in the Cloud! Check the logs.")
+                    Return
                 End If
 
                 Dim CurScript As String = MSerialize(Me.MyScript)
