@@ -31,6 +31,7 @@ Partial Public Class VScriptWorker
             Dim currentScriptJSON = Await cloudPTV.GetDeCompressedJSONScript()
             If currentScriptJSON Is Nothing Then
                 MessageBox.Show("Cannot access Script in the Cloud! Check the logs.")
+                Exit Sub
             End If
 #End Region
 
