@@ -601,6 +601,7 @@ Public Class VT_Edit_Table
                 Dim res = Await Me.MyDXTable.GetFields(Nothing)
             Catch ex As Exception
                 Dim myerr As Exception = ex
+                Me.MyDXTable.DXstatus.Add(C_Message.Level.xError, "Unable to reset fields", myerr.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
             Finally
             End Try
 
