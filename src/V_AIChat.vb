@@ -4,7 +4,7 @@ Public Class V_AIChat
     Public Delegate Sub CoreWebView2NavigationStarting(sender As Object, e As CoreWebView2NavigationStartingEventArgs)
 
     Public Shared Sub ShowMe(Title As String)
-        Dim X = New V_AIChat
+        Using X = New V_AIChat
         ' A null or blank title keeps the designer's title.
         If Not String.IsNullOrWhiteSpace(Title) Then
             X.Text = Title
@@ -13,12 +13,15 @@ Public Class V_AIChat
         ' above other windows.
         X.TopMost = False
         X.ShowDialog()
+        End Using
     End Sub
 
     Private Sub CoreWebView2_NavigationStarting(sender As Object, e As CoreWebView2NavigationStartingEventArgs)
         ' Restrict navigation to specific domain
         Dim allowedDomain As String = "us-east-1.quicksight.aws.amazon.com"
-        If Not e.Uri.Contains(allowedDomain) Then
+        Dim navUri As Uri = Nothing
+        If Not Uri.TryCreate(e.Uri, UriKind.Absolute, navUri) OrElse
+           Not String.Equals(navUri.Host, allowedDomain, StringComparison.OrdinalIgnoreCase) Then
             e.Cancel = True
             MessageBox.Show("Navigation to external sites is restricted.")
         End If
