@@ -249,6 +249,7 @@ Public Class V_DXCollections
 
                 Next
             Finally
+                ListViewDXObjects.EndUpdate()
             End Try
 
             ListViewDXObjects.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
@@ -259,7 +260,6 @@ Public Class V_DXCollections
                     column.Width = 90
                 End If
             Next
-            ListViewDXObjects.EndUpdate()
             ' The designer enables HoverSelection. It is switched off after the first fill, so
             ' only clicks change the selection from then on.
             ListViewDXObjects.HoverSelection = False
