@@ -194,7 +194,7 @@ Public Class V_File_Utility
         sb.AppendLine("[InternetShortcut]")
         sb.AppendLine("URL=" & finalUrl)
 
-        File.WriteAllText(savePath, sb.ToString(), Encoding.UTF8)
+        File.WriteAllText(savePath, sb.ToString(), New UTF8Encoding(False))
         Return True
     End Function
 
