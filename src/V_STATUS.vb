@@ -91,7 +91,10 @@ Public Class V_STATUS
                 ' own colour. Later entries are drawn italic and gray. Only the first 100
                 ' characters are drawn, on one line. Drawing errors are swallowed so one entry
                 ' cannot stop the rest of the list painting.
-                e.Graphics.DrawString(S, IIf(MyDXStatus.CurrentMessageCount > e.Index, New System.Drawing.Font("Arial", 9, FontStyle.Bold), New System.Drawing.Font("Arial", 9, FontStyle.Italic)), IIf(MyDXStatus.CurrentMessageCount > e.Index, New SolidBrush(Entry.Color), Brushes.Gray), e.Bounds, F)
+                Dim IsCurrent As Boolean = MyDXStatus.CurrentMessageCount > e.Index
+                Using Fnt As New System.Drawing.Font("Arial", 9, If(IsCurrent, FontStyle.Bold, FontStyle.Italic)), Br As New SolidBrush(If(IsCurrent, Entry.Color, System.Drawing.Color.Gray))
+                    e.Graphics.DrawString(S, Fnt, Br, e.Bounds, F)
+                End Using
             Catch ex As Exception
             End Try
             e.DrawFocusRectangle()
