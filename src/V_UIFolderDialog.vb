@@ -34,7 +34,7 @@ Public Class V_UIFolderDialog
 
                 ' For BLT_SFTP, the stored path is expanded by FinalFilePath before browsing and
                 ' saved back in relative form.
-                value = V_File_Utility.LocateDirectory("Find Directory", BLC_Folder.FinalFilePath(value.ToString))
+                value = V_File_Utility.LocateDirectory("Find Directory", BLC_Folder.FinalFilePath(Convert.ToString(value)))
                 If CStr(value) = "" Then
                     value = oldvalue
                 Else
