@@ -395,7 +395,7 @@ Public MustInherit Class View_Base : Implements ISDView
                     ' name is not in the list, a new pair with only that name is created.
                     If NewParent IsNot Nothing AndAlso ((NewParent.ObjectType = "ScheduledProcess") Or (NewParent.ObjectType = "CPT")) Then
                         Dim Parameters = Await ParameterKeyPair.GetMergedParameters(NewParent, MyCollection.CollectionType = EnumCollectType.SDObjectOutputParameters, Nothing)
-                        Dim ToSelect As New BL_USERConstants With {.Caption = "Choose from the available Parameters", .Value = "", .InputType = BL_USERConstants.EnumInputType.Selection, .Key = "Nothing", .ExtraProperties = String.Join(",", Parameters.Select(Function(x) x.Name))}
+                        Dim ToSelect As New BL_USERConstants With {.Caption = "Choose from the available Parameters", .Value = "", .InputType = BL_USERConstants.EnumInputType.Selection, .Key = "Nothing", .ExtraProperties = String.Join(",", Parameters.Select(Function(x) """" & x.Name.Replace("""", """""") & """"))}
                         If Await BL_UserParameterInput.GetInput(Nothing, ToSelect, False, Nothing) = False Then Return Nothing
                         NewParameter = ToSelect._RunTimeValue
                         SelectedParameter = Parameters.FirstOrDefault(Function(x) x.Name = NewParameter)
@@ -403,7 +403,9 @@ Public MustInherit Class View_Base : Implements ISDView
                             SelectedParameter = New ParameterKeyPair With {.Name = NewParameter}
                         End If
                     Else
-                        NewParameter = InputBox("Name of Parameter") : SelectedParameter = New ParameterKeyPair With {.Name = NewParameter}
+                        NewParameter = InputBox("Name of Parameter")
+                        If NewParameter = "" AndAlso NewParent.ObjectType <> "Role" Then Return Nothing
+                        SelectedParameter = New ParameterKeyPair With {.Name = NewParameter}
                     End If
 
                     Dim ParentObject As _SSObject = Await NewParent.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
@@ -515,7 +517,7 @@ Public MustInherit Class View_Base : Implements ISDView
     ''' type. Returns True only when the removal went through.
     ''' </summary>
     Public Overridable Async Function RemoveChildFromParentAsync(ChildNode As TreeNode) As Task(Of Boolean) Implements ISDView.RemoveChildFromParentAsync
-        Dim Response As DialogResult = MessageBox.Show($"Are you sure you want to delete/remove {ChildNode.Text}", "Confirm Deletion", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button3)
+        Dim Response As DialogResult = MessageBox.Show($"Are you sure you want to delete/remove {ChildNode.Text}", "Confirm Deletion", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2)
         Dim Confirmed As Boolean
         Select Case Response
             ' Every answer except Yes returns here, so Confirmed is True for all code below.
