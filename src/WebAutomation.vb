@@ -255,6 +255,7 @@ Public Class WebAutomation
                                         IfResult = Not FoundWebElement Is Nothing
                                     Case "NOTFOUND"
                                         IfResult = FoundWebElement Is Nothing
+                                    Case Else : Throw New DXWebSyntaxException("Incorrect IFELEMENT() parameter " & CurrentTest)
                                 End Select
                                 IfCollection.Insert(0, IfResult)
                             Else
@@ -279,6 +280,7 @@ Public Class WebAutomation
                                         IfResult = Alerttext IsNot Nothing
                                     Case "ERRORSTATUS"
                                         IfResult = MyDXObject.DXstatus.StatusEnum = StatusHelper.SLevels.Errors
+                                    Case Else : Throw New DXWebSyntaxException("Incorrect IFSTATUS() parameter " & DXS.Arguments(0))
                                 End Select
                                 IfCollection.Insert(0, IfResult)
                             Else
@@ -493,7 +495,7 @@ Public Class WebAutomation
 
                                                 MyDXObject.DXstatus.Add(C_Message.Level.xInformation, $"Window New Size is {driver.Manage().Window.Size.Width} X {driver.Manage().Window.Size.Height})", C_Message.InteractionLevel.TechnicalSilent)
                                                 Try
-                                                    FoundWebElement = New WebElement(CType(driver, ChromeDriver), driver.CurrentWindowHandle)
+                                                    FoundWebElement = Nothing
                                                 Catch ex7 As Exception
                                                 End Try
 
@@ -732,9 +734,10 @@ Public Class WebAutomation
                                         'WE SEARCH THE WEBSITE FOR A RELEVANT ERROR MESSAGE TO PASS BACK TO END USER
                                         dxsresponse = Await GetErrorMessageIfExists(DXS.StatementScript)
                                         MyDXObject.DXstatus.Add(C_Message.Level.xInformation, "Script Stopped due to : " & ex.Message & " @ " & Script.Substring(DXS.StatementStarts, DXS.StatementLength), ex, C_Message.InteractionLevel.TechnicalSilent)
-                                        ' HandleException either throws or, after a debug Retry,
-                                        ' moves MyDxPosition back to the start of the edited
-                                        ' statement. Continue Do then runs that statement again.
+                                        ' HandleException throws, returns after a debug Ignore,
+                                        ' or, after a debug Retry, moves MyDxPosition back to the
+                                        ' start of the edited statement. Continue Do then runs
+                                        ' that statement again.
                                         HandleException(DebugLevel, Script, DXS, ex, MyDxPosition, dxsresponse)
                                     End If
                                     Continue Do
@@ -985,13 +988,13 @@ Public Class WebAutomation
             Case SelectMethods.ofLABEL
                 ' Picks the first element of the expected type that follows, in document order,
                 ' the label text equal to Selection after normalize-space.
-                bylocator = By.XPath("(//label//parent::*[text()[normalize-space(.)='" & Selection.Trim & "']]//following::" & ExpectedWebElementType & ")[1]")
+                bylocator = By.XPath("(//label//parent::*[text()[normalize-space(.)=" & XPathLiteral(Selection.Trim) & "]]//following::" & ExpectedWebElementType & ")[1]")
 
             Case SelectMethods.ANYTEXT
-                bylocator = By.XPath("//*[normalize-space(.)='" & Selection & "']")
+                bylocator = By.XPath("//*[normalize-space(.)=" & XPathLiteral(Selection) & "]")
 
             Case SelectMethods.ANYBUTTON
-                bylocator = By.XPath("//button[normalize-space(.)='" & Selection & "']")
+                bylocator = By.XPath("//button[normalize-space(.)=" & XPathLiteral(Selection) & "]")
 
             ' FOUND, CURRENT and RELATIVETAB return at once without waiting. Every other method
             ' goes through WaitDriver.
@@ -1057,16 +1060,28 @@ Public Class WebAutomation
 
         Select Case pm
             Case "+" ' Use - symbol for backwards. Usage for no relative index and go sequential
-                Return By.XPath($"(//*[@id='{PreviousWebElement.GetAttribute("id")}']//following::{ExpectedWebElementType})[{RelativeIndex}]")
+                Return By.XPath($"({ElementXPath(PreviousWebElement)}//following::{ExpectedWebElementType})[{RelativeIndex}]")
 
             Case "-" ' Use - symbol for backwards. Usage for no relative index and go sequential
-                Return By.XPath($"(//*[@id='{PreviousWebElement.GetAttribute("id")}']//preceding::{ExpectedWebElementType})[{RelativeIndex}]")
+                Return By.XPath($"({ElementXPath(PreviousWebElement)}//preceding::{ExpectedWebElementType})[{RelativeIndex}]")
 
             Case Else
                 Throw New Exception("Invalid relative sign for relative locator. can only be ""+,-""")
 
         End Select
 
+    End Function
+
+    Private Function ElementXPath(Element As IWebElement) As String
+        Dim id As String = Element.GetAttribute("id")
+        If id > "" Then Return $"//*[@id='{id}']"
+        Return driver.ExecuteJavaScript(Of String)("var p='';for(var e=arguments[0];e&&e.nodeType===1;e=e.parentNode){var i=1;for(var s=e.previousElementSibling;s;s=s.previousElementSibling){if(s.localName===e.localName)i++;}p='/*[local-name()=""'+e.localName+'""]['+i+']'+p;}return p;", Element)
+    End Function
+
+    Private Shared Function XPathLiteral(Value As String) As String
+        If Not Value.Contains("'") Then Return "'" & Value & "'"
+        If Not Value.Contains("""") Then Return """" & Value & """"
+        Return "concat('" & Value.Replace("'", "',""'"",'") & "')"
     End Function
 
     ''' <summary>
@@ -1217,6 +1232,7 @@ Public Class WebAutomation
         If DebugActive Then
             Select Case MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Click 'Retry' to try a different statement", "Error on " & dxs.Token, MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Error)
                 Case DialogResult.Ignore 'IGNORE THE ERROR
+                    Return
                 Case DialogResult.Abort
                     Throw New DXOperationCanceledException("Web Script Debugging cancelled")
                 Case DialogResult.Retry 'RETRY THE STATEMENT (AFTER CHECKING IT IS CORRECT!)
@@ -1225,8 +1241,8 @@ Public Class WebAutomation
                     ' We wanted to go back to test the current one. Now we go back one to trigger the next loop that will subtract to execute the one before this one
                     'we do so with the debug statement in place. This way we have a visual cue for debugging
                     MyDXObject.DXstatus.Add(C_Message.Level.xInformation, "Web Script Statement Override: " & Script.Substring(dxs.StatementStarts, dxs.StatementLength), ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
-                    ' Retry is the only path that returns. Every other outcome, Ignore included,
-                    ' ends in one of the throws below.
+                    ' Retry and Ignore return. Every other outcome ends in one of the throws
+                    ' below.
                     Return
             End Select
         End If
