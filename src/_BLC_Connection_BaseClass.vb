@@ -329,7 +329,7 @@ Public MustInherit Class _BLC_Connection_BaseClass
 
                 ' A required parameter without a value stops the loop. Parameters earlier in the
                 ' list keep their new values, and this one is left cleared.
-                If tMatchPara?.Value Is Nothing And tPP.ParameterMetadata.Required Then
+                If String.IsNullOrEmpty(tMatchPara?.Value) And tPP.ParameterMetadata.Required Then
                     DXstatus.Add(C_Message.Level.xError, $"Could not retrieve required connection parameter {tPP.Name} for connection {Me.ObjectName}", C_Message.InteractionLevel.TechnicalSilent)
                     Return False
                 End If
