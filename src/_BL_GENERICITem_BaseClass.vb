@@ -265,8 +265,7 @@ Public MustInherit Class _BL_GENERICITem_BaseClass
         ' none; if it cannot be taken, nothing is deleted and False is returned.
         If Not LockManagement._locks.TryAcquire(Me, sem, TaskContext.GetCurrentTaskId().GetValueOrDefault(Guid.Empty)) Then Return False
         Try
-            Dim l_TokenSource = New CancellationTokenSource
-            If Not Await _DELETE(l_TokenSource.Token) Then
+            If Not Await _DELETE(CT) Then
                 Return False
             End If
 
