@@ -708,7 +708,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
             If HeaderType = EnumXLHeaderType.DoubleHeader Then HeaderLineRowIndex += 1
             result = Await MyScript.MyIntDataConn.GetEmptyDataTable(Me)
 
-            Dim myroplus As Boolean = False
+            Dim RowFilteredOut As Boolean = False
 
 
             If result Is Nothing Then
@@ -731,7 +731,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                     If currentRowCount1 Mod 500 = 0 Then Await DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, $"Imported {currentRowCount1}", False)
                     Dim newRow = result.NewRow()
 
-                    myroplus = False ' set to False for the current row till we decide that it passes the test
+                    RowFilteredOut = False ' set to False for the current row till we decide that it passes the test
                     For i = 0 To theRow.Descendants(Of Cell).Count - 1
 
                         Dim hl_Cell As Cell = theRow.Descendants(Of Cell)().ElementAt(i)
@@ -744,9 +744,9 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
 
                         ' The worksheet column index selects the field, so Fields must be in the
                         ' same order as the worksheet columns.
-                        Dim mml As Integer = MappingList(fi)
+                        Dim ColumnOrdinal As Integer = MappingList(fi)
 
-                        If mml = -1 Then Continue For
+                        If ColumnOrdinal = -1 Then Continue For
 
                         Dim value As String = GetCellValue(Doc, hl_Cell, SD)
                         Dim FT As String = Fields(fi).FieldType
@@ -756,22 +756,22 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                                 If Fields(fi).Decimals = 0 Then
                                     ' Decimals 0 stores a Long; otherwise a Decimal is stored. A
                                     ' blank cell leaves the column at its default.
-                                    If NZ(value, "") <> "" Then newRow(mml) = CLng(Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture))
+                                    If NZ(value, "") <> "" Then newRow(ColumnOrdinal) = CLng(Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture))
                                 Else
-                                    If NZ(value, "") <> "" Then newRow(mml) = Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture)
+                                    If NZ(value, "") <> "" Then newRow(ColumnOrdinal) = Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture)
                                 End If
                             Case "Date"
                                 ' Date cells hold OLE Automation serial numbers: whole days plus a
                                 ' fraction of a day, so .25 adds six hours.
-                                If NZ(value, "") <> "" Then newRow(mml) = Date.FromOADate(Double.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture))
+                                If NZ(value, "") <> "" Then newRow(ColumnOrdinal) = Date.FromOADate(Double.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture))
                             Case "TrueFalse"
                                 ' Boolean cells store 1 or 0, which CBool turns into True or
                                 ' False.
-                                If NZ(value, "") <> "" Then newRow(mml) = CBool(value)
+                                If NZ(value, "") <> "" Then newRow(ColumnOrdinal) = CBool(value)
                             Case Else
                                 ' Text and any other type keep the raw string, including empty
                                 ' strings from blank cells.
-                                newRow(mml) = value
+                                newRow(ColumnOrdinal) = value
                         End Select
 
                     Next
@@ -781,13 +781,13 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                     ' run.
                     For Each ff In Fields.Where(Function(x) x.Include And NZ(x.Filter, "") > "")
                         If ff.ProcessFilter(NZ(newRow(ff.FieldName), ""), Me) = False Then
-                            myroplus = True
+                            RowFilteredOut = True
                             Exit For
                         End If
                     Next
 
                     'Rows rejected by a filter are skipped
-                    If myroplus = False Then
+                    If RowFilteredOut = False Then
                         ' For generated tables, a row whose first column is blank is dropped.
                         If Generated And NZ(newRow(0), "").Trim = "" Then
                         Else
