@@ -1205,11 +1205,11 @@ Public Class WebAutomation
         Dim srl As String = Element.GetAttribute("role")
         If srl > "" Then sAtt.Add(String.Format("role: {0}", srl))
 
-        Dim srlsvl As String = Element.GetAttribute("value")
-        If srlsvl > "" Then sAtt.Add(String.Format("value: {0}", srlsvl))
+        Dim sval As String = Element.GetAttribute("value")
+        If sval > "" Then sAtt.Add(String.Format("value: {0}", sval))
 
-        Dim srlsvlcss As String = Element.GetCssValue("value")
-        If srlsvlcss > "" Then sAtt.Add(String.Format("value(css): {0}", srlsvlcss))
+        Dim svalcss As String = Element.GetCssValue("value")
+        If svalcss > "" Then sAtt.Add(String.Format("value(css): {0}", svalcss))
 
         Dim text As String = Element.Text
         If text > "" Then sAtt.Add(String.Format("Text: {0}", text))
