@@ -110,24 +110,24 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATAV4_DropDowns
                 Case "Entity"
                     ' DirectCast throws if the edited object is another type; the catch below then
                     ' reports it and only the placeholder is returned.
-                    Dim DCMF As BLT_SuccessFactors_ODATAV4 = DirectCast(context.Instance, BLT_SuccessFactors_ODATAV4)
-                    If DCMF.GenericConnection Is Nothing Then Return New TypeConverter.StandardValuesCollection(ReturnValues)
+                    Dim TheItem As BLT_SuccessFactors_ODATAV4 = DirectCast(context.Instance, BLT_SuccessFactors_ODATAV4)
+                    If TheItem.GenericConnection Is Nothing Then Return New TypeConverter.StandardValuesCollection(ReturnValues)
                     ' Until the shared cache is filled, Entity offers only the placeholder.
                     If _cachedValues Is Nothing Then Return New TypeConverter.StandardValuesCollection(ReturnValues)
                     ' Cases are tested in order, so "*emp*" must be checked first or it would fall
                     ' into one of the single-star cases below.
                     Select Case True
-                        Case DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").StartsWith("*") And DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").EndsWith("*")
+                        Case DXC.NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").StartsWith("*") And DXC.NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").EndsWith("*")
                             ' Matching is case-insensitive through UCase; "*emp*" keeps every
                             ' cached name containing "EMP".
-                            ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).Contains(UCase(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).Trim("*".ToCharArray())))).ToList)
+                            ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).Contains(UCase(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).Trim("*".ToCharArray())))).ToList)
                         ' A single leading or a single trailing star both filter by prefix once
                         ' the star is trimmed: "*Emp" and "Emp*" each keep names starting with
                         ' "EMP".
-                        Case DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").StartsWith("*")
-                            ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimStart("*".ToCharArray())))).ToList)
-                        Case DXC.NZ(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").EndsWith("*")
-                            ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(DCMF.DXCP(DCMF.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimEnd("*".ToCharArray())))).ToList)
+                        Case DXC.NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").StartsWith("*")
+                            ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimStart("*".ToCharArray())))).ToList)
+                        Case DXC.NZ(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly), "").EndsWith("*")
+                            ReturnValues.AddRange(_cachedValues.Where(Function(x) UCase(x).StartsWith(UCase(TheItem.DXCP(TheItem.Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimEnd("*".ToCharArray())))).ToList)
                         ' With no star, the whole cached list is offered unfiltered.
                         Case Else
                             ReturnValues.AddRange(_cachedValues)
