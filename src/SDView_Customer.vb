@@ -9,7 +9,7 @@ Public Class SDView_Customer
     Inherits View_Base
 
     Public Overrides Async Function GetParentChildrenAsync(Node As TreeNode) As Task(Of List(Of ISDGenericObject))
-        Dim dpp As List(Of ISDGenericObject) = New List(Of ISDGenericObject)
+        Dim ChildrenCollection As List(Of ISDGenericObject) = New List(Of ISDGenericObject)
         ' Level is the depth of the children to build: 0 for the root call, otherwise one below
         ' the expanded node.
         Dim Level As Integer
@@ -22,17 +22,17 @@ Public Class SDView_Customer
         Select Case (Level)
 
             Case 0
-                dpp.AddRange(GetCollection(Nothing, "Customer", EnumCollectType.SDObjectsByStatus, Nothing, "Org", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance))) '"Customer" is generic for Derived classes
+                ChildrenCollection.AddRange(GetCollection(Nothing, "Customer", EnumCollectType.SDObjectsByStatus, Nothing, "Org", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance))) '"Customer" is generic for Derived classes
             Case 1
                 ' With all customers selected, both active and inactive customers are listed;
                 ' otherwise only the current customer appears.
                 If SDViewCommon.CurrentCustomer.Equals(SDViewCommon.CustomerAll) Then
-                    dpp.AddRange(Await GetSSObjectKeysAsync(New List(Of String) From {"Active", "InActive"}, False, Nothing, New List(Of String) From {"Org"}))
+                    ChildrenCollection.AddRange(Await GetSSObjectKeysAsync(New List(Of String) From {"Active", "InActive"}, False, Nothing, New List(Of String) From {"Org"}))
                 Else
                     If SDViewCommon.CurrentCustomer.KeyStatus Is Nothing Then 'Inactive customer
-                        Return dpp
+                        Return ChildrenCollection
                     Else
-                        dpp.Add(SDViewCommon.CurrentCustomer)
+                        ChildrenCollection.Add(SDViewCommon.CurrentCustomer)
                     End If
 
                 End If
@@ -42,15 +42,15 @@ Public Class SDView_Customer
                 ' The level-1 node is always a customer key here, so DirectCast throws if it holds
                 ' anything else.
                 Dim CustomerObject As SSObjectKey = DirectCast(Node.Tag, SSObjectKey)
-                dpp.AddRange(GetCollection(CustomerObject, "Connections", EnumCollectType.SDObjectsByPartition, Nothing, "Connection", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
-                dpp.AddRange(GetCollection(CustomerObject, "Customer Default Parameters", EnumCollectType.SDObjectInputParameters))
-                dpp.AddRange(GetCollection(CustomerObject, "Scheduled Process Types", EnumCollectType.SDObjectsByPartition, Nothing, "ScheduledProcess", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
-                dpp.AddRange(GetCollection(CustomerObject, "Customer Process Types", EnumCollectType.SDObjectsByPartition, Nothing, "CPT", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                ChildrenCollection.AddRange(GetCollection(CustomerObject, "Connections", EnumCollectType.SDObjectsByPartition, Nothing, "Connection", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                ChildrenCollection.AddRange(GetCollection(CustomerObject, "Customer Default Parameters", EnumCollectType.SDObjectInputParameters))
+                ChildrenCollection.AddRange(GetCollection(CustomerObject, "Scheduled Process Types", EnumCollectType.SDObjectsByPartition, Nothing, "ScheduledProcess", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                ChildrenCollection.AddRange(GetCollection(CustomerObject, "Customer Process Types", EnumCollectType.SDObjectsByPartition, Nothing, "CPT", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
                 ' Roles, teams and users are added only for administrators, so other users never
                 ' see these branches.
-                If Admin Then dpp.AddRange(GetCollection(CustomerObject, "Roles", EnumCollectType.SDObjectsByPartition, Nothing, "Role", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
-                If Admin Then dpp.AddRange(GetCollection(CustomerObject, "Teams", EnumCollectType.SDObjectsByPartition, Nothing, "Team", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
-                If Admin Then dpp.AddRange(GetCollection(CustomerObject, "Users", EnumCollectType.SDObjectsByPartition, Nothing, "User", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                If Admin Then ChildrenCollection.AddRange(GetCollection(CustomerObject, "Roles", EnumCollectType.SDObjectsByPartition, Nothing, "Role", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                If Admin Then ChildrenCollection.AddRange(GetCollection(CustomerObject, "Teams", EnumCollectType.SDObjectsByPartition, Nothing, "Team", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                If Admin Then ChildrenCollection.AddRange(GetCollection(CustomerObject, "Users", EnumCollectType.SDObjectsByPartition, Nothing, "User", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
 
             ' Level-3 nodes are the collections created at level 2 and carry a ViewCollection tag.
             Case 3
@@ -60,46 +60,46 @@ Public Class SDView_Customer
                 ' in the customer's partition. The others, such as default parameters, hold
                 ' sub-objects instead.
                 If vc.NewObjectType IsNot Nothing Then
-                    dpp.AddRange(Await GetSSObjectKeysAsync(New List(Of String) From {"Active"}, False, New List(Of String) From {vc.ParentSSObjectKey.Partition}, New List(Of String) From {vc.NewObjectType}))
+                    ChildrenCollection.AddRange(Await GetSSObjectKeysAsync(New List(Of String) From {"Active"}, False, New List(Of String) From {vc.ParentSSObjectKey.Partition}, New List(Of String) From {vc.NewObjectType}))
                 Else
-                    dpp.AddRange(Await GetSubObjects(vc))
+                    ChildrenCollection.AddRange(Await GetSubObjects(vc))
                 End If
 
             Case 4
 
                 ' Level-3 nodes that are not object keys have no children, so they return an empty
                 ' list.
-                If TypeOf Node.Tag IsNot SSObjectKey Then Return dpp
+                If TypeOf Node.Tag IsNot SSObjectKey Then Return ChildrenCollection
                 Dim SSO As SSObjectKey = DirectCast(Node.Tag, SSObjectKey)
                 ' Object types not matched here get no children.
                 Select Case SSO.ObjectType
 
                     Case "Connection"
-                        dpp.AddRange(GetCollection(SSO, "Parameters", EnumCollectType.SDObjectInputParameters))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Parameters", EnumCollectType.SDObjectInputParameters))
                     Case "Role"
-                        dpp.AddRange(GetCollection(SSO, "Authorizations", EnumCollectType.SDAuthorizations, Nothing, Nothing, If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Authorizations", EnumCollectType.SDAuthorizations, Nothing, Nothing, If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
                     Case "ScheduledProcess"
-                        dpp.AddRange(GetCollection(SSO, "Input Parameters", EnumCollectType.SDObjectInputParameters))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Input Parameters", EnumCollectType.SDObjectInputParameters))
                         ' Scripts stay read-only even for administrators.
-                        dpp.AddRange(GetCollection(SSO, "Script", EnumCollectType.SDScript, Nothing, "PTM", EnumChildrenMaintenance.NoMaintenance))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Script", EnumCollectType.SDScript, Nothing, "PTM", EnumChildrenMaintenance.NoMaintenance))
                     Case "CPT"
-                        dpp.AddRange(GetCollection(SSO, "Input Parameters", EnumCollectType.SDObjectInputParameters))
-                        dpp.AddRange(GetCollection(SSO, "Output Parameters", EnumCollectType.SDObjectOutputParameters))
-                        dpp.AddRange(GetCollection(SSO, "Script", EnumCollectType.SDScript, Nothing, "PTM", EnumChildrenMaintenance.NoMaintenance))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Input Parameters", EnumCollectType.SDObjectInputParameters))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Output Parameters", EnumCollectType.SDObjectOutputParameters))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Script", EnumCollectType.SDScript, Nothing, "PTM", EnumChildrenMaintenance.NoMaintenance))
                     Case "Team"
-                        dpp.AddRange(GetCollection(SSO, "Roles", EnumCollectType.SDObjectReferences, Nothing, "Role", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Roles", EnumCollectType.SDObjectReferences, Nothing, "Role", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
                     Case "User"
-                        dpp.AddRange(GetCollection(SSO, "Teams", EnumCollectType.SDObjectReferences, Nothing, "Team", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
-                        dpp.AddRange(GetCollection(SSO, "Direct Assigned Roles", EnumCollectType.SDObjectReferences, Nothing, "Role", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Teams", EnumCollectType.SDObjectReferences, Nothing, "Team", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
+                        ChildrenCollection.AddRange(GetCollection(SSO, "Direct Assigned Roles", EnumCollectType.SDObjectReferences, Nothing, "Role", If(Admin, EnumChildrenMaintenance.CanAddAndRemove, EnumChildrenMaintenance.NoMaintenance)))
                 End Select
             Case 5
                 ' Only collection nodes expand at this depth. Any other tag returns an empty list.
-                If TypeOf Node.Tag IsNot ViewCollection Then Return dpp
+                If TypeOf Node.Tag IsNot ViewCollection Then Return ChildrenCollection
                 Dim VC As ViewCollection = DirectCast(Node.Tag, ViewCollection)
-                dpp.AddRange(Await GetSubObjects(VC))
+                ChildrenCollection.AddRange(Await GetSubObjects(VC))
 
         End Select
 
-        Return dpp
+        Return ChildrenCollection
     End Function
 End Class
