@@ -45,8 +45,8 @@ Public Class C_DXSTATUS_Table
         End If
         ' Always runs, even when the table steps failed, so the status is reset regardless. The
         ' table results are only combined into the returned value.
-        Dim MYRTT = Await MyBase.Reset(ResetOption)
-        Return MYRTT And MyBool
+        Dim MyOwnReset = Await MyBase.Reset(ResetOption)
+        Return MyOwnReset And MyBool
     End Function
 
 End Class
