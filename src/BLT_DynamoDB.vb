@@ -232,8 +232,8 @@ Partial Public Class BLT_DynamoDB
                             Dim Ani As New Dictionary(Of String, AttributeValue)
                             Ani.Add(IndKey.Key, IndKey.Value)
                             Dim AttributeDocument = Document.FromAttributeMap(Ani)
-                            Dim Dica1 = AttributeDocument.ToJson
-                            Newlist.Add(Dica1.Substring(1, Dica1.Length - 2))
+                            Dim AttributeJson = AttributeDocument.ToJson
+                            Newlist.Add(AttributeJson.Substring(1, AttributeJson.Length - 2))
 
                         Next
 
