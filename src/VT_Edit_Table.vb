@@ -200,9 +200,9 @@ Public Class VT_Edit_Table
 
             ' A table may hold at most one Upload Status field. Closing is blocked until the
             ' duplicates are removed.
-            Dim upsum = From F In MyDXTable.Fields Where F.FieldType = "Upload Status"
+            Dim UploadStatusFields = From F In MyDXTable.Fields Where F.FieldType = "Upload Status"
 
-            If upsum.Count > 1 Then
+            If UploadStatusFields.Count > 1 Then
                 MessageBox.Show("Cannot add more than one Upload Status fields")
                 e.Cancel = True
                 Exit Sub
