@@ -230,7 +230,7 @@ Public Class SDCustomerProcess
         End If
         ' This load sits outside the Try, so its failures reach the caller. Failures inside the
         ' Try are logged and end in Nothing.
-        Dim myExecPcoject As _SSObject = Await ExecutingSSObjectKey.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
+        Dim myExecProject As _SSObject = Await ExecutingSSObjectKey.MySSObjectAsync(SSObjectKey.EnumRetrievalMode.LocalOrCloud)
 
 
         Dim myProcess As SDCustomerProcess
@@ -241,7 +241,7 @@ Public Class SDCustomerProcess
             .ProcessTypeVersionSSObjectKey = PTVSSObjectKey,
             .Name = If(ExecutingSSObjectKey.KeyName, "<Undefined>"),
             .LastModifiedAt = Now.ToUniversalTime,
-            .Owner = If(Not myExecPcoject Is Nothing, myExecPcoject.Owner, SSAPI.CurrentCognitoUser.Username),
+            .Owner = If(Not myExecProject Is Nothing, myExecProject.Owner, SSAPI.CurrentCognitoUser.Username),
             .LastModifiedBy = SSAPI.CurrentCognitoUser.Username,
             .StatusEnum = EnumProcessStatus.New_,
             .ExecutingInstance = If(DX.InitialGlobalExecutionParameters.ExecutorInfo, $"Local PC:{My.Computer.Name}")
