@@ -274,9 +274,9 @@ Partial Public Class VMainCloudWorker
         Select Case True
 
             Case TypeOf (MyObjectKey) Is ViewCollection
-                Dim Mycollectio = CType(MyObjectKey, ViewCollection)
+                Dim MyCollection = CType(MyObjectKey, ViewCollection)
                 Select Case True
-                    Case Mycollectio.NewObjectType = "PTM" Or Mycollectio.NewObjectType = "PTV"
+                    Case MyCollection.NewObjectType = "PTM" Or MyCollection.NewObjectType = "PTV"
 
                 End Select
             Case TypeOf (MyObjectKey) Is SSObjectKey
