@@ -57,8 +57,8 @@ Partial Public Class SSAPI
                     If MyRefreshToken IsNot Nothing AndAlso MyAccessTokenExpiry <= DateAndTime.Now.ToUniversalTime.AddMinutes(5) Then
                         Dim myrefreshtokenauthrequest As New Amazon.Extensions.CognitoAuthentication.InitiateRefreshTokenAuthRequest With {.AuthFlowType = Amazon.CognitoIdentityProvider.AuthFlowType.REFRESH_TOKEN_AUTH}
 
-                        Dim ppp = Await CurrentCognitoUser.StartWithRefreshTokenAuthAsync(myrefreshtokenauthrequest)
-                        GetCreds(ppp)
+                        Dim AuthResponse = Await CurrentCognitoUser.StartWithRefreshTokenAuthAsync(myrefreshtokenauthrequest)
+                        GetCreds(AuthResponse)
 
                         ' GetCreds may call LogOff, which clears the ID token, so it has to be
                         ' checked again here.
