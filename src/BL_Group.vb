@@ -139,15 +139,15 @@ Public Class BL_Group
     End Function
     Protected Overrides Async Function Execute(SubStepMode As _BLS_StepType_Interface.EnumSubStep, CT As Threading.CancellationToken) As Task(Of Boolean)
         Try
-            Dim MyMeg = CType(Me.DXstatus, C_DXSTATUS_Group)
+            Dim MyStatus = CType(Me.DXstatus, C_DXSTATUS_Group)
 
             If SubStepMode = _BLS_StepType_Interface.EnumSubStep.LoopOverride Then
                 ''prepare  Pass
             Else
 
                 ' Clearing here keeps a range from an earlier partial run out of a full run.
-                MyMeg.LoopExecutionStartOverride = Nothing
-                MyMeg.LoopexecutionEndOverride = Nothing
+                MyStatus.LoopExecutionStartOverride = Nothing
+                MyStatus.LoopexecutionEndOverride = Nothing
 
             End If
             If Me.LoopTable Is Nothing Then
@@ -159,14 +159,14 @@ Public Class BL_Group
                 ' A LoopOverride run keeps the loop data already loaded and the range set by the
                 ' caller. Any other mode clears the range and reloads the table.
                 If SubStepMode <> _BLS_StepType_Interface.EnumSubStep.LoopOverride Then
-                    Await MyMeg.GetLoopDataTable(Me.LoopTable)
+                    Await MyStatus.GetLoopDataTable(Me.LoopTable)
                 End If
 
                 ' The start override is 1-based and CurrentRowIndex is advanced before each pass,
                 ' so a start of 5 sets the index to 4 and the first record run is 5. An unset or
                 ' non-positive start begins at record 1.
-                Me.DXstatus.CurrentRowIndex = If(MyMeg.LoopExecutionStartOverride > 0, CLng(MyMeg.LoopExecutionStartOverride - 1), 0)
-                Dim maxindex = If(MyMeg.LoopexecutionEndOverride IsNot Nothing, CLng(MyMeg.LoopexecutionEndOverride), MyMeg.DataRows)
+                Me.DXstatus.CurrentRowIndex = If(MyStatus.LoopExecutionStartOverride > 0, CLng(MyStatus.LoopExecutionStartOverride - 1), 0)
+                Dim maxindex = If(MyStatus.LoopexecutionEndOverride IsNot Nothing, CLng(MyStatus.LoopexecutionEndOverride), MyStatus.DataRows)
 
 
                 ' The index is incremented before use, so the records run are 1 through maxindex
