@@ -731,7 +731,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
                     If currentRowCount1 Mod 500 = 0 Then Await DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, $"Imported {currentRowCount1}", False)
                     Dim newRow = result.NewRow()
 
-                    RowFilteredOut = False ' set to False for the current row till we decide that it passes the test
+                    RowFilteredOut = False ' set to False for the current row till a filter rejects it
                     For i = 0 To theRow.Descendants(Of Cell).Count - 1
 
                         Dim hl_Cell As Cell = theRow.Descendants(Of Cell)().ElementAt(i)
