@@ -133,7 +133,7 @@ Partial Public Class BLT_DynamoDB
         If IsTarget Then
             Dim Lock As Boolean = LockManagement.LockObject(Me, LockHandle, TaskContext.GetCurrentTaskId().GetValueOrDefault(Guid.Empty))
             If Not Lock Then
-                DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xAbort, "Unable to import DX Step as it is already locked", C_Message.InteractionLevel.TechnicalSilent)
+                Me.DXstatus.Add(C_Message.Level.xAbort, "Unable to import DX Step as it is already locked", C_Message.InteractionLevel.TechnicalSilent)
                 Return False
             End If
 
@@ -141,7 +141,7 @@ Partial Public Class BLT_DynamoDB
                 Dim FieldDatable As New DataTable
                 DXLangDXFieldVariables.GetFieldVariables(PartiQL, Me, FieldDatable)
                 If FieldDatable.Columns.Count = 0 Then
-                    DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Unable to find fields in DynamoDB PartiQL Script", C_Message.InteractionLevel.TechnicalSilent)
+                    Me.DXstatus.Add(C_Message.Level.xError, "Unable to find fields in DynamoDB PartiQL Script", C_Message.InteractionLevel.TechnicalSilent)
                     Return False
                 End If
                 Dim retVal = Await MyBase.GetFields(FieldDatable, CT)
@@ -153,7 +153,7 @@ Partial Public Class BLT_DynamoDB
                 ConfigLastChanged = Now.ToUniversalTime
                 Return retVal
             Catch ex As Exception
-                DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Error during finding fields in the PartiQL Script", ex, C_Message.InteractionLevel.TechnicalSilent)
+                Me.DXstatus.Add(C_Message.Level.xError, "Error during finding fields in the PartiQL Script", ex, C_Message.InteractionLevel.TechnicalSilent)
                 Return False
             Finally
                 ' Runs on every path after the lock was taken, including the early False return.
@@ -178,7 +178,7 @@ Partial Public Class BLT_DynamoDB
         End If
 
         If IsUpdate.Value Then
-            DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Import step needs to be a select statement, not an update", C_Message.InteractionLevel.TechnicalSilent)
+            Me.DXstatus.Add(C_Message.Level.xError, "Import step needs to be a select statement, not an update", C_Message.InteractionLevel.TechnicalSilent)
             Return Nothing
         End If
 
@@ -209,7 +209,7 @@ Partial Public Class BLT_DynamoDB
                         Case System.Net.HttpStatusCode.OK
 
                         Case Else
-                            DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, ExecuteStatementAnswer.HttpStatusCode.ToString, C_Message.InteractionLevel.TechnicalSilent)
+                            Me.DXstatus.Add(C_Message.Level.xError, ExecuteStatementAnswer.HttpStatusCode.ToString, C_Message.InteractionLevel.TechnicalSilent)
                             Return Nothing
                     End Select
 
@@ -266,7 +266,7 @@ Partial Public Class BLT_DynamoDB
                 Return NewResult
             End Using
         Catch ex As Exception
-            DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Could not import DynamoDB table", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
+            Me.DXstatus.Add(C_Message.Level.xError, "Could not import DynamoDB table", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
         Finally
         End Try
 
@@ -284,7 +284,7 @@ Partial Public Class BLT_DynamoDB
         ElseIf PartiQlTrim.StartsWith("SELECT") Then
             Return False
         Else
-            DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Incorrect PartiQL statement. It needs to start with SELECT, INSERT, UPDATE, DELETE", C_Message.InteractionLevel.TechnicalSilent)
+            Me.DXstatus.Add(C_Message.Level.xError, "Incorrect PartiQL statement. It needs to start with SELECT, INSERT, UPDATE, DELETE", C_Message.InteractionLevel.TechnicalSilent)
             Return Nothing
         End If
 
@@ -302,7 +302,7 @@ Partial Public Class BLT_DynamoDB
                     Return False
                 End If
                 If Not IsUpdate.Value Then
-                    DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Export step needs to be an update, not a select", C_Message.InteractionLevel.TechnicalSilent)
+                    Me.DXstatus.Add(C_Message.Level.xError, "Export step needs to be an update, not a select", C_Message.InteractionLevel.TechnicalSilent)
                     Return False
                 End If
 
@@ -311,7 +311,7 @@ Partial Public Class BLT_DynamoDB
                     Dim RecCount As Integer = MyIDT.Rows.Count
                     ' An empty table returns False and writes no upload status.
                     If RecCount = 0 Then
-                        DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xInformation, "Target Table has no records to process", C_Message.InteractionLevel.TechnicalSilent)
+                        Me.DXstatus.Add(C_Message.Level.xInformation, "Target Table has no records to process", C_Message.InteractionLevel.TechnicalSilent)
                         Return False
                     End If
 
@@ -327,7 +327,7 @@ Partial Public Class BLT_DynamoDB
                         For Each CurrentRowT As DataRow In MyIDT.Rows
                             Dim ExecuteStatementRequest As New ExecuteStatementRequest
                             ' Points status messages at the row being sent.
-                            DirectCast(Me, _BLT_Table_BaseClass).DXstatus.CurrentDataRow = CurrentRowT
+                            Me.DXstatus.CurrentDataRow = CurrentRowT
                             Dim ParameterList As New List(Of AttributeValue)
 
                             Dim Tester = 0
@@ -404,7 +404,7 @@ Partial Public Class BLT_DynamoDB
                     End Using
                 End Using
             Catch ex As Exception
-                DirectCast(Me, _BLT_Table_BaseClass).DXstatus.Add(C_Message.Level.xError, "Could not export DynamoDB table", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
+                Me.DXstatus.Add(C_Message.Level.xError, "Could not export DynamoDB table", ex.ToString, C_Message.InteractionLevel.TechnicalSilent)
             Finally
             End Try
             ' The export result is the result of saving the collected row statuses.
