@@ -182,7 +182,7 @@ Partial Public Class BLT_SFTP
             SFTPConnection = (CType(value, BLC_SFTP))
         End Set
         Get
-            Return CType(SFTPConnection, BLC_SFTP)
+            Return SFTPConnection
         End Get
     End Property
 
