@@ -883,7 +883,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         If Model Is Nothing Then Return Nothing
         Dim EntityName = BLD_ODataParts.GetEntityFromURI(URI)
         Dim ent As IEdmEntitySet = Model.EntityContainer.EntitySets.FirstOrDefault(Function(x) x.Name = EntityName)
-        If TryCast(ent, IEdmEntitySet) Is Nothing Then
+        If ent Is Nothing Then
             DXstatus.Add(C_Message.Level.xError, $"Entity {EntityName} does not exist within the Metadata model", "", C_Message.InteractionLevel.TechnicalSilent)
             Return Nothing
         End If
