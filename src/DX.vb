@@ -89,8 +89,7 @@ Public Class DX
 
         ' The linked source cancels when either the per-call timeout fires or CancelCT is called.
         ' The caller owns the returned source.
-        Dim res1 = res
-        Return res1
+        Return res
 
     End Function
 
