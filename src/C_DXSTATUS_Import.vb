@@ -86,11 +86,9 @@ Public Class C_DXSTATUS_Import
 		Dim mRes As Boolean = True 'assume DX is OK
 
 		For Each ST In MyImport.SourceTables
-			Dim omr As Boolean
 			' And does not short-circuit, so every source table is reset even after an earlier one
 			' fails. The import's own reset runs after all tables.
-			omr = mRes
-			mRes = omr And Await ST.DXstatus.Reset(ResetOption)
+			mRes = mRes And Await ST.DXstatus.Reset(ResetOption)
 		Next
 
 		Dim MyOwnReset As Boolean = Await MyBase.Reset(ResetOption)
