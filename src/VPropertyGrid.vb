@@ -163,7 +163,6 @@ Public Class VPropertyGrid
 
     Private Sub V_PropertyGrid_MouseClick(sender As Object, e As MouseEventArgs) Handles PropertyGridDX.MouseClick
         If e.Button = MouseButtons.Right Then
-            Dim HallO As Boolean = True
         End If
 
     End Sub
