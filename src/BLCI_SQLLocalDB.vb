@@ -13,7 +13,7 @@ Public Class BLCI_SQLLocalDB
     ''' </summary>
     Shared SQLCB As SqlCommandBuilder = New SqlCommandBuilder
     Public Const InternalConstTypeName As String = "Internal Database"
-    Private Const DatabaseShrinkTriggerSize As Long = 5000000000 ' 5gb
+    Friend Const DatabaseShrinkTriggerSize As Long = 5000000000 ' 5gb
     Private ConditionSQL As String
 
     <Browsable(False)>

@@ -152,7 +152,7 @@ Public Class BLS_Import
         Dim size = Await MyScript.MyIntDataConn.GetSize
         ' When GetSize reports more than 5,000,000,000, free space is released with TRUNCATEONLY.
         ' Single quotes in the name are doubled so they cannot end the SQL literal.
-        If size > 5000000000 Then Await MyScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(Nothing, $"DBCC SHRINKDATABASE ('{Replace(MyScript.MyIntDataConn.Name, "'", "''")}', TRUNCATEONLY)")
+        If size > BLCI_SQLLocalDB.DatabaseShrinkTriggerSize Then Await MyScript.MyIntDataConn.RunSQLCommandNonQueryOnDB(Nothing, $"DBCC SHRINKDATABASE ('{Replace(MyScript.MyIntDataConn.Name, "'", "''")}', TRUNCATEONLY)")
 
         If Not Await ImportTablesAsync(Me, p_mode, False, SourceTables, CT) Then Return False
 

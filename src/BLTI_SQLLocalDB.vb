@@ -109,7 +109,7 @@ Public Class BLTI_SQLLocalDB
         If Not MyScript Is Nothing Then
             If Not MyScript.MyIntDataConn Is Nothing Then
                 Dim l_count = Await MyScript.MyIntDataConn.GetSize()
-                Dim l_toobig As Boolean? = l_count > 5000000000 ' 5gb
+                Dim l_toobig As Boolean? = l_count > BLCI_SQLLocalDB.DatabaseShrinkTriggerSize
 
                 If l_toobig Then
 
