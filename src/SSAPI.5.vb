@@ -17,7 +17,7 @@ Imports Renci.SshNet.Security.Cryptography
 Partial Public Class SSAPI
 
 
-#Region "Partial 005 - SYNC"
+#Region "SYNC"
 
 
     ''' <summary>
@@ -256,7 +256,7 @@ Partial Public Class SSAPI
 
 #End Region
 
-#Region "Partial 006 DOC"
+#Region "DOC"
 
     ''' <summary>
     ''' Returns Nothing when not signed in, so callers must check for Nothing before reading
