@@ -223,6 +223,12 @@ Public Class ImportMigrationTests
             Assert.Equal(CellValues.Boolean, Ann(4).DataType.Value)
             Assert.Equal({"", "0"}, Rows(2).Elements(Of Cell)().Where(Function(c, i) i = 0 Or i = 4).Select(Function(c) c.CellValue.Text))
         End Using
+
+        ' The table reads the fields of the workbook back, though its rows carry no row numbers and it has no shared
+        ' string part.
+        Dim Excel = CType(NewScript().AddToRegistry(New BLT_Excel With {.ExcelFileName = Workbook, .ExcelTab = "Data 202303"}, BL_Project.EnumScenario.NewObject), BLT_Excel)
+        Assert.True(Task.Run(Function() Excel.GetFields(Nothing)).GetAwaiter.GetResult(), Messages(Excel))
+        Assert.Equal({"Name Text", "Age Number", "Rate Text", "Start Date", "Active TrueFalse"}, Excel.Fields.Select(Function(f) $"{f.FieldName} {f.FieldType}"))
     End Sub
 
 #End Region
@@ -287,6 +293,10 @@ Public Class ImportMigrationTests
         ' An inner join changes only the join.
         Migration.Translation.JoinType = BLF_JOIN.EnumJoinLogic.InnerJoin
         Assert.Contains("FROM dbo.[Employees] INNER JOIN dbo.[Salaries] On  ([Salaries].[EmpId] = [Employees].[Id]) ", Migration.Translation.GetSQL())
+        ' A value translation keyed on its second column only.
+        Dim OnlySecond As New BL_FieldTranslation With {.VTK2 = "[Employees].[Country]"}
+        OnlySecond.ValueTranslationList.Add(New BL_ValueTranslation With {.TK2 = "Germany", .Value = "DE"})
+        Assert.Equal("(CASE WHEN [Employees].[Country] = N'Germany' THEN 'DE' END)", Migration.Translation.GetValueTranslationSQL(OnlySecond))
     End Sub
 
     <Fact>
@@ -351,6 +361,10 @@ Public Class ImportMigrationTests
         Await DX.AwaitAllAsync(New List(Of Guid) From {Id})
         Assert.Contains("Could not create Table", Messages(Migration.TargetTable))
         Assert.Contains("Translation failed as Target Table could not be created", Messages(Migration.Translation))
+
+        ' A full run whose translation does not end well reports a failure, though its sources count as imported.
+        Migration.SourceTables.ForEach(Sub(t) t.DXstatus.STATUSOVERRIDE = StatusHelper.SLevels.ExecutedOk)
+        Assert.False(Await Migration.ASyncExecuteWithLock(_BLS_StepType_Interface.EnumSubStep.All, Nothing))
     End Function
 
 #End Region
