@@ -131,6 +131,23 @@ Public Class ConversionAITests
     End Sub
 
     <Fact>
+    Public Sub ConvertStep_ZipsAFolderGivenWithATrailingSeparator_NextToTheFolder()
+        Dim Script = NewScript()
+        Dim Data = Path.Combine(NewTempFolder(), "data")
+        Directory.CreateDirectory(Data)
+        NewFile(Data, "a.txt", "a")
+        Dim Compress = New BLS_NewSend_ConvertFile With {
+            .SourceFilePath = Data & Path.DirectorySeparatorChar,
+            .TargetCompressionMethod = DXCompression.EnumCompressionType.ZipCompression}
+        Script.AddToRegistry(Compress, BL_Project.EnumScenario.NewObject)
+        Assert.True(Run(Compress), Messages(Compress))
+
+        Using Zip As New ZipFile(Data & ".zip")
+            Assert.NotNull(Zip.GetEntry("a.txt"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConvertStep_ReportsTheFailure_WhenTheKeyIsNoPublicKey()
         Dim Script = NewScript()
         Dim Folder = NewTempFolder()
@@ -141,7 +158,7 @@ Public Class ConversionAITests
             .TargetCompressionPassword = "not a key"}
         Script.AddToRegistry(ConvertStep, BL_Project.EnumScenario.NewObject)
 
-        Run(ConvertStep)
+        Assert.False(Run(ConvertStep))
 
         Assert.Contains("xError File copy/decompression failed", Messages(ConvertStep))
         Assert.Contains(DX.ScriptWorker.DXStatus.MyMessages.ToArray, Function(m) m.MessageText = "Unable to encrypt")
