@@ -127,4 +127,16 @@ Public Class HelperModulesTests
         Assert.Null(BL_DXSecurityAES.DecryptPassword("not encrypted", "DX", Nothing))
     End Sub
 
+    <Fact>
+    Public Sub ALock_ForceReleased_IsNotFreedByItsOldHandle()
+        Dim Locks As New ReentrantKeyLockManager(Of String)
+        Dim OldHandle As ReentrantKeyLockManager(Of String).Releaser = Nothing
+        Dim NewHandle As ReentrantKeyLockManager(Of String).Releaser = Nothing
+        Assert.True(Locks.TryAcquire("k", OldHandle, Guid.NewGuid))
+        Locks.ForceReleaseAll("k")
+        Assert.True(Locks.TryAcquire("k", NewHandle, Guid.NewGuid))
+        OldHandle.Dispose()
+        Assert.True(Locks.GetInfo("k").IsLocked)
+    End Sub
+
 End Class
