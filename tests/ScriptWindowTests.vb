@@ -485,6 +485,7 @@ Public Class ScriptWindowTests
         Assert.Contains("Import stopped due to Staff", Messages(Node("Read staff").Tag))
         Assert.Equal(StatusHelper.SLevels.Errors, Staff.DXstatus.StatusEnum)
         Assert.Contains("Group processing stopped due to error in children", Messages(Node("Load").Tag))
+        Assert.Equal(StatusHelper.SLevels.Errors, DirectCast(Node("Load").Tag, BL_Group).DXstatus.MyChildrenWorseStatus)
         Assert.False(File.Exists(Compress.TargetFilePath))
 
         ' Run on one step: the compress step alone.
@@ -511,6 +512,7 @@ Public Class ScriptWindowTests
         Dim Manual = DirectCast(AddStep(Window.MENU_AddNewManualStep, Window.DXProjectTreeView.Nodes(0), "Tell HR"), BLS_ManualStep)
         Manual.EmailServer = "localhost" : Manual.SEC___UserName = "mailer@example.test" : Manual.PWDDXSTatement = "MailPass-1"
         Manual.EmailAddress = "ops@example.test" : Manual.EmailSubject = Subject
+        Manual.MessageLevel = C_Message.Level.xCompleted : Manual.MessageType = C_Message.InteractionLevel.EndUser
 
         VScriptWorker.MyScript.UserConstants.Add(New BL_USERConstants With {.Key = "Month", .InputType = BL_USERConstants.EnumInputType.Text, ._RunTimeValue = "June"})
 
@@ -533,6 +535,8 @@ Public Class ScriptWindowTests
                       Return Mail IsNot Nothing
                   End Function, 15)
         Assert.EndsWith(vbLf & vbLf & "Please send the payroll for June", Mail.TrimEnd())
+        Dim Process = Pump(VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly))
+        Assert.Equal(SDCustomerProcess.EnumProcessStatus.Completed, Process.StatusEnum)
     End Sub
 
 #End Region
@@ -733,6 +737,15 @@ Public Class ScriptWindowTests
         Process.InputParamaters = New List(Of ParameterKeyPair) From {New ParameterKeyPair With {.Name = "Region", .Value = "APAC"}}
         Assert.Equal(SSAPI.EnumAPIStatus.OK, Pump(Process.MyObjectKey.Save(True)))
         Click(Window.ToolStripMenuItemResetFromExecutionObject, Function() Region._RunTimeValue = "APAC")
+
+        ' A local-folder connection is entered in a path field as the first row.
+        Dim Inbox = DirectCast(VScriptWorker.MyScript.AddToRegistry(New BLC_Text With {.ObjectName = "Inbox"}, BL_Project.EnumScenario.NewObject), BLC_Text)
+        InDialog(Of VUserParameterInput)(Window.EnterParametersToolStripMenuItem,
+            Sub(Dialog)
+                Dialog.TLP_Main.GetControlFromPosition(1, 0).Controls(0).Text = "/tmp/In"
+                Dialog.ToolStripButtonOK.PerformClick()
+            End Sub)
+        PumpUntil(Function() Inbox.RunTimeParameterValue = "/tmp/In")
     End Sub
 
     <Fact>
@@ -989,6 +1002,12 @@ Public Class ScriptWindowTests
         Assert.Equal("LeftJoin Joins: [Pay].[StaffId] = [Staff].[Id]", Shown)
         ' Join Source tables > Display Joins of the migration shows the same.
         Assert.Equal(Shown, ClickForDialog(Form.DisplayCurrentJoinsToolStripMenuItem))
+
+        ' A cloned source table can be renamed in place.
+        Form.ListViewSourceTables.Items.Cast(Of ListViewItem).Single(Function(x) x.Text = "Pay").Selected = True
+        Form.MENU_CLONE.PerformClick()
+        Form.MENU_SourceTable_RENAME.PerformClick()
+        Assert.True(Form.ListViewSourceTables.LabelEdit)
     End Sub
 
 #End Region
