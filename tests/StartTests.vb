@@ -284,6 +284,28 @@ Public Class StartTests
         Assert.Equal("Hello Script", ScriptWindowStartedWith(Url("ExecutingSSObjectKey", SeedScript, "CustomerSSObjectKey", SeedOrg)))
     End Sub
 
+    <Fact>
+    Public Sub Shortcut_WhileSignedIn_OpensTheScriptWindowWithTheCloudScript()
+        Assert.True(SignInToCloud())
+        VScriptWorker.MyScript = Nothing
+        Dim ScriptName As String = Nothing
+        WithLocalDbTool(
+            Sub()
+                Startup(Url("ExecutingSSObjectKey", SeedScript, "CustomerSSObjectKey", SeedOrg))
+                WithMessageLoop(
+                    Async Function()
+                        Assert.True(Await DX.TorvaVioEntry(DX.InitialGlobalExecutionParameters))
+                        Dim Window = Assert.IsType(Of VScriptWorker)(DX.MainForm)
+                        Try
+                            ScriptName = VScriptWorker.MyScript?.ObjectName
+                        Finally
+                            Window.Dispose()
+                        End Try
+                    End Function, AddressOf AnswerMessageBox)
+            End Sub)
+        Assert.Equal("Hello Script", ScriptName)
+    End Sub
+
 #End Region
 
 #Region "Background and chat modes: the program itself"
