@@ -143,6 +143,8 @@ Public Class DXLanguageTests
         Orders.Fields.Add(New BLF_Field With {.FieldName = "Doc"})
         Assert.Equal("Select m.[Id],s.[a],s.[b] from dbo.[Orders] m cross apply openjson( m.[Doc] )  WITH ( a nvarchar(max) '$.a',b nvarchar(max) '$.b' ) s",
                      Mail.DXCP("#JSON([Orders], Doc, ""a,b"")", DXStatement.ResolutionDepth.DXStatementsOnly, New DXLanguageSQLExpression))
+        Assert.Equal("Select m.[Id],s.[a],s.[b] from dbo.[Orders] m cross apply openjson( m.[Doc] )  WITH ( a nvarchar(max) '$.a',b nvarchar(max) '$.b' ) s",
+                     Mail.DXCP("#JSON([Orders], Doc, ""a, b"")", DXStatement.ResolutionDepth.DXStatementsOnly, New DXLanguageSQLExpression))
         Assert.Null(Mail.DXCP("#JSON(x)"))
         Assert.Contains("#JSON needs two parameters, but count of arguments is 1", Messages(Mail))
     End Sub
@@ -176,6 +178,8 @@ Public Class DXLanguageTests
         Assert.Equal("where n = 'O''Neil ""Jr""'", Mail.DXCP("where n = '#Who()'", DXStatement.ResolutionDepth.DXStatementsOnly, New DXLanguageSQLExpression))
         Assert.Equal("{""n"":""O\u0027Neil \u0022Jr\u0022""}", Mail.DXCP("{""n"":""#Who()""}", DXStatement.ResolutionDepth.DXStatementsOnly, New DXLanguageJSON))
         Assert.Equal("INSERT INTO t VALUE {'a':'x'}", Mail.DXCP("INSERT INTO t VALUE #Doc()", DXStatement.ResolutionDepth.DXStatementsOnly, New DXLanguagePartiQL))
+        P.Scriplets.Add(New DXScriplet With {.Name = "#Person()", .Scriplet = "{""n"":""O'Neil""}", .ScriptLanguage = "JSON"})
+        Assert.Equal("INSERT INTO t VALUE {'n':'O''Neil'}", Mail.DXCP("INSERT INTO t VALUE #Person()", DXStatement.ResolutionDepth.DXStatementsOnly, New DXLanguagePartiQL))
     End Sub
 
     <Fact>
@@ -196,12 +200,17 @@ Public Class DXLanguageTests
         Assert.Equal({DXStatement.DXStatementTypes.DXOther, DXStatement.DXStatementTypes.DXComments, DXStatement.DXStatementTypes.DXOther}, Found.Select(Function(x) x.DXStatementType).ToArray)
         Assert.Equal("* TYPE(skipped)", Found(1).StatementScript)
         Assert.Equal("Ann", Found(2).Arguments(0))
+        Assert.Equal("* last", DXStatement.FindNext(Mail, "* last", 0, False, DXStatement.ResolutionDepth.ResolveVariablesAndPropertiesAsWell, New DXLanguageWebScripting, -1).StatementScript)
         ' The editor paints the comment gray.
         Using Box As New RichTextBox
             Box.Text = Script
             Dim Language As New DXLanguageWebScripting
             Language.HighlightDXStatements(Box, Language.OnlyDXTokens)
             Box.Select(Script.IndexOf("*") + 2, 1)
+            Assert.Equal(Color.Gray.ToArgb, Box.SelectionColor.ToArgb)
+            Box.Text = "* last"
+            Language.HighlightDXStatements(Box, Language.OnlyDXTokens)
+            Box.Select(5, 1)
             Assert.Equal(Color.Gray.ToArgb, Box.SelectionColor.ToArgb)
         End Using
     End Sub
