@@ -283,6 +283,8 @@ Public Class CloudWindowTests
         Assert.True(RunMenuFor(W, Node))
         Assert.True(W.CloneThisObjectAndItsScriptToolStripMenuItem.Available)
         Assert.Equal($"As Key ({LocalSftpKey})", W.AsKeyToolStripMenuItem.Text)
+        W.TreeViewCustomer.SelectedNode = Nothing
+        RunHandler(Sub() W.AsKeyToolStripMenuItem.PerformClick())
     End Sub
 
     <Fact>
