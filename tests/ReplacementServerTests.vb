@@ -356,6 +356,9 @@ Public Class ReplacementServerTests
                 Assert.Equal({"00000002"}, Column(DT, "PERNR"))
                 Assert.Equal({"Schmidt"}, Column(DT, "LASTNAME"))
             End Using
+            Dim Lines = SapTable(Script, Table.SAPConn, "SELECT PERNR, NACHN AS LASTNAME FROM" & vbCrLf & "ZDX_EMPLOYEE WHERE" & vbCrLf & "ORGEH = 'FIN'")
+            Run(Function() Lines.GetFields(CancellationToken.None))
+            Assert.Equal({"PERNR", "LASTNAME"}, Lines.Fields.Select(Function(f) f.FieldName))
         End Using
     End Sub
 
