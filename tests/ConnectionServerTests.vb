@@ -134,6 +134,7 @@ Public Class ConnectionServerTests
         Dim Local = Path.Combine(NewTempFolder(), "in.csv")
         Dim SendStep As New BLS_NewSend_SFTPFile With {.SFTPConn = Conn, .SendOrReceive = BLS_NewSend_SFTPFile.EnumSendReceive.Receive,
             .SourceFilePath = $"{Folder}/data.csv", .TargetFilePath = Local, .PostFileProcessing = BLS_NewSend_SFTPFile.PostFileProcessingMode.RenameAndArchive}
+        File.WriteAllText(Local, New String("x"c, 200))
         Await NewScript(Conn, SendStep)
 
         Using Server = ServerFolder()
@@ -399,6 +400,7 @@ Public Class ConnectionServerTests
             $"URL(http://127.0.0.1:{WebPort}/index.html)",
             "CHECKFIELD?(ID,title,#[title]#)",
             "IFELEMENT(NOTFOUND)",
+            "CLICK?(ANYTEXT,Ann's form)",
             "LOGERROR(Title differs)",
             "ENDIF"})}
         Await NewScript(Table)
