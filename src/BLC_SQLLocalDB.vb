@@ -276,7 +276,7 @@ Partial Public Class BLC_SQLLocalDB
             If DXC.NZ(Me.DatabaseName, "") = "" Then Return False
 
             ' The name is escaped for the bracketed identifier. If SET ONLINE fails, the
-            ' database is re-attached from the files it reports.
+            ' database is re-attached from its primary file.
             If Await RunSQLCommandNonQueryOnMaster($"ALTER DATABASE [{Me.DatabaseName.Replace("]", "]]")}] SET ONLINE") = True Then
                 Me.DXstatus.Add(C_Message.Level.xInformation, "Database is Online ", Me.DatabaseName, C_Message.InteractionLevel.TechnicalSilent)
                 Return True

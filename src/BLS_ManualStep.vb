@@ -71,7 +71,8 @@ Public Class BLS_ManualStep
 
         If Await Me.DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, " " & Me.ObjectName, IsSuccessDXMessage) = True Then
         End If
-        ' The step reports success even when UpdateProcessAsync returns False.
+        ' The step returns the email result (True when no email is sent), even when
+        ' UpdateProcessAsync returns False.
         Return EmailResult
     End Function
 

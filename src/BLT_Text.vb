@@ -433,9 +433,10 @@ Partial Public Class BLT_Text
 
     ''' <summary>
     ''' Dates, and decimals outside comma files, are matched before the delimiter rules, so they
-    ''' are never quoted or cleaned. "d" gives the current culture's short date. For comma files, quotes are doubled,
-    ''' and the value is wrapped in quotes when it holds a comma or a line break. For other
-    ''' delimiters, the delimiter becomes a space and line breaks become "&lt;br&gt;".
+    ''' are never quoted or cleaned. "d" gives the current culture's short date. For comma files,
+    ''' quotes are doubled, and the value is wrapped in quotes when it holds a comma or a line
+    ''' break. For other delimiters, the delimiter becomes a space and line breaks become
+    ''' "&lt;br&gt;".
     ''' </summary>
     Private Function FormatExportField(ByVal o As Object) As String
 

@@ -192,7 +192,8 @@ Public Class V_PropertyGridCombo_SuccessFactors_ODATA_DropDowns
 End Class
 
 ''' <summary>
-''' Opening this dropdown shows a file dialog instead of a list. The returned list holds only the chosen file.
+''' Opening this dropdown shows a file dialog instead of a list. The returned list holds the
+''' chosen file, if any.
 ''' </summary>
 Public Class V_PropertyGridCombo_TextFiles
     Inherits System.ComponentModel.StringConverter
