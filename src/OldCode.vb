@@ -20,14 +20,14 @@ Public Class JsonToXmlConverter
     Public Shared Function ConvertJsonToXml(json As String, rootElementName As String) As String
         Using jsonDoc As JsonDocument = JsonDocument.Parse(json)
 
-        Dim xmlDoc As New XDocument()
-        Dim rootElement As New XElement(rootElementName)
-        xmlDoc.Add(rootElement)
-        JsonToXml(xmlDoc, jsonDoc.RootElement, rootElement)
+            Dim xmlDoc As New XDocument()
+            Dim rootElement As New XElement(rootElementName)
+            xmlDoc.Add(rootElement)
+            JsonToXml(xmlDoc, jsonDoc.RootElement, rootElement)
 
 
-        ' Only the root element is serialized, so the result has no XML declaration.
-        Return rootElement.ToString()
+            ' Only the root element is serialized, so the result has no XML declaration.
+            Return rootElement.ToString()
         End Using
     End Function
 
@@ -462,7 +462,6 @@ Public Class JsonToXmlConverter
             num = text.Length - 2
         End If
 
-        Dim ticksFromDate As Long
 
         Dim test = System.Int64.TryParse(text.Substring(6, num - 6), NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture, ticks)
 
@@ -521,7 +520,6 @@ Public Class JsonToXmlConverter
             offset = New TimeSpan
             Return False
         End If
-        Dim first As Integer = 0
         If offsetText.Length - startIndex > 5 Then
             If Not Int32.TryParse(offsetText.Substring(startIndex + 3, 2), NumberStyles.None, CultureInfo.InvariantCulture, minutes) Then
                 offset = New TimeSpan
