@@ -278,26 +278,26 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
         ' The "AA" entry holds 27 once the table is filled, so a nonzero value means the shared
         ' table is already built and the work is done only once.
         SyncLock TransArrayLock
-        If TransArray(Asc("A"), Asc("A")) <> 0 Then Exit Sub
+            If TransArray(Asc("A"), Asc("A")) <> 0 Then Exit Sub
 
-        Dim Col As Integer
-        Dim Row As Integer
+            Dim Col As Integer
+            Dim Row As Integer
 
-        ReDim Preserve TransArray(100, 100)
+            ReDim Preserve TransArray(100, 100)
 
-        ' The loops cover codes 48 ('0') to 90 ('Z') only. Lowercase codes are never filled, which
-        ' is why references are upper-cased before the lookup.
-        For Col = Asc("0") To Asc("Z")
-            For Row = Asc("0") To Asc("Z")
+            ' The loops cover codes 48 ('0') to 90 ('Z') only. Lowercase codes are never filled, which
+            ' is why references are upper-cased before the lookup.
+            For Col = Asc("0") To Asc("Z")
+                For Row = Asc("0") To Asc("Z")
 
-                Select Case True
-                    Case Char.IsLetter(Chr(Col)) And Char.IsNumber(Chr(Row))
-                        TransArray(Col, Row) = Col - 64
-                    Case Char.IsLetter(Chr(Col)) And Char.IsLetter(Chr(Row))
-                        TransArray(Col, Row) = (Col - 64) * 26 + (Row - 64)
-                End Select
+                    Select Case True
+                        Case Char.IsLetter(Chr(Col)) And Char.IsNumber(Chr(Row))
+                            TransArray(Col, Row) = Col - 64
+                        Case Char.IsLetter(Chr(Col)) And Char.IsLetter(Chr(Row))
+                            TransArray(Col, Row) = (Col - 64) * 26 + (Row - 64)
+                    End Select
+                Next
             Next
-        Next
         End SyncLock
     End Sub
 
@@ -334,7 +334,7 @@ Partial Public Class BLT_Excel 'Note this Export/Import class uses Excel Core Li
         Try
             ConfigLastChanged = Now.ToUniversalTime
 
-            Using FieldTask = Await ExcelToDataTableFast(EnumImportMode.GetFields, MyRealPath, DXCP(ExcelTab, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), CT)
+            Using FieldTable = Await ExcelToDataTableFast(EnumImportMode.GetFields, MyRealPath, DXCP(ExcelTab, DXStatement.ResolutionDepth.DXStatementsOnly, Nothing), CT)
             End Using
 
             ' Success is judged by Fields, which the field extraction fills as a side effect.
