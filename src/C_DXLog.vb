@@ -120,29 +120,29 @@ Public Class C_DXLog
             .ShowInTaskbar = False
         }
 
-        ' Create the label
-        Dim MessageLabel As New Label() With {
-            .Text = MsgText,
-            .AutoSize = True,
-            .Location = New Point(10, 10)
-        }
+            ' Create the label
+            Dim MessageLabel As New Label() With {
+                .Text = MsgText,
+                .AutoSize = True,
+                .Location = New Point(10, 10)
+            }
 
-        ' Create the button
-        Dim OkButton As New Button With {
-            .Text = "OK",
-            .DialogResult = DialogResult.OK,
-            .Location = New Point(10, MessageLabel.Bottom + 10)
-        }
+            ' Create the button
+            Dim OkButton As New Button With {
+                .Text = "OK",
+                .DialogResult = DialogResult.OK,
+                .Location = New Point(10, MessageLabel.Bottom + 10)
+            }
 
-        ' Add controls to the form
-        MessageForm.Controls.Add(MessageLabel)
-        MessageForm.Controls.Add(OkButton)
+            ' Add controls to the form
+            MessageForm.Controls.Add(MessageLabel)
+            MessageForm.Controls.Add(OkButton)
 
-        ' Set the form's AcceptButton property
-        MessageForm.AcceptButton = OkButton
+            ' Set the form's AcceptButton property
+            MessageForm.AcceptButton = OkButton
 
-        ' Show the dialog and return the result
-        Return MessageForm.ShowDialog() = DialogResult.OK
+            ' Show the dialog and return the result
+            Return MessageForm.ShowDialog() = DialogResult.OK
         End Using
     End Function
 

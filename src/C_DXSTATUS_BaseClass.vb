@@ -461,24 +461,24 @@ Public Class C_DXSTATUS_BaseClass
         ' Removes every registration equal to the object, duplicates included; without an argument
         ' all are dropped.
         SyncLock SyncLockObject
-        If newUIStatusObject IsNot Nothing Then
-            ' Remove specific object
-            For Each item As WeakReference(Of Object) In WeakUIStatusObjects
-                ' Collected entries are not pruned here; the next UpdateControl drops them.
-                If item.TryGetTarget(DeReferencedControl) Then
-                    ' Not null, set value to the object
-                    If DeReferencedControl.Equals(newUIStatusObject) Then RemovableWeakUIStatusObjects.Add(item)
-                End If
-            Next
+            If newUIStatusObject IsNot Nothing Then
+                ' Remove specific object
+                For Each item As WeakReference(Of Object) In WeakUIStatusObjects
+                    ' Collected entries are not pruned here; the next UpdateControl drops them.
+                    If item.TryGetTarget(DeReferencedControl) Then
+                        ' Not null, set value to the object
+                        If DeReferencedControl.Equals(newUIStatusObject) Then RemovableWeakUIStatusObjects.Add(item)
+                    End If
+                Next
 
-            ' And remove the dead ones
-            For Each item In RemovableWeakUIStatusObjects
-                WeakUIStatusObjects.Remove(item)
-            Next
-        Else
-            ' Remove all
-            WeakUIStatusObjects.Clear()
-        End If
+                ' And remove the dead ones
+                For Each item In RemovableWeakUIStatusObjects
+                    WeakUIStatusObjects.Remove(item)
+                Next
+            Else
+                ' Remove all
+                WeakUIStatusObjects.Clear()
+            End If
         End SyncLock
 
     End Sub

@@ -5,14 +5,14 @@ Public Class V_AIChat
 
     Public Shared Sub ShowMe(Title As String)
         Using X = New V_AIChat
-        ' A null or blank title keeps the designer's title.
-        If Not String.IsNullOrWhiteSpace(Title) Then
-            X.Text = Title
-        End If
-        ' The designer sets TopMost, so it is cleared here and the modal dialog does not stay
-        ' above other windows.
-        X.TopMost = False
-        X.ShowDialog()
+            ' A null or blank title keeps the designer's title.
+            If Not String.IsNullOrWhiteSpace(Title) Then
+                X.Text = Title
+            End If
+            ' The designer sets TopMost, so it is cleared here and the modal dialog does not stay
+            ' above other windows.
+            X.TopMost = False
+            X.ShowDialog()
         End Using
     End Sub
 
