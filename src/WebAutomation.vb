@@ -250,8 +250,8 @@ Public Class WebAutomation
                                 Select Case CurrentTest
                                     Case "FOUND"
                                         ' FoundWebElement is Nothing after any failed statement
-                                        ' and after switching to the top frame, so FOUND tests the
-                                        ' outcome of the last locating statement.
+                                        ' and after switching to the top frame or to a window, so
+                                        ' FOUND tests the outcome of the last locating statement.
                                         IfResult = Not FoundWebElement Is Nothing
                                     Case "NOTFOUND"
                                         IfResult = FoundWebElement Is Nothing
@@ -494,10 +494,7 @@ Public Class WebAutomation
                                                 driver.Manage().Window.Size = New Drawing.Size(2500, 1800)
 
                                                 MyDXObject.DXstatus.Add(C_Message.Level.xInformation, $"Window New Size is {driver.Manage().Window.Size.Width} X {driver.Manage().Window.Size.Height})", C_Message.InteractionLevel.TechnicalSilent)
-                                                Try
-                                                    FoundWebElement = Nothing
-                                                Catch ex7 As Exception
-                                                End Try
+                                                FoundWebElement = Nothing
 
                                             Case "FRAME"
                                                 ' Frame forms: with no further argument, switch into
@@ -1074,7 +1071,7 @@ Public Class WebAutomation
 
     Private Function ElementXPath(Element As IWebElement) As String
         Dim id As String = Element.GetAttribute("id")
-        If id > "" Then Return $"//*[@id='{id}']"
+        If id > "" Then Return $"//*[@id={XPathLiteral(id)}]"
         Return driver.ExecuteJavaScript(Of String)("var p='';for(var e=arguments[0];e&&e.nodeType===1;e=e.parentNode){var i=1;for(var s=e.previousElementSibling;s;s=s.previousElementSibling){if(s.localName===e.localName)i++;}p='/*[local-name()=""'+e.localName+'""]['+i+']'+p;}return p;", Element)
     End Function
 
