@@ -397,7 +397,7 @@ System.ComponentModel.Browsable(True), JsonIgnore(), XmlIgnore>
         Dim minutePart As Integer = If(parts(0) = "*", baseTime.Minute, Integer.Parse(parts(0)))
         Dim hourPart As Integer = If(parts(1) = "*", baseTime.Hour, Integer.Parse(parts(1)))
 
-        ' Start one minute past the base, so the base time itself is never returned.
+        ' Start at the next whole minute after the base, so the base time itself is never returned.
         Dim checkTime As DateTime = New DateTime(baseTime.Year, baseTime.Month, baseTime.Day, baseTime.Hour, baseTime.Minute, 0, baseTime.Kind).AddMinutes(1)
 
         ' Each pass moves at least one minute. Stepping one minute at a time, the bound covers

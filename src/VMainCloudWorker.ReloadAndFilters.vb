@@ -48,8 +48,8 @@ Partial Public Class VMainCloudWorker
     End Sub
 
     ''' <summary>
-    ''' Returns False for a missing node, a new object or a declined prompt. Nodes whose Tag is
-    ''' not an SSObjectKey skip the discard but are still refreshed.
+    ''' Returns False for a missing node, a new object, a declined prompt or an error. Nodes whose
+    ''' Tag is not an SSObjectKey skip the discard but are still refreshed.
     ''' </summary>
     Private Async Function ReloadNode(TN As TreeNode) As Task(Of Boolean)
         If TN Is Nothing Then

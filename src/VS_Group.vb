@@ -108,7 +108,7 @@ Partial Public Class VS_Group
 
         ' Check if the dialog was canceled, or the input empty or not a number
         If NewIndex Is Nothing OrElse NewIndex.Trim() = "" OrElse Not IsNumeric(NewIndex) Then
-            ' User clicked Cancel or entered nothing, do nothing and return.
+            ' User clicked Cancel or entered nothing or no number, do nothing and return.
             Exit Sub
         End If
 

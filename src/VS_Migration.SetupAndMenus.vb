@@ -37,7 +37,8 @@ Partial Public Class VS_Migration
             Exit Sub
         End If
         Me.ListViewSourceTables.LabelEdit = True
-        ' The item is found through its Tag, which holds the table; added and cloned items have no Name.
+        ' The item is found through its Tag, which holds the table; added and cloned items have no
+        ' Name.
         Me.ListViewSourceTables.Items.Cast(Of ListViewItem)().First(Function(x) x.Tag Is Me.SelectedSourceTable).BeginEdit()
     End Sub
     Private Sub ListViewSourceTables_MouseDown(sender As Object, e As MouseEventArgs) Handles ListViewSourceTables.MouseDown
