@@ -36,10 +36,8 @@ Partial Public Class SSAPI
                 ' We downloaded a zip file (since the compress option is enabled), so we need to uncompress the new zip file
                 ' Uncompress the new zip file
                 DXCompression.ExtractSingleFileZipToFile(DestFilePath, FilePath, "DX")
-                ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"File downloaded for S3 document {SSObjectKey.ToKeyString} / {DocumentName}", C_Message.InteractionLevel.TechnicalSilent)
-            Else
-                ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"File downloaded for S3 document {SSObjectKey.ToKeyString} / {DocumentName}", C_Message.InteractionLevel.TechnicalSilent)
             End If
+            ScriptWorker.DXStatus.Add(C_Message.Level.xInformation, $"File downloaded for S3 document {SSObjectKey.ToKeyString} / {DocumentName}", C_Message.InteractionLevel.TechnicalSilent)
             ' Cleanup zip file
             If Decompress Then DeleteWithRetry(DestFilePath)
             Return EnumAPIStatus.OK
