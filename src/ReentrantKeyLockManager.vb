@@ -128,6 +128,12 @@ Public Class ReentrantKeyLockManager(Of TKey)
             handle = New Releaser(Me, key) With {.Token = tok}
             Return True
         Else
+            ' An entry retired by Release keeps its gate and is no longer in the map; the key is
+            ' then tried again on the entry the map holds now.
+            Dim cur As Entry = Nothing
+            SyncLock e
+                If Not _map.TryGetValue(key, cur) OrElse cur IsNot e Then Return TryAcquire(key, handle, ownerId)
+            End SyncLock
             handle = Nothing
             Return False
         End If
