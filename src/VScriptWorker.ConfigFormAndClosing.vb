@@ -178,7 +178,9 @@ Partial Public Class VScriptWorker
             Exit Sub
         End If
 
-        e.Cancel = False
+        ' This close is cancelled: Application.Exit below closes the window once the script is
+        ' closed and cleaned up, and _isClosingHandled lets that second FormClosing through.
+        e.Cancel = True
 
         'Prevent refresh after this event
         Me.Visible = False
@@ -196,16 +198,16 @@ Partial Public Class VScriptWorker
             Next
             ConfigForms.Clear()
 
-            ' Set before Application.Exit, which raises FormClosing again for this window.
-            _isClosingHandled = True
-
-            Application.Exit()
-
         Catch ex As Exception
-            ' A failure here is only logged, and Application.Exit is then not reached.
+            ' A failure here is only logged, and the application still exits below.
             DX.ScriptWorker.DXStatus.Add(C_Message.Level.xError, "Error closing SmartData", ex, C_Message.InteractionLevel.TechnicalSilent)
 
         End Try
+
+        ' Set before Application.Exit, which raises FormClosing again for this window.
+        _isClosingHandled = True
+
+        Application.Exit()
 
     End Sub
 

@@ -969,6 +969,21 @@ Public Class ScriptWindowTests
         PumpUntil(Function() Closing.IsDisposed)
     End Sub
 
+    ''' <summary>
+    ''' Closing the window with a script closes the script's process in the cloud before the window goes (a run without
+    ''' a user at the screen marks it Failed).
+    ''' </summary>
+    <Fact>
+    Public Sub Closing_WithAScript_ClosesItsProcessBeforeTheWindowGoes()
+        OpenCloudScript()
+        Dim ProcessKey = VScriptWorker.MyScript.DXstatus.MyDXScriptStatus.MyProcessKey
+        Answers.Enqueue("Yes")
+        Window.Close()
+        PumpUntil(Function() Window.IsDisposed)
+        ' Read without pumping, so that a close still under way does not go on meanwhile.
+        Assert.Equal("Failed", Task.Run(Function() ProcessKey.ToSSObjectAsync(Of SDCustomerProcess)(SSObjectKey.EnumRetrievalMode.CloudOnly)).GetAwaiter.GetResult().Status)
+    End Sub
+
 #End Region
 
 #Region "W8 Migration step"
