@@ -306,7 +306,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
             Return Coll.Where(Function(x) UCase(x).Contains(UCase(DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).Trim("*"c)))).ToList
         End If
         If DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).StartsWith("*"c) Then
-            Return Coll.Where(Function(x) UCase(x).StartsWith(UCase(DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimStart("*"c)))).ToList
+            Return Coll.Where(Function(x) UCase(x).EndsWith(UCase(DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimStart("*"c)))).ToList
         End If
         If DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).EndsWith("*"c) Then
             Return Coll.Where(Function(x) UCase(x).StartsWith(UCase(DXCP(Entity, DXStatement.ResolutionDepth.DXStatementsOnly).TrimEnd("*"c)))).ToList
@@ -428,11 +428,11 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                                     Select Case RequestMethod
                                         Case HttpMethod.Delete
                                             Using Response = Await Client.PostAsync(BatchURL, Content, CT)
-                                                ProcessResponse(Response, UploadStatus)
+                                                ProcessResponse(Response, UploadStatus, (RecordCount - 1) \ 90 * 90)
                                             End Using
                                         Case HttpMethod.Post
                                             Using Response = Await Client.PostAsync(BatchURL, Content, CT)
-                                                ProcessResponse(Response, UploadStatus)
+                                                ProcessResponse(Response, UploadStatus, (RecordCount - 1) \ 90 * 90)
                                             End Using
                                     End Select
                                 End Using
@@ -461,7 +461,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
 
     End Function
 
-    Private Function ProcessResponse(Response As HttpResponseMessage, UploadStatus As BL_UploadStatus) As Boolean
+    Private Function ProcessResponse(Response As HttpResponseMessage, UploadStatus As BL_UploadStatus, startCounter As Integer) As Boolean
 
         ' The status is only logged. The body is parsed whatever the status, and the function
         ' always returns True.
@@ -474,7 +474,7 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
         End Select
         Using ResponseStream = New StreamReader(Response.Content.ReadAsStream)
             Dim ALlString = ResponseStream.ReadToEnd()
-            Dim iRecord As Integer
+            Dim iRecord As Integer = startCounter
             Dim atLeastOneIncorrectFound As Boolean
             Dim ARecord As String = Nothing
             Dim RecordCollection As New List(Of KeyValuePair(Of String, String))
@@ -485,8 +485,8 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                         Dim line = SR.ReadLine()
                         If line Is Nothing Then Exit Do
                         ' Each batch boundary line closes the record collected since the previous
-                        ' boundary. Records are numbered 1, 2, … in the order they appear in this
-                        ' one response.
+                        ' boundary. Records are numbered on from startCounter, the rows of the
+                        ' earlier batches, so they match the identifiers given to the rows.
                         If line.StartsWith("--batch_") Then
                             'Last batch must be processed Here
                             If ARecord IsNot Nothing Then
@@ -931,8 +931,9 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                 End If
                 NavCurrent = String.Join("/", ListOfNestedNav.Take(depth))
                 If NavDone.Contains(NavCurrent) Then Continue For
-                ' This is the collection-valued case, judged by the partner's target multiplicity.
-                If Not (NavProp.Partner.TargetMultiplicity = EdmMultiplicity.One Or NavProp.Partner.TargetMultiplicity = EdmMultiplicity.ZeroOrOne) Then
+                ' This is the collection-valued case, judged by the partner's target multiplicity. A
+                ' navigation without a partner counts here, as it is an Array in EntityNavsToDXField.
+                If NavProp.Partner Is Nothing OrElse Not (NavProp.Partner.TargetMultiplicity = EdmMultiplicity.One Or NavProp.Partner.TargetMultiplicity = EdmMultiplicity.ZeroOrOne) Then
                     If MyTable Is Nothing = False Then
                         If MyTable.Fields.Any(Function(x) x.FieldName = NavCurrent And x.FieldType = "ExpandedArray") = False Then
                             EmptySelectdueToNav = True

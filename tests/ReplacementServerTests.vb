@@ -257,6 +257,10 @@ Public Class ReplacementServerTests
             Dim Table = ODataV4Table(NewScript(), Port, "EmpJob")
 
             Assert.Equal({"EmpJob", "User"}, Run(Function() Table.GetListOfTables(CancellationToken.None)))
+            ' A leading asterisk keeps the names that end with the text.
+            Table.Entity = "*job"
+            Assert.Equal({"EmpJob"}, Run(Function() Table.GetListOfTables(CancellationToken.None)))
+            Table.Entity = "EmpJob"
 
             Run(Function() Table.GetFields(CancellationToken.None))
             Assert.Equal({"userId", "startDate", "seqNumber", "jobTitle", "fte", "isFulltimeEmployee", "standardHours"}, Table.Fields.Select(Function(f) f.FieldName))
@@ -269,6 +273,20 @@ Public Class ReplacementServerTests
                 Assert.Equal("0.8", DT.Rows(0)("fte"))
             End Using
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' An expanded navigation without a partner (a partner is optional in OData V4) gives its fields as one with a partner does.
+    ''' </summary>
+    <Fact>
+    Public Sub ODataV4_AnExpandedNavigationWithoutPartner_GivesItsFields()
+        Dim Csdl = "<edmx:Edmx Version=""4.0"" xmlns:edmx=""http://docs.oasis-open.org/odata/ns/edmx""><edmx:DataServices><Schema Namespace=""S"" xmlns=""http://docs.oasis-open.org/odata/ns/edm"">" &
+            "<EntityType Name=""User""><Key><PropertyRef Name=""userId""/></Key><Property Name=""userId"" Type=""Edm.String"" Nullable=""false""/><NavigationProperty Name=""jobs"" Type=""Collection(S.EmpJob)""/></EntityType>" &
+            "<EntityType Name=""EmpJob""><Key><PropertyRef Name=""seqNumber""/></Key><Property Name=""seqNumber"" Type=""Edm.Int32"" Nullable=""false""/></EntityType>" &
+            "<EntityContainer Name=""C""><EntitySet Name=""User"" EntityType=""S.User""/><EntitySet Name=""EmpJob"" EntityType=""S.EmpJob""/></EntityContainer></Schema></edmx:DataServices></edmx:Edmx>"
+        Dim Model = Microsoft.OData.Edm.Csdl.CsdlReader.Parse(Xml.XmlReader.Create(New StringReader(Csdl)))
+        Dim Table = ODataV4Table(NewScript(), 0, "User")
+        Assert.Equal({"userId", "jobs", "jobs/seqNumber"}, Table.GetFieldsFromModel(Model, "User?$expand=jobs").Select(Function(f) f.FieldName))
     End Sub
 
     <Fact>
