@@ -66,7 +66,7 @@ Partial Public Class VMainCloudWorker
                             $"Start:    {StartTime}{vbCrLf}" &
                             $"End:      {EndTime}{vbCrLf}{vbCrLf}" &
                             $"Rate:     {DXJSON.GetJSONParam(SRequest.ResponseString, "ScheduleExpression")}{vbCrLf}{vbCrLf}" &
-                            $"Next Execution: {TimeZoneInfo.ConvertTimeFromUtc(ScheduledProcess.GetNextScheduledDateAndTime(DXJSON.GetJSONParam(SRequest.ResponseString, "ScheduleExpression"), DateTimeOffset.Parse(StartDate).DateTime), tz)}{vbCrLf}{vbCrLf}" &
+                            $"Next Execution: {TimeZoneInfo.ConvertTimeFromUtc(ScheduledProcess.GetNextScheduledDateAndTime(DXJSON.GetJSONParam(SRequest.ResponseString, "ScheduleExpression"), If(StartDate Is Nothing, DateTime.MinValue, DateTimeOffset.Parse(StartDate).DateTime)), tz)}{vbCrLf}{vbCrLf}" &
                             $"Id: {DXJSON.GetJSONParam(SRequest.ResponseString, "Name")}"
                 Case ScheduledProcess.EnumScheduleAction.CreateSchedule
                     msg = $"Schedule has been created"

@@ -465,6 +465,18 @@ Public Class CloudWindowTests
         Dim NextRun = ScheduledProcess.GetNextScheduledDateAndTime(DXJSON.GetJSONParam(Schedule, "ScheduleExpression"), StartDate)
         Assert.InRange(NextRun, Date.UtcNow, Date.UtcNow.AddDays(1))
         Assert.Equal(Zone.GetUtcOffset(NextRun), TimeZoneInfo.ConvertTimeFromUtc(NextRun, Zone) - NextRun)
+
+        ' Check Schedule in the window shows a schedule without a start date as well.
+        Process.LocalStartDate = Nothing
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() Key.Save(False)))
+        Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.EnableSchedule)).APIStatus)
+        Dim W = OpenWindow(DemoCustomerKey)
+        Dim Customer = W.TreeViewCustomer.Nodes(0).Nodes(0)
+        RunHandler(Sub() Customer.Expand())
+        W.TreeViewCustomer.SelectedNode = Customer.Nodes(2).Nodes.Cast(Of TreeNode).First(Function(x) Key.Equals(x.Tag))
+        Dim Shown As Boolean
+        RunHandlerAtTheScreen(W, Async Sub() Shown = Await W.CommonScheduleSub(ScheduledProcess.EnumScheduleAction.GetSchedule))
+        Assert.True(Shown)
         Assert.Equal(SSAPI.EnumAPIStatus.OK, Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.DeleteSchedule)).APIStatus)
         Assert.Equal(SSAPI.EnumAPIStatus.Error_Other, Run(Function() SSAPI.SaveSchedule(Key, ScheduledProcess.EnumScheduleAction.GetSchedule)).APIStatus)
     End Sub
