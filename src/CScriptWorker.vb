@@ -793,7 +793,7 @@ GetPasswordDeserialize:
             ' on. ForbiddenReAttachDatabase splits on the "__" separator to find the set again.
             pathofDestFile = DestFile.Substring(0, DestFile.Length - 4)
             For Each myfile In myfileList
-                CreateZip(RepositoryName, myfile, DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword, pathofDestFile & "__" & GetFileName(myfile))
+                If CreateZip(RepositoryName, myfile, DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword, pathofDestFile & "__" & GetFileName(myfile)) Is Nothing Then Await MyVirtualScript.MyIntDataConn.BringDBOnline() : Return False
             Next
 
             myResult = Await MyVirtualScript.MyIntDataConn.BringDBOnline()
@@ -826,8 +826,8 @@ GetPasswordDeserialize:
 
             myFilesList = Directory.GetFiles(GetDirectoryName(DBFileName)).Where(Function(x) x.StartsWith(DBFileName.Substring(0, myOKFilename - 1))).ToList
             If myFilesList.Count < 2 Then Throw New Exception("Could not find all the database files")
-            ' The current database goes offline before attaching; if the attach fails it is
-            ' brought back online.
+            ' The current database goes offline before attaching; if an unzip or the attach
+            ' fails it is brought back online.
             If Not Await MyDXScript.MyIntDataConn.TakeDBOffline Then
                 DXStatus.Add(C_Message.Level.xError, "Unable to take the current database offline", C_Message.InteractionLevel.TechnicalForceInteraction)
                 Return False
@@ -839,7 +839,7 @@ GetPasswordDeserialize:
             For Each Me_File In myFilesList
                 myDestFile = Combine(ScriptWorkerCurrentDirectory, "__DXI_ReAttached_" & Guid.NewGuid.ToString & GetExtension(Me_File))
                 Result = UnZip(MyDXScript, Me_File, TempDir, DXCompression.EnumCompressionType.ZipAES256CompressionWithPassword, RepositoryName)
-                If Result = False Then Return False
+                If Result = False Then Await MyDXScript.MyIntDataConn.BringDBOnline() : Return False
                 OrigFiles.Add(Combine(TempDir, GetFileName(Me_File)))
             Next
             ' Attaches every file found in the shared temp folder that all archives were unzipped
@@ -856,6 +856,7 @@ GetPasswordDeserialize:
                 Await MyDXScript.MyIntDataConn.BringDBOnline()
                 DXStatus.Add(C_Message.Level.xError, "Unable to attach decrypted Database! Check the logs.", C_Message.InteractionLevel.TechnicalForceInteraction)
             End If
+            Return Result
         Catch ex As Exception
             DXStatus.Add(C_Message.Level.xAbort, "Unable to attach the decrypted Database ", ex.ToString, C_Message.InteractionLevel.TechnicalForceInteraction)
         End Try
