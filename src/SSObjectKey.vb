@@ -374,7 +374,9 @@ Partial Public Class SSObjectKey
             NewKey.Partition = Partition
         End If
         ForSSObject.MyObjectKey = NewKey
-        SSObjectKeyDirectory.Add(NewKey.ToKeyString, NewKey)
+        SyncLock TrySyncObjectKey
+            SSObjectKeyDirectory.Add(NewKey.ToKeyString, NewKey)
+        End SyncLock
         Return NewKey
     End Function
     Public Shared Function GetObjectKey(SSObjectKeyString As String) As SSObjectKey
@@ -588,7 +590,9 @@ Partial Public Class SSObjectKey
         ' same string then creates a new instance.
         If result = SSAPI.EnumAPIStatus.OK Then
             _LocalSSObject = Nothing
-            SSObjectKey.SSObjectKeyDirectory.Remove(Me.ToKeyString)
+            SyncLock TrySyncObjectKey
+                SSObjectKey.SSObjectKeyDirectory.Remove(Me.ToKeyString)
+            End SyncLock
         End If
         Return result
     End Function
