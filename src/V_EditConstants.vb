@@ -221,6 +221,7 @@ Public Class V_EditConstants
             Dim TargetLibraryItemName As String
             If Rename Then
                 TargetLibraryItemName = InputBox("New Name of Scriplet", "Rename Scriplet", Scriplet.Name)
+                TargetScriplet.Name = TargetLibraryItemName
 
 
                 Dim Message As C_Message = TargetScriplet.Check
