@@ -39,10 +39,9 @@ Public Class V_PropertyGridCombo_SAP_BATCH
         Dim propertyName As String = context.PropertyDescriptor.DisplayName
         Select Case propertyName
             Case "SAPTableName"
-                ' Left keeps the text up to and including the first comma. For "MARA,Material"
-                ' InStr gives 5, so the result is "MARA,". With no comma InStr gives 0 and
-                ' Left returns an empty string.
-                Return Left(value.ToString(), InStr(value.ToString(), ","))
+                ' The table name is the text before the first comma, so "MARA,Material" gives
+                ' "MARA"; a typed name without a comma is kept whole.
+                Return value.ToString().Split(","c)(0)
         End Select
         Return MyBase.ConvertFrom(context, culture, value)
     End Function
@@ -96,7 +95,7 @@ Public Class V_PropertyGridCombo_SAP_TABLE_Connections
         Dim propertyName As String = context.PropertyDescriptor.DisplayName
         Select Case propertyName
             Case "SAPTableName"
-                Return Left(value.ToString(), InStr(value.ToString(), ","))
+                Return value.ToString().Split(","c)(0)
         End Select
         Return MyBase.ConvertFrom(context, culture, value)
     End Function
