@@ -551,7 +551,7 @@ Public Class BLCI_SQLLocalDB
     End Function
 
     Public Async Function GetIntTable(DXTable As _BLT_Table_BaseClass) As Task(Of String) Implements _BLCI_Connection_Interface.GetIntTable
-        Return BracketF(DatabaseName) & BracketT(DXTable.ObjectName)
+        Return BracketF(DatabaseName) & "." & BracketT(DXTable.ObjectName)
     End Function
 
     ''' <summary>
