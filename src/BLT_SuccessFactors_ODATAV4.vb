@@ -416,6 +416,9 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                             ' example, 200 rows go out as three requests of 90, 90 and 20
                             ' changesets.
                             If BatchCount = 90 Or RecordCount = ExportTable.Rows.Count Then
+                                ' RecordCount - BatchCount is the number of the row just before this
+                                ' batch.
+                                Dim BatchStart = RecordCount - BatchCount
                                 BatchCount = 0
                                 Await DXstatus.MyDXScriptStatus.UpdateProcessAsync(CT, $"Exporting {RecordCount} out of {ExportTable.Rows.Count}", False)
                                 BatchLines.Add("--" & BatchBoundary & "--")
@@ -428,11 +431,11 @@ Partial Public Class BLT_SuccessFactors_ODATAV4
                                     Select Case RequestMethod
                                         Case HttpMethod.Delete
                                             Using Response = Await Client.PostAsync(BatchURL, Content, CT)
-                                                ProcessResponse(Response, UploadStatus, (RecordCount - 1) \ 90 * 90)
+                                                ProcessResponse(Response, UploadStatus, BatchStart)
                                             End Using
                                         Case HttpMethod.Post
                                             Using Response = Await Client.PostAsync(BatchURL, Content, CT)
-                                                ProcessResponse(Response, UploadStatus, (RecordCount - 1) \ 90 * 90)
+                                                ProcessResponse(Response, UploadStatus, BatchStart)
                                             End Using
                                     End Select
                                 End Using
